@@ -1,0 +1,7 @@
+public class UiResourceManager
+{
+	public UiResourceManager()
+	{
+	}
+	public static System.Resources.ResourceManager ResourceManager => RallaZo.Properties.Resources.ResourceManager;
+}

@@ -1,0 +1,5 @@
+using System.Collections;
+public struct xUserDefinedProperties
+{
+	public ArrayList Items;
+}

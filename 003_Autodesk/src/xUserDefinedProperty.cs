@@ -1,0 +1,12 @@
+public struct xUserDefinedProperty
+{
+	public string Classification;
+
+	public string Name;
+
+	public string Description;
+
+	public string Value;
+
+	public string Type;
+}

@@ -1,0 +1,8 @@
+public struct xUserDefinedProperty
+{
+	public string Classification;
+	public string Name;
+	public string Description;
+	public string Value;
+	public string Type;
+}

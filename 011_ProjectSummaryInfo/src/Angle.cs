@@ -1,0 +1,68 @@
+public class Angle
+{
+    protected double
+    m_dAngle;       // current angle in radian             
+
+    //***************************************************************************
+    //
+    //  Public Methods
+    //
+    public Angle()
+    {
+        m_dAngle = 0.00;
+    }
+
+    public Angle(double dAngle, uint kAngleUnit)
+    {
+        setAngle(dAngle, kAngleUnit);
+    }
+
+    public void setAngle(double dAngle, uint kAngleUnit)
+    {
+        switch (kAngleUnit)
+        {
+            default:
+                break;
+
+            case AngleUnit.DecimalDegrees:
+                m_dAngle = ConvertAngle.toRadians(dAngle, kAngleUnit);
+                break;
+
+            case AngleUnit.DegreesMinutesSeconds:
+                m_dAngle = ConvertAngle.toRadians(dAngle, kAngleUnit);
+                break;
+
+            case AngleUnit.Gradians:
+                m_dAngle = ConvertAngle.toRadians(dAngle, kAngleUnit);
+                break;
+
+            case AngleUnit.Radians:
+                m_dAngle = ConvertAngle.toRadians(dAngle, kAngleUnit);
+                break;
+        }
+    }
+    public double getAngleRadians()
+    {
+        return m_dAngle;
+    }
+    public double getAngleDegreesMinutesSeconds()
+    {
+        double dAngle = ConvertAngle.toDegreesMinutesSeconds(m_dAngle, AngleUnit.Radians);
+        return dAngle;
+    }
+    public double getAngleDecimalDegrees()
+    {
+        double dAngle = ConvertAngle.toDecimalDegrees(m_dAngle, AngleUnit.Radians);
+        return dAngle;
+    }
+    public double getAngleGradians()
+    {
+        double dAngle = ConvertAngle.toGradians(m_dAngle, AngleUnit.Radians);
+        return dAngle;
+    }
+    public double getAngleMils()
+    {
+        double dAngle = ConvertAngle.toMils(m_dAngle, AngleUnit.Radians);
+        return dAngle;
+    }
+}

@@ -1,0 +1,19 @@
+using System;
+using System.Runtime.InteropServices;
+
+using Autodesk.AutoCAD.Interop.Common;
+using Autodesk.AEC.Interop.Base;
+
+namespace Autodesk.AECC.Interop.Survey
+{
+	[Guid("E9380053-0084-4186-8DF9-3D5372B7DC57")]
+	[TypeIdentifier("E9380001-0084-4186-8DF9-3D5372B7DC57", "Autodesk.AECC.Interop.Survey.AeccSurveyAngleUnit")]
+	public enum AeccSurveyAngleUnit
+	{
+		aeccSurveyAngleUnitDegreeDMS = 1,
+		aeccSurveyAngleUnitDecimalDegree,
+		aeccSurveyAngleUnitGrads,
+		aeccSurveyAngleUnitMils,
+		aeccSurveyAngleUnitRadians
+	}
+}

@@ -1,0 +1,16 @@
+using System.ComponentModel;
+
+/// <summary>
+/// This structure stores every parcel properties that is being handled in the script.
+/// </summary>
+public struct xParcelProperties
+{
+    public string Name;
+    public string Number;
+    public string Description;
+    public string Area;
+    public string Perimeter;
+    public string Style;
+    public string AreaLabelStyle;
+    public string Site;
+};

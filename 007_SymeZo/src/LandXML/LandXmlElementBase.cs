@@ -48,6 +48,18 @@ namespace SymeZo.LandXML {
         
         /// <remarks/>
         user,
+
+        General,
+
+        Fall_Line_Pt,
+
+        Intersection,
+
+        Undefined,
+
+        exposedfeature,
+
+        rejectedpoint,
     }
 
     /// <remarks/>

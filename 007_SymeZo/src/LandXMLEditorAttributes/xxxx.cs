@@ -91,11 +91,11 @@ namespace SymeZo.LandXMLEditorAttributes
     /// Summary description for IdProperties.
     /// </summary>
     [AttributeUsage(AttributeTargets.Class)]
-    public class IdProperties: Attribute
+    public class IdPropertiesAttribute: Attribute
     {
         private string[] PropertyNamesField;
 
-        public IdProperties(string[] PropertyNames)
+        public IdPropertiesAttribute(params string[] PropertyNames)
         {
             PropertyNamesField = PropertyNames;
         }

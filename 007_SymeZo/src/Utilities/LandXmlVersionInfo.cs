@@ -9,7 +9,7 @@ namespace SymeZo.Utilities {
         const string _LandXML1_2RootNamespace = @"http://www.landxml.org/schema/LandXML-1.2";
         #endregion
 
-        public enum VersionIdEnum { OnePointZero, OnePointOne, OnePointTwo };
+        public enum VersionIdEnum { OnePointZero, OnePointOne, OnePointTwo, v1_2_aec };
         public static string GetNamespaceString(VersionIdEnum VersionId)
         {
             string VersionStr = string.Empty;
@@ -22,6 +22,7 @@ namespace SymeZo.Utilities {
                     VersionStr = _LandXML1_1RootNamespace;
                     break;
                 case VersionIdEnum.OnePointTwo:
+                case VersionIdEnum.v1_2_aec:
                     VersionStr = _LandXML1_2RootNamespace;
                     break;
                 default:

@@ -21,7 +21,7 @@ namespace SymeZo.Utilities
         // Call the Serialize method with the LandXML object instance to serialze.
         // Use VersionInfo type to obtaint the string that identifies the version of the landxml
         // this file is an instance of. The namespace is contained in the xmlns: LandXML tag.
-        public static void Serialize(string filename, LandXML.LandXML LxmlObj, LandXmlVersionInfo.VersionIdEnum VersionId)
+        public static void Serialize(string filename, global::SymeZo.LandXML.LandXML LxmlObj, LandXmlVersionInfo.VersionIdEnum VersionId)
         {
             if (LxmlObj != null)
             {
@@ -29,7 +29,7 @@ namespace SymeZo.Utilities
                 try
                 {
                     fs = new FileStream(filename, FileMode.Create, FileAccess.Write);
-                    XmlSerializer xs = new XmlSerializer(typeof(LandXML.LandXML), LandXmlVersionInfo.GetNamespaceString(VersionId));
+                    XmlSerializer xs = new XmlSerializer(typeof(global::SymeZo.LandXML.LandXML), LandXmlVersionInfo.GetNamespaceString(VersionId));
                     xs.Serialize(fs, LxmlObj);
 
                 }

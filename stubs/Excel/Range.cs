@@ -74,14 +74,14 @@ namespace Microsoft.Office.Interop.Excel
         }
 
         /// <summary>Stores a value as Excel does: empty text clears the cell, text that reads as a number becomes
-        /// the number unless the cell is formatted as text ("@").</summary>
+        /// the number (read as Excel's interop reads it, in the en-US form) unless the cell is formatted as text ("@").</summary>
         void Set(int r, int c, object v)
         {
             var cell = Sheet.GetOrAdd(r, c);
             if (v is string s)
             {
                 if (s.Length == 0) v = null;
-                else if (cell.NumberFormat != "@" && double.TryParse(s, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.CurrentCulture, out double d)) v = d;
+                else if (cell.NumberFormat != "@" && double.TryParse(s, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out double d)) v = d;
             }
             else if (v != null && !(v is DateTime) && !(v is bool)) v = Convert.ToDouble(v);
             cell.Value = v;

@@ -14,7 +14,8 @@ using AeccDb = Autodesk.AECC.Interop.Land;
 using AeccDrawings = Autodesk.AECC.Interop.UiLand;
 using AeccSurvey = Autodesk.AECC.Interop.Survey;
 using AeccSurveyDrawings = Autodesk.AECC.Interop.UiSurvey;
-using Acad = Autodesk.AutoCAD.ApplicationServices.Application;
+using AcadApp = Autodesk.AutoCAD.ApplicationServices.Application;
+using Acad;
 
 using Autodesk.Civil.DatabaseServices;
 using Autodesk.Civil.DatabaseServices.Styles;
@@ -487,7 +488,7 @@ public class Civil3dApi
 				Environment.NewLine + "Registry key:" + Environment.NewLine + acadRegPath);
 		}
 
-		m_doc = Acad.DocumentManager.MdiActiveDocument;
+		m_doc = AcadApp.DocumentManager.MdiActiveDocument;
 		m_sSvCurrentNetwork = "";
 		m_sSvCurrentTraverse = "";
 		m_sSvDatabase = "";
@@ -1548,7 +1549,7 @@ public class Civil3dApi
 						{
 							oAeccParcel.AreaLabelStyle = pAeccDb.ParcelLabelStyles.AreaLabelStyles[oParcelInfo.Properties.AreaLabelStyle];
 							oAeccParcel.Description = oParcelInfo.Properties.Description;
-							oAeccParcel.Style = oParcelInfo.Properties.Style;
+							oAeccParcel.set_Style(oParcelInfo.Properties.Style);
 
 							for (int k = 0; k < udpClassCnt; k++)
 							{
@@ -1644,7 +1645,7 @@ public class Civil3dApi
 				Polyline oPl = pLines[i];
 				AcApi.drawTransientGraphic(oPl, System.Drawing.Color.Red);
 			}
-			Acad.UpdateScreen();
+			AcadApp.UpdateScreen();
 		}
 		catch (Exception ex)
 		{ MessageBox.Show(ex.ToString()); }

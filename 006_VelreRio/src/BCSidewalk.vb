@@ -161,7 +161,7 @@ Public Class BCSidewalk : Inherits SATemplate
     '   Helper function to get a named parameter but use a default if
     '   for any reason we can't get what we want.
     '-----------------------------------------------------------------------------------
-    Private Function GetParameter(ByVal oParams, ByVal sParamID As String, ByVal vDefault) As Object
+    Private Function GetParameter(ByVal oParams As Object, ByVal sParamID As String, ByVal vDefault As Object) As Object
 
         '   Assume failure
         GetParameter = vDefault

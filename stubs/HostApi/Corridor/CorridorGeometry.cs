@@ -6,8 +6,6 @@ using Autodesk.AutoCAD.DatabaseServices;
 
 namespace Autodesk.Civil
 {
-    public enum AlignmentSide { Both = 0, Left = 1, Right = 2 }
-
     public enum SuperelevationCrossSegmentType
     {
         LeftInLane = 0, LeftOutLane = 1, LeftInShoulder = 2, LeftOutShoulder = 3,
@@ -19,6 +17,7 @@ namespace Autodesk.Civil
 
 namespace Autodesk.Civil.DatabaseServices
 {
+    public enum AlignmentSide { Both = 0, Left = 1, Right = 2 }
     public enum CorridorLinkDisplay { Lines2d = 0, Lines3d = 1 }
 
     /// <summary>A point of a cross section: station, offset from the baseline and elevation.</summary>

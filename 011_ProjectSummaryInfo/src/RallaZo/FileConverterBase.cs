@@ -898,6 +898,8 @@ namespace RallaZo
                         if (_FigurePoints.Keys.Contains(FigureId))
                         {
                             points = _FigurePoints[FigureId];
+                            if (points.TrueForAll(q => q.GlobalIndex > point.GlobalIndex))
+                                _FigureData[FigureId] = FigureData; // the figure's first point holds its data, whichever line the pool ran first
                         }
                         else
                         {

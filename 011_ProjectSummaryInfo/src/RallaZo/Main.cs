@@ -22,7 +22,7 @@ namespace RallaZo
   /// </summary>
   public class Main : IExtensionApplication
   {
-    static SurveyDataTranslator _SurveyDataTranslatorUI = null;
+    static object _SurveyDataTranslatorUI = null;
 
     static PaletteSet _TaldaTroPS = null;
 
@@ -77,7 +77,7 @@ namespace RallaZo
       if (!NewPS && _TaldaTroPS.Count > 0)
         RemoveExistingPalettes(PalName);
 
-      RallaZo.UI.SurveyDataTranslator ctrl = _SurveyDataTranslatorUI;
+      RallaZo.UI.SurveyDataTranslator ctrl = (RallaZo.UI.SurveyDataTranslator)_SurveyDataTranslatorUI;
       ctrl.SetParentTitle(PalName);
 
       System.Windows.Forms.Integration.ElementHost eHost = new System.Windows.Forms.Integration.ElementHost();
@@ -238,7 +238,7 @@ namespace RallaZo
       }
       catch (System.Exception ex)
       {
-        System.Windows.MessageBox.Show(ex.ToString());
+        System.Windows.Forms.MessageBox.Show(ex.ToString());
         return;
       }
 

@@ -7,11 +7,11 @@ using Autodesk.Civil.DatabaseServices;
 
 namespace Autodesk.Civil.Runtime
 {
-    public enum CorridorMode { Layout = 1, Design = 2, Preview = 3, Draw = 4, kLayoutParametersMode = 5 }
+    public enum CorridorMode { Layout = 1, Preview = 1, kLayoutParametersMode = 1, Design = 2, Draw = 2 }
     public enum CorridorErrorLevel { Information = 0, Warning = 1, kWarning = 1, Error = 2, kSevere = 3 }
     public enum CorridorLayoutModeDisplay { None = 0, kDisplayThisMode = 1 }
     public enum ParamAccessType { Input = 0, Output = 1, ReadOnly = 2 }
-    public enum TypeInfoDouble { None = 0, Distance = 1, Slope = 2, Crossfall = 3, Grade = 4, Length = 5, RelSlope = 6 }
+    public enum TypeInfoDouble { None = 0, Distance = 1, Length = 2, Grade = 8, Crossfall = 9, Slope = 10, RelSlope = 11 }
     public enum ParamLogicalNameType { None = 0, Surface = 1, Alignment = 2, Profile = 3, OffsetTarget = 4, ElevationTarget = 5 }
     public enum CorridorError : int
     {

@@ -26,10 +26,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 new XAttribute("clayer", db.Clayer.h));
             foreach (var o in db.objects.Values.Where(o => !o.IsErased).OrderBy(o => o.handle))
             {
-                var e = Snapshot(o);
-                e.Name = "Object";
-                e.AddFirst(new XAttribute("class", o.GetType().FullName));
-                root.Add(e);
+                root.Add(new XElement("Object", new XAttribute("class", o.GetType().FullName), Snapshot(o).Elements()));
             }
             new XDocument(root).Save(path);
         }

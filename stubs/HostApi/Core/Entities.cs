@@ -153,6 +153,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public Vector3d GetFirstDerivative(Point3d p) => GetFirstDerivative(GetParameterAtPoint(p));
     }
 
+    [Autodesk.AutoCAD.Runtime.RxName("AcDbLine", "LINE")]
     public partial class Line : Curve
     {
         internal Point3d start, end;
@@ -167,6 +168,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
     }
 
     /// <summary>A lightweight polyline: 2D vertices at one elevation (bulges kept, drawn straight).</summary>
+    [Autodesk.AutoCAD.Runtime.RxName("AcDbPolyline", "LWPOLYLINE")]
     public partial class Polyline : Curve
     {
         internal List<Point2d> vertices = new List<Point2d>();
@@ -205,6 +207,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
     public enum Vertex3dType { SimpleVertex = 0, ControlVertex = 1, FitVertex = 2 }
 
     /// <summary>A 3D polyline: owns its vertices, enumerated as ObjectIds of PolylineVertex3d.</summary>
+    [Autodesk.AutoCAD.Runtime.RxName("AcDb3dPolyline", "POLYLINE")]
     public partial class Polyline3d : Curve, IEnumerable
     {
         internal List<ObjectId> vertexIds = new List<ObjectId>();
@@ -248,6 +251,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public override void Erase(bool erasing) { base.Erase(erasing); }
     }
 
+    [Autodesk.AutoCAD.Runtime.RxName("AcDb3dPolylineVertex", "VERTEX")]
     public partial class PolylineVertex3d : Entity
     {
         public PolylineVertex3d() { }
@@ -257,6 +261,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal override IEnumerable<Point3d> Outline() => new[] { Position };
     }
 
+    [Autodesk.AutoCAD.Runtime.RxName("AcDbCircle", "CIRCLE")]
     public partial class Circle : Curve
     {
         public Circle() { }
@@ -269,6 +274,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public override void TransformBy(Matrix3d m) { Center = Center.TransformBy(m); }
     }
 
+    [Autodesk.AutoCAD.Runtime.RxName("AcDbArc", "ARC")]
     public partial class Arc : Curve
     {
         public Arc() { }
@@ -289,6 +295,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
     public enum TextHorizontalMode { TextLeft = 0, TextCenter = 1, TextRight = 2, TextAlign = 3, TextMid = 4, TextFit = 5 }
     public enum TextVerticalMode { TextBase = 0, TextBottom = 1, TextVerticalMid = 2, TextTop = 3 }
 
+    [Autodesk.AutoCAD.Runtime.RxName("AcDbText", "TEXT")]
     public partial class DBText : Entity
     {
         public string TextString { get; set; } = "";
@@ -302,6 +309,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal override IEnumerable<Point3d> Outline() => new[] { Position };
     }
 
+    [Autodesk.AutoCAD.Runtime.RxName("AcDbMText", "MTEXT")]
     public partial class MText : Entity
     {
         public string Contents { get; set; } = "";
@@ -319,6 +327,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public override void TransformBy(Matrix3d m) { Location = Location.TransformBy(m); }
     }
 
+    [Autodesk.AutoCAD.Runtime.RxName("AcDbPoint", "POINT")]
     public partial class DBPoint : Entity
     {
         public DBPoint() { }
@@ -327,6 +336,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal override IEnumerable<Point3d> Outline() => new[] { Position };
     }
 
+    [Autodesk.AutoCAD.Runtime.RxName("AcDbBlockReference", "INSERT")]
     public partial class BlockReference : Entity
     {
         public BlockReference() { }

@@ -70,6 +70,31 @@ Public Class ModuleRulesTests
     End Sub
 
     <Fact>
+    Public Sub SurfaceIsSampledAlongTheSection()
+        Dim db As Database = Corridor.MakeDrawing()
+        Dim tm = db.TransactionManager
+        Dim eg As ObjectId = db.AllObjects.OfType(Of TinSurface).First(Function(s) s.Name = "EG").ObjectId
+        Dim cl As ObjectId = db.AllObjects.OfType(Of Alignment).First().ObjectId
+        Dim z As Double
+        Assert.True(Utilities.CalcElevationOnSurface(tm, eg, cl, 50, 15, z))
+        Assert.Equal(102.5, z, 9)
+        Assert.False(Utilities.CalcElevationOnSurface(tm, eg, cl, 50, 50, z))
+        ' Relative to an origin at offset 1, elevation 100: the ends and the break at offset 5.
+        Dim xs(0) As Double, ys(0) As Double
+        Assert.True(Utilities.CalcPointsOnSurface(tm, eg, cl, 50, -1, 9, New PointInMem(50, 1, 100), xs, ys, 0.01))
+        Assert.Equal({0.0, -1, 4, 9}, xs.Select(Function(v) Math.Round(v, 6)))
+        Assert.Equal({0.0, 0, 0.5, 1.5}, ys.Select(Function(v) Math.Round(v, 6)))
+        Dim x As Double
+        Assert.True(Utilities.CalcLastPointOnSurface(tm, eg, cl, 50, 0, 60, z, x))
+        Assert.Equal(40.0, x, 6) : Assert.Equal(107.5, z, 6)
+        ' A line from (0, 99) rising 0.5 meets 100 + 0.1 x at x = 2.5; a level one never does.
+        Dim cs As New CorridorState
+        Dim hit = cs.IntersectSurface(eg, cl, New PointInMem(50, 0, 99), True, 0.5)
+        Assert.Equal(2.5, hit.Offset, 6) : Assert.Equal(100.25, hit.Elevation, 6)
+        Assert.Null(cs.IntersectSurface(eg, cl, New PointInMem(50, 0, 99), True, 0.0))
+    End Sub
+
+    <Fact>
     Public Sub StationTableIsReadAndSearched()
         Dim db As New Database(True, True)
         HostApplicationServices.WorkingDatabase = db

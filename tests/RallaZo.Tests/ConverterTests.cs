@@ -25,8 +25,8 @@ namespace RallaZo.Tests
             "3,1020,2010,11,EP1,\n" +
             "4,1030,2000,12,RP,control\n" +
             "5,abc,2000,12,TR,bad northing\n" +
-            "PointName,Easting,Northing,Elevation,Description\n" +
-            "6,3000,4000,13,TR\n";
+            "PointName,Easting,Northing,Elevation,Description,Material\n" +
+            "6,3000,4000,13,TR,oak\n";
 
         const string Mts =
             "1,101,EP,1000,2000,10,G,edge,c1,EP1,S,Z1,fig comment,chain desc,100\n" +
@@ -60,6 +60,7 @@ namespace RallaZo.Tests
             Assert.Equal(new[] { "EP1", "EP2", "EP3", "RP4", "TR6" }, points.Select(p => (string)p.Attribute("name")));
             Assert.Equal("1000.5 2000.25 10", points[0].Value);
             Assert.Equal("4000 3000 13", points[4].Value);        // second header: Easting before Northing
+            Assert.Equal("oak", Prop(doc, "TR6", "Material"));    // unknown column: a new Feature property
             Assert.Equal("EP", (string)points[0].Attribute("code"));
             Assert.Equal("EP1", (string)points[0].Attribute("featureRef"));
             Assert.Equal("first edge", Prop(doc, "EP1", "Comment"));

@@ -51,7 +51,7 @@ namespace Autodesk.AECC.Interop.Land
     public interface AeccUserDefinedProperty : IAeccUserDefinedProperty { }
     public interface AeccUserDefinedPropertyClassification : IAeccUserDefinedPropertyClassification { }
 
-    public interface IAeccStyle { string Name { get; set; } }
+    public interface IAeccStyle { string Name { get; } }
     public interface AeccParcelStyle : IAeccStyle { }
     public interface AeccLabelStyle : IAeccStyle { }
 
@@ -67,11 +67,11 @@ namespace Autodesk.AECC.Interop.Land
     public interface IAeccParcelsProperties { void SetUserDefinedPropertyClassification(AeccUDPClassificationApplyWay ApplyWay, IAeccUserDefinedPropertyClassification Classification); }
     public interface AeccParcelsProperties : IAeccParcelsProperties { }
 
-    public interface IAeccPoints : IEnumerable { int Count { get; } AeccPoint Item(object Index); AeccPoint Add(object Location); }
+    public interface IAeccPoints : IEnumerable { AeccPoint Add(object Location); }
     public interface AeccPoints : IAeccPoints { }
     public interface AeccPoint : IAeccPoint { }
 
-    public interface IAeccSurfaceStyles : IEnumerable { int Count { get; } IAeccStyle Item(object Index); }
+    public interface IAeccSurfaceStyles : IEnumerable { }
     public interface AeccSurfaceStyles : IAeccSurfaceStyles { }
 
     public interface IAeccUserDefinedPropertyClassifications : IEnumerable { int Count { get; } AeccUserDefinedPropertyClassification Item(object Index); }
@@ -81,7 +81,7 @@ namespace Autodesk.AECC.Interop.Land
     public interface IAeccSettingsParcel { IAeccSettingsAmbient AmbientSettings { get; } }
     public interface IAeccSettingsAmbient { IAeccSettingsUnit AreaSettings { get; } IAeccSettingsUnit DistanceSettings { get; } }
     public interface IAeccSettingsUnit { IAeccSettingsValue Unit { get; } IAeccSettingsValue Precision { get; } }
-    public interface IAeccSettingsValue { int Value { get; set; } }
+    public interface IAeccSettingsValue { int Value { get; } }
     public interface AeccSettingsRoot : IAeccSettingsRoot { }
 }
 
@@ -106,10 +106,10 @@ namespace Autodesk.AECC.Interop.Survey
     public interface AeccSurveyDirection : IAeccSurveyDirection { }
     public interface AeccSurveyTraverse : IAeccSurveyTraverse { }
 
-    public interface IAeccSurveyXPropertyDefinition : IAeccSurveyBaseObject { string Name { get; } string XmlName { get; } int Type { get; } string[] StringArray { get; } }
+    public interface IAeccSurveyXPropertyDefinition : IAeccSurveyBaseObject { string XmlName { get; } int Type { get; } string[] StringArray { get; } }
     public interface AeccSurveyXPropertyDefinition : IAeccSurveyXPropertyDefinition { }
 
-    public interface IAeccSurveyPoint : IAeccSurveyObject { int Number { get; } string Name { get; } }
+    public interface IAeccSurveyPoint : IAeccSurveyObject { string Name { get; } }
     public interface AeccSurveyPoint : IAeccSurveyPoint { }
 
     public interface IAeccSurveyFigures : IEnumerable { int Count { get; } AeccSurveyFigure this[int nIndex] { get; } }
@@ -120,16 +120,16 @@ namespace Autodesk.AECC.Interop.Survey
     public interface AeccSurveyFigureNode : IAeccSurveyFigureNode { }
     public interface AeccSurveyFigureNodes : IAeccSurveyFigureNodes { }
 
-    public interface IAeccSurveyControlPoints : IEnumerable { int Count { get; } AeccSurveyPoint this[int nIndex] { get; } }
+    public interface IAeccSurveyControlPoints : IEnumerable { }
     public interface AeccSurveyControlPoints : IAeccSurveyControlPoints { }
 
-    public interface IAeccSurveyNonControlPoints : IEnumerable { int Count { get; } AeccSurveyPoint this[int nIndex] { get; } }
+    public interface IAeccSurveyNonControlPoints : IEnumerable { }
     public interface AeccSurveyNonControlPoints : IAeccSurveyNonControlPoints { }
 
-    public interface IAeccSurveyDirections : IEnumerable { int Count { get; } AeccSurveyDirection this[int nIndex] { get; } }
+    public interface IAeccSurveyDirections : IEnumerable { }
     public interface AeccSurveyDirections : IAeccSurveyDirections { }
 
-    public interface IAeccSurveySetups : IEnumerable { int Count { get; } }
+    public interface IAeccSurveySetups : IEnumerable { }
     public interface AeccSurveySetups : IAeccSurveySetups { }
 
     public interface IAeccSurveyTraverses : IEnumerable { int Count { get; } AeccSurveyTraverse this[int nIndex] { get; } AeccSurveyTraverse FindItem(object varIndex); AeccSurveyTraverse Create(string Name, int InitialStationPointNumber, int InitialBacksightPointNumber, int FinalForesightPointNumber, object StationPointNumbers); }

@@ -21,9 +21,6 @@ namespace Autodesk.AutoCAD.GraphicsInterface
 
         public static TransientManager CurrentTransientManager { get { return _current; } }
 
-        /// <summary>The drawables shown now, in the order they were added.</summary>
-        public int Count { get { return _transients.Count; } }
-
         public bool AddTransient(RXObject drawable, TransientDrawingMode mode, int subDrawingMode, IntegerCollection viewportNumbers)
         {
             _transients.Add(new KeyValuePair<RXObject, TransientDrawingMode>(drawable, mode));

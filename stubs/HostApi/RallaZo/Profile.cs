@@ -7,12 +7,9 @@ namespace Autodesk.AutoCAD.ApplicationServices
 {
     public partial interface IConfigurationSection : IDisposable
     {
-        string Name { get; }
         bool ContainsSubsection(string name);
         IConfigurationSection OpenSubsection(string name);
-        IConfigurationSection CreateSubsection(string name);
         object ReadProperty(string name, object defaultValue);
-        void WriteProperty(string name, object value);
     }
 
     /// <summary>Opens the current profile's registry key as a configuration section.</summary>
@@ -46,20 +43,17 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public IConfigurationSection OpenCurrentProfile()
         {
             string current = EnsureCurrentProfile();
-            return new RegistryConfigurationSection(current, Registry.CurrentUser.CreateSubKey(ProfilesKeyPath + @"\" + current));
+            return new RegistryConfigurationSection(Registry.CurrentUser.CreateSubKey(ProfilesKeyPath + @"\" + current));
         }
     }
 
     internal sealed class RegistryConfigurationSection : IConfigurationSection
     {
         private readonly RegistryKey _key;
-        internal RegistryConfigurationSection(string name, RegistryKey key) { Name = name; _key = key; }
-        public string Name { get; private set; }
+        internal RegistryConfigurationSection(RegistryKey key) { _key = key; }
         public bool ContainsSubsection(string name) { using (RegistryKey k = _key.OpenSubKey(name)) return k != null; }
-        public IConfigurationSection OpenSubsection(string name) { return new RegistryConfigurationSection(name, _key.OpenSubKey(name, true)); }
-        public IConfigurationSection CreateSubsection(string name) { return new RegistryConfigurationSection(name, _key.CreateSubKey(name)); }
+        public IConfigurationSection OpenSubsection(string name) { return new RegistryConfigurationSection(_key.OpenSubKey(name, true)); }
         public object ReadProperty(string name, object defaultValue) { return _key.GetValue(name, defaultValue); }
-        public void WriteProperty(string name, object value) { _key.SetValue(name, value); }
         public void Dispose() { _key.Close(); }
     }
 

@@ -40,10 +40,7 @@ namespace Autodesk.Civil.ApplicationServices
 
 namespace Autodesk.Civil.DatabaseServices.Styles
 {
-    public partial class SurfaceGridStyle
-    {
-        public double GridSpacing { get; set; }
-    }
+    public partial class SurfaceGridStyle { }
 
     public partial class SurfaceStyle : StyleBase
     {

@@ -7,9 +7,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
     public partial class Viewport : Entity
     {
         public int Number { get; set; }
-        public Point3d CenterPoint { get; set; }
-        public double Width { get; set; }
-        public double Height { get; set; }
     }
 
     public partial class ViewTableRecord : SymbolTableRecord
@@ -51,7 +48,5 @@ namespace Autodesk.AutoCAD.EditorInput
         public ObjectId ActiveViewportId { get { return ObjectId.Null; } }
 
         public void SetCurrentView(ViewTableRecord view) { _currentView = view; }
-
-        public ViewTableRecord GetCurrentView() { return _currentView ?? new ViewTableRecord(); }
     }
 }

@@ -140,12 +140,12 @@ Public Class InputForm
             Me.Close()
         End If
 
-        ' The assembly location is split at the last backslash. For example, "...\Bin\Util.dll"
+        ' The assembly location is split at the last directory separator. For example, "...\Bin\Util.dll"
         ' gives the name "Util.dll" and the folder "...\Bin".
         With Assembly.GetExecutingAssembly()
             strDLLPath = .Location
-            strDLLName = strDLLPath.Substring(strDLLPath.LastIndexOf("\") + 1)
-            strDLLPath = strDLLPath.Substring(0, strDLLPath.LastIndexOf("\"))
+            strDLLName = strDLLPath.Substring(strDLLPath.LastIndexOf(Path.DirectorySeparatorChar) + 1)
+            strDLLPath = strDLLPath.Substring(0, strDLLPath.LastIndexOf(Path.DirectorySeparatorChar))
         End With
 
         strHLPName = Path.ChangeExtension(strDLLName, "mht")
@@ -219,8 +219,8 @@ Public Class InputForm
         ' back into folder and name.
         If Not strHLPName = "" And File.Exists(Path.Combine(strHLPFolder, strHLPName)).Equals(False) Then
             strHLPFolder = cc.ACFindFile(strHLPName, strDLLPath, "")
-            strHLPName = strHLPFolder.Substring(strHLPFolder.LastIndexOf("\") + 1)
-            strHLPFolder = strHLPFolder.Substring(0, strHLPFolder.LastIndexOf("\"))
+            strHLPName = strHLPFolder.Substring(strHLPFolder.LastIndexOf(Path.DirectorySeparatorChar) + 1)
+            strHLPFolder = strHLPFolder.Substring(0, strHLPFolder.LastIndexOf(Path.DirectorySeparatorChar))
         End If
 
         ' Template 1 is searched in this order: the configured name, the default .xltx, the
@@ -246,8 +246,8 @@ Public Class InputForm
         ' search of its own, and OpenTemplate looks for it in that same folder.
         If Not strXLTXName1 = "" And File.Exists(Path.Combine(strXLTXFolder, strXLTXName1)).Equals(False) Then
             strXLTXFolder = cc.ACFindFile(strXLTXName1, strDLLPath, "")
-            strXLTXName1 = strXLTXFolder.Substring(strXLTXFolder.LastIndexOf("\") + 1)
-            strXLTXFolder = strXLTXFolder.Substring(0, strXLTXFolder.LastIndexOf("\"))
+            strXLTXName1 = strXLTXFolder.Substring(strXLTXFolder.LastIndexOf(Path.DirectorySeparatorChar) + 1)
+            strXLTXFolder = strXLTXFolder.Substring(0, strXLTXFolder.LastIndexOf(Path.DirectorySeparatorChar))
         End If
 
         btnUpdate1.Enabled = False

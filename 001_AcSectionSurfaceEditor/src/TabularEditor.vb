@@ -61,12 +61,12 @@ Public Class TabularEditor
             _surfaceName = value
         End Set
     End Property
-    Private m_editor As Editor
-    Public Property Editor As Editor
+    Private m_editor As TalveRia.Editor
+    Public Property Editor As TalveRia.Editor
         Get
             Return m_editor
         End Get
-        Set(ByVal value As Editor)
+        Set(ByVal value As TalveRia.Editor)
             m_editor = value
         End Set
     End Property
@@ -306,7 +306,7 @@ Public Class TabularEditor
 
         _bindingList = New BindingList(Of StationOffsetVertex)
 
-        Dim SSI As String = m_editor.SectionManager.SSI
+        Dim SSI As String = m_editor.SectionManager.CurrentSSI
         Dim polyLineName As String = SurfaceName & "|" & SSI
         ' The polyline is looked up by the key "<SurfaceName>|<SSI>", so both must match the
         ' dictionary entry.

@@ -83,7 +83,7 @@ Public Class ControlDetectOpenSurfaces
         ' below whether or not Initialize succeeded.
         Me.ButtonDetect.Enabled = False
 
-        Dim osmgr As OperationManager = m_parent.Editor.OperationManager
+        Dim osmgr As ManagerOperation = m_parent.Editor.OperationManager
 
         ' Detect open surfaces
         Dim strSelectedSurface As String = CStr(m_parent.cbSourceSurface.Text)

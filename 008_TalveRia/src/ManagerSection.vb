@@ -691,7 +691,7 @@ Partial Public Class ManagerSection
                         Dim SID() As String = m_Polylines.Keys.ElementAtOrDefault(j).Split("|")
                         Dim NameSI As String = SID(1) & "|" & SID(2)
                         If SSEName = NameSI Then
-                            m_availableSectionPolylines().Add(polyline2d_tmp)
+                            m_availableSectionPolylines.Add(polyline2d_tmp)
                         End If
                     Next
                     m_editor.SurfaceBreaklineManager().UpdateSurfaceBreaklines(EditSSInfo, m_availableSectionPolylines, m_seiCol.GetSection(SSEName).ModifiedPlines, m_seiCol.GetSection(SSEName).ErasedPlines)

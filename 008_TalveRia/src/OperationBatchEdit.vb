@@ -227,7 +227,7 @@ Public Class OperationBatchExtendAcrossSections
             ' reset for every station before FindIntersectPoint reads it.
             UtilityGeometry.SetDestinationPolyline(m_destinationPolyline)
             UtilityGeometry.SetTargetPolyline(m_targetPolyline)
-            UtilityGeometry.SetSSEOperation = SSEOperation.AcrossSections
+            UtilityGeometry.SetSSEOperation = SSE_Operation.Extend
             'extend left end point of destination polyline
             If m_editOption.EditOnLeft Then
                 ' On the left side the outer end is vertex 0, so destRightPoint holds the end

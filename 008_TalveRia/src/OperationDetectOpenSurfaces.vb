@@ -10,6 +10,13 @@ Public Class OperationDetectOpenSurfaces
     Private m_closeTolerance As Autodesk.AutoCAD.Geometry.Tolerance
     Private m_overlapTolerance As Autodesk.AutoCAD.Geometry.Tolerance
 
+    Public Sub New(ByVal sectionSurfaceEditor As Editor)
+        MyBase.New(sectionSurfaceEditor)
+        m_name = "Detect Open Surfaces"
+        m_closeTolerance = New Autodesk.AutoCAD.Geometry.Tolerance(0.001, 0.001)
+        m_overlapTolerance = New Autodesk.AutoCAD.Geometry.Tolerance(0.001, 0.001)
+    End Sub
+
     Public Overrides Function IsBatchOperation() As Boolean
         Return True
     End Function

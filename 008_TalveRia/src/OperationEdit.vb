@@ -104,7 +104,7 @@ Public Class OperationEdit
         Return False
     End Function
 
-    Protected Overridable Function Execute(ByRef breakline As Autodesk.AECC.Interop.Land.AeccSurfaceBreakline) As Boolean
+    Protected Overridable Overloads Function Execute(ByRef breakline As Autodesk.AECC.Interop.Land.AeccSurfaceBreakline) As Boolean
         Return False
     End Function
 

@@ -256,7 +256,7 @@ Public Module UtilityGeometry
         Dim newOrgPt As acGe.Point2d
         Dim myPt As acGe.Point2d
         '
-        ' For non-BATCHMERGE it always returns the first intersect point as the
+        ' For operations other than batch extend (3) it always returns the first intersect point as the
         ' return variable intersectPoints(0) even if multiple intersect points were found.
         If m_iSSE_Operation <> 3 Then
             ' The first hit in scan order wins and the loop stops.
@@ -277,7 +277,7 @@ Public Module UtilityGeometry
             Next
         End If
         '
-        ' For BATCHMERGE operation, find the index to first matching line segment first
+        ' For batch extend (3), find the index to first matching line segment first
         ' and intersect point. Store the intersect point to m_intersectPoint.
         If m_iSSE_Operation = 3 Then
             ' Every segment is scanned. indexExtract ends at the last hitting segment in scan
@@ -749,5 +749,40 @@ Public Module UtilityGeometry
             End If
         End If
         Return dRetBulge
+    End Function
+    ''' <summary>
+    ''' Finds where polyline1 crosses polyline2. The crossings are listed in order from polyline1's
+    ''' left end (fromLeft) or right end, each with the index of polyline1's segment it lies on;
+    ''' firstOnly keeps only the nearest one, which IntersectPoint is set to. Returns the distance
+    ''' along polyline1 from that end to the nearest crossing, 0 when there is none.
+    ''' </summary>
+    Public Function FindIntersectPoints(polyline1 As acDb.Polyline, polyline2 As acDb.Polyline, fromLeft As Boolean, firstOnly As Boolean,
+                                        ByRef segmentIndexes As ArrayList, ByRef intersectPoints As acGe.Point2dCollection) As Double
+        segmentIndexes.Clear()
+        intersectPoints.Clear()
+        Dim hits As New List(Of Tuple(Of Double, Integer, acGe.Point2d))
+        Dim along As Double = 0.0
+        For i As Integer = 0 To polyline1.NumberOfVertices - 2
+            Dim segment1 As acGe.LineSegment2d = polyline1.GetLineSegment2dAt(i)
+            For j As Integer = 0 To polyline2.NumberOfVertices - 2
+                Dim points As acGe.Point2d() = segment1.IntersectWith(polyline2.GetLineSegment2dAt(j))
+                If points IsNot Nothing Then
+                    For Each p As acGe.Point2d In points
+                        Dim d As Double = along + segment1.StartPoint.GetDistanceTo(p)
+                        If Not hits.Exists(Function(h) Math.Abs(h.Item1 - d) < 0.000001) Then hits.Add(Tuple.Create(d, i, p))
+                    Next
+                End If
+            Next
+            along += segment1.Length
+        Next
+        Dim ordered = If(fromLeft, hits.OrderBy(Function(h) h.Item1), hits.OrderByDescending(Function(h) h.Item1)).ToList()
+        If firstOnly AndAlso ordered.Count > 1 Then ordered.RemoveRange(1, ordered.Count - 1)
+        For Each h In ordered
+            segmentIndexes.Add(h.Item2)
+            intersectPoints.Add(h.Item3)
+        Next
+        If ordered.Count = 0 Then Return 0.0
+        m_intersectPoint = ordered(0).Item3
+        Return If(fromLeft, ordered(0).Item1, along - ordered(0).Item1)
     End Function
 End Module

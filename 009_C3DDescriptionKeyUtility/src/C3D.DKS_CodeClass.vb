@@ -343,7 +343,7 @@ Public Class CodeClass
                 strCurRow(LBound(strCurRow) + 1).ToUpper.Equals("STYLE") And
                 strCurRow(LBound(strCurRow) + 2).ToUpper.Contains("OVERRIDE") Then
                     i_start = i_start + 1
-                ElseIf IsNumeric(strCurRow(LBound(strCurRow) + 8)) And AssignFilter = Int(strCurRow(LBound(strCurRow) + 8)) And AssignFilter > 0 And AssignFilter < 10 And IsNumeric(strCurRow(LBound(strCurRow) + 10)) Then
+                ElseIf IsNumeric(strCurRow(LBound(strCurRow) + 8)) AndAlso AssignFilter = Int(strCurRow(LBound(strCurRow) + 8)) And AssignFilter > 0 And AssignFilter < 10 And IsNumeric(strCurRow(LBound(strCurRow) + 10)) Then
                     'Do nothing, has correct data on first row and no headers
                 Else
                     MsgBox("Unexpected data or unexpected column headings in first row, expecting parameter 1-9 in column 9 and scale factor in column 11 or the first three headings matching: CODE, STYLE, OVERRIDE...", MsgBoxStyle.OKOnly + MsgBoxStyle.Information, "Cannot Continue")
@@ -360,7 +360,7 @@ Public Class CodeClass
                 strCurRow(LBound(strCurRow) + 3).ToUpper.Equals("STYLE") And
                 strCurRow(LBound(strCurRow) + 4).ToUpper.Contains("OVERRIDE") Then
                     i_start = i_start + 1
-                ElseIf IsNumeric(strCurRow(LBound(strCurRow) + 10)) And AssignFilter = Int(strCurRow(LBound(strCurRow) + 10)) And AssignFilter > 0 And AssignFilter < 10 And IsNumeric(strCurRow(LBound(strCurRow) + 12)) Then
+                ElseIf IsNumeric(strCurRow(LBound(strCurRow) + 10)) AndAlso AssignFilter = Int(strCurRow(LBound(strCurRow) + 10)) And AssignFilter > 0 And AssignFilter < 10 And IsNumeric(strCurRow(LBound(strCurRow) + 12)) Then
                     'Do nothing, has correct data on first row and no headers
                 Else
                     MsgBox("Unexpected data or unexpected column headings in first row, expecting parameter 1-9 in column 11 and scale factor in column 13 or the first five headings matching: PDKS Name, PDKS Description, CODE, STYLE, OVERRIDE...", MsgBoxStyle.OKOnly + MsgBoxStyle.Information, "Cannot Continue")

@@ -32,7 +32,7 @@ Public Class OperationMakeSectionSurfaces
         Return True
     End Function
     ''' <summary>
-    ''' Returns False without storing anything when align is Nothing. An empty surfaceNames list
+    ''' Returns False without storing anything when align is Nothing. An empty or missing (Nothing) surfaceNames list
     ''' means every TIN surface without a section-based name is used. styleNames and
     ''' sectionstyleNames are matched to surfaceNames by index. An empty styleName picks the first
     ''' surface style the surface manager reports as not visible. The marker "!! do not adjust style
@@ -45,7 +45,7 @@ Public Class OperationMakeSectionSurfaces
         Me.m_align = align
         Me.m_surfaceNamePrefix = surfaceNamePrefix
         Me.m_surfaceNameSuffix = surfaceNameSuffix
-        Me.m_surfaceNames = surfaceNames
+        Me.m_surfaceNames = If(surfaceNames, New List(Of String))
         Me.m_styleNames = styleNames
         Me.m_sectionstyleNames = sectionstyleNames
         Me.m_styleName = styleName

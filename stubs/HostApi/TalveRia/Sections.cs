@@ -231,7 +231,7 @@ namespace Autodesk.Civil.DatabaseServices
     }
 
     /// <summary>A section view: a grid in the drawing whose lower left corner (Location) shows offset OffsetMin and elevation ElevationMin.</summary>
-    [RxName("AeccDbGraphSectionView", "AECC_SECTION_VIEW")]
+    [RxName("AeccDbGraphSectionView", "AECC_GRAPH_SECTION_VIEW")]
     public partial class SectionView : Feature
     {
         internal ObjectId sampleLineId;

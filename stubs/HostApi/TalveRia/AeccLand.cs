@@ -302,7 +302,7 @@ namespace Autodesk.AECC.Interop.Land
             ms.AppendEntity(s);
             if (!string.IsNullOrEmpty(data.Layer)) { var lt = (LayerTable)db.objects[db.LayerTableId.h]; if (!lt.Has(data.Layer)) lt.Add(new LayerTableRecord { Name = data.Layer }); s.Layer = data.Layer; }
             var face = (AeccTinSurface)AcadEntity.For(s);
-            if (!string.IsNullOrEmpty(data.Style)) face.StyleName = data.Style;
+            if (!string.IsNullOrEmpty(data.Style)) face.Style = data.Style;
             return face;
         }
     }

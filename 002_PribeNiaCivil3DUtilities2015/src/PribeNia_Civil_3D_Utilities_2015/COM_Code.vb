@@ -5,7 +5,6 @@ Imports System.Collections.Generic
 Imports Autodesk.Civil.ApplicationServices
 Imports Autodesk.AutoCAD.Runtime
 Imports Autodesk.AutoCAD.EditorInput
-Imports Microsoft.VisualBasic
 Imports acApp = Autodesk.AutoCAD.ApplicationServices.Application
 
 Namespace PribeNia_Civil_3D_Utilities_2015
@@ -237,9 +236,8 @@ Namespace PribeNia_Civil_3D_Utilities_2015
         ' Get the active AutoCAD document
         Public ReadOnly Property Document() As Autodesk.AutoCAD.Interop.AcadDocument
             Get
-                ' GetObject with no path attaches to the running AutoCAD instance through its
-                ' version-independent ProgID.
-                Dim oAeccSurveyDatabase As Autodesk.AutoCAD.Interop.AcadApplication = GetObject(, "Autocad.Application")
+                ' The running AutoCAD instance, taken in process from the host.
+                Dim oAeccSurveyDatabase As Autodesk.AutoCAD.Interop.AcadApplication = acApp.AcadApplication
                 Document = oAeccSurveyDatabase.ActiveDocument
             End Get
         End Property

@@ -13,9 +13,9 @@ Module CommonCode
         Dim strText As String
 
         strText = Reflection.Assembly.GetExecutingAssembly.Location
-        ' InStrRev gives the position of the last backslash, so Left keeps only the folder part of
-        ' the path.
-        strText = Left(strText, InStrRev(strText, "\") - 1)     'Strip the filename off of the location
+        ' InStrRev gives the position of the last path separator, so Left keeps only the folder part
+        ' of the path.
+        strText = Left(strText, InStrRev(strText, IO.Path.DirectorySeparatorChar) - 1)     'Strip the filename off of the location
 
         EngToolsPath = New IO.DirectoryInfo(strText)            'Get the current directory and verify its existence
         Dim fiLIN As New IO.FileInfo(IO.Path.Combine(EngToolsPath.FullName, "PribeNia.lin"))

@@ -19,10 +19,10 @@ Public Class Transform
     Dim tsRotationNorth(2), tsRotationAzimuth(2) As Double
     Private Const DisplayAccuracy As String = "0.000000"
     ''' <summary>
-    ''' Folder of the add-in assembly, without a trailing backslash; an assembly at X\Tools\add.dll
+    ''' Folder of the add-in assembly, without a trailing separator; an assembly at X\Tools\add.dll
     ''' gives X\Tools. OpenHelp looks for a Help subfolder here.
     ''' </summary>
-    Dim ProgramLocation As String = System.Reflection.Assembly.GetExecutingAssembly.Location.Substring(0, System.Reflection.Assembly.GetExecutingAssembly.Location.LastIndexOf("\"))
+    Dim ProgramLocation As String = System.Reflection.Assembly.GetExecutingAssembly.Location.Substring(0, System.Reflection.Assembly.GetExecutingAssembly.Location.LastIndexOf(System.IO.Path.DirectorySeparatorChar))
     Dim AcadDoc As Autodesk.AutoCAD.ApplicationServices.Document
 
     ''' <summary>

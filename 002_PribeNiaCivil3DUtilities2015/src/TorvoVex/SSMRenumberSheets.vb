@@ -54,7 +54,7 @@ Public Class SSMRenumberSheets
             Dim g As Guid = New Guid("B1C4EDD8-0266-46C9-A9BB-1F9655D5E402")
             Dim CndMgr As AcSmSheetSetMgr
 
-            CndMgr = DirectCast(Activator.CreateInstance(Marshal.GetTypeFromCLSID(g)), AcSmSheetSetMgr)
+            CndMgr = New AcSmSheetSetMgr()
 
             If CndMgr Is Nothing Then
                 MsgBox("Something wrong here: 1", vbCritical)
@@ -157,7 +157,7 @@ Public Class SSMRenumberSheets
             Dim g As Guid = New Guid("B1C4EDD8-0266-46C9-A9BB-1F9655D5E402")
             Dim CndMgr As AcSmSheetSetMgr
 
-            CndMgr = DirectCast(Activator.CreateInstance(Marshal.GetTypeFromCLSID(g)), AcSmSheetSetMgr)
+            CndMgr = New AcSmSheetSetMgr()
 
             If CndMgr Is Nothing Then
                 MsgBox("Something wrong here: 1", vbCritical)
@@ -250,7 +250,7 @@ Public Class SSMRenumberSheets
             Dim g As Guid = New Guid("B1C4EDD8-0266-46C9-A9BB-1F9655D5E402")
             Dim myCndMgr As AcSmSheetSetMgr
 
-            myCndMgr = DirectCast(Activator.CreateInstance(Marshal.GetTypeFromCLSID(g)), AcSmSheetSetMgr)
+            myCndMgr = New AcSmSheetSetMgr()
 
             If myCndMgr Is Nothing Then
                 MsgBox("Something wrong here: 1", vbCritical)
@@ -339,7 +339,7 @@ Public Class SSMRenumberSheets
                                 If IsNothing(valueC.GetValue) Then
                                     Dim iProp As AcSmCustomPropertyValue
                                     Dim g As Guid = New Guid("BC056EF6-3DFC-49CA-AA0B-166A37DAE72B")
-                                    iProp = DirectCast(Activator.CreateInstance(Marshal.GetTypeFromCLSID(g)), AcSmCustomPropertyValue)
+                                    iProp = New AcSmCustomPropertyValue()
                                     Dim nFlag As Long = 2
 
                                     iProp.InitNew(oSheetComp)
@@ -379,7 +379,7 @@ Public Class SSMRenumberSheets
 
             Dim g As Guid = New Guid("B1C4EDD8-0266-46C9-A9BB-1F9655D5E402")
 
-            myMgr = DirectCast(Activator.CreateInstance(Marshal.GetTypeFromCLSID(g)), AcSmSheetSetMgr)
+            myMgr = New AcSmSheetSetMgr()
 
             DbEnum = myMgr.GetDatabaseEnumerator
             DbEnum.Reset()
@@ -410,7 +410,7 @@ Public Class SSMRenumberSheets
 
             Dim iProp As AcSmCustomPropertyValue
             Dim g As Guid = New Guid("BC056EF6-3DFC-49CA-AA0B-166A37DAE72B")
-            iProp = DirectCast(Activator.CreateInstance(Marshal.GetTypeFromCLSID(g)), AcSmCustomPropertyValue)
+            iProp = New AcSmCustomPropertyValue()
             Dim myCursBag As IAcSmCustomPropertyBag = oSheet.GetCustomPropertyBag
             Dim nFlag As Long = 2
 
@@ -452,7 +452,7 @@ Public Class SSMRenumberSheets
 
             Dim g As Guid = New Guid("B1C4EDD8-0266-46C9-A9BB-1F9655D5E402")
 
-            CndMgr = DirectCast(Activator.CreateInstance(Marshal.GetTypeFromCLSID(g)), AcSmSheetSetMgr)
+            CndMgr = New AcSmSheetSetMgr()
 
             ' The sheet set is found again through the manager below, so the state of compEnum
             ' does not matter to this function.
@@ -628,7 +628,7 @@ Public Class SSMRenumberSheets
 
             Dim g As Guid = New Guid("B1C4EDD8-0266-46C9-A9BB-1F9655D5E402")
 
-            CndMgr = DirectCast(Activator.CreateInstance(Marshal.GetTypeFromCLSID(g)), AcSmSheetSetMgr)
+            CndMgr = New AcSmSheetSetMgr()
 
             compSheet = compEnum.Next()
 
@@ -671,7 +671,7 @@ Public Class SSMRenumberSheets
 
             ' Reached only when the enumeration ended without finding the name.
             g = New Guid("BC056EF6-3DFC-49CA-AA0B-166A37DAE72B")
-            newvalueC = DirectCast(Activator.CreateInstance(Marshal.GetTypeFromCLSID(g)), AcSmCustomPropertyValue)
+            newvalueC = New AcSmCustomPropertyValue()
 
             myCursBag = sheetSet.GetCustomPropertyBag
             nFlag = 2

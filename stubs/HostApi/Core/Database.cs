@@ -356,7 +356,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         CLShapeName = 4, SymbolTableRecordComments = 4, Handle = 5, DimensionBlock = 5, LinetypeName = 6, TextStyleName = 7,
         LayerName = 8, CLShapeText = 9, XCoordinate = 10, YCoordinate = 20, ZCoordinate = 30, Elevation = 38, Thickness = 39,
         Real = 40, TxtSize = 40, ViewportHeight = 40, TxtStyleXScale = 41, ViewWidth = 41, LinetypeScale = 48, DashLength = 49,
-        Angle = 50, LinetypeElement = 74, Visibility = 60, LayerLinetype = 61, Color = 62, HasSubentities = 66,
+        Angle = 50, Bool = 290, LinetypeElement = 74, Visibility = 60, LayerLinetype = 61, Color = 62, HasSubentities = 66,
         ViewportVisibility = 67, ViewportActive = 68, ViewportNumber = 69, Int16 = 70, ViewMode = 71, Int32 = 90,
         Normal = 210, XTextString = 300, BinaryChunk = 310, ArbitraryHandle = 320, SoftPointerId = 330, HardPointerId = 340,
         SoftOwnershipId = 350, HardOwnershipId = 360, LineWeight = 370, PlotStyleNameType = 380, PlotStyleNameId = 390,

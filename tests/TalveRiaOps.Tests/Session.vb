@@ -1,0 +1,110 @@
+Imports System.Reflection
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports TalveRia
+Imports AcadApp = Autodesk.AutoCAD.ApplicationServices.Application
+
+''' <summary>
+''' A copy of the stand-in drawing with section based surfaces (P1-EG-, P1-FG-Section Based) at stations 50, 100
+''' and 150, the section surface editor made on it and its form shown, and the message boxes it shows: their
+''' texts are kept and each is answered in turn (OK when no answer is queued). Modal forms of the editor
+''' (FormNewSurface, DialogConfirmAction) are handled by an optional callback.
+''' </summary>
+Friend NotInheritable Class Session
+    Implements IDisposable
+
+    Friend ReadOnly Messages As New List(Of String)
+    Friend ReadOnly Answers As New Queue(Of DialogResult)
+    Friend OnDialog As Func(Of Form, Boolean)
+    Friend ReadOnly Doc As Autodesk.AutoCAD.ApplicationServices.Document
+    Friend ReadOnly Ed As TalveRia.Editor
+    Friend ReadOnly Path As String
+    Private WithEvents Clock As New Timer With {.Interval = 40}
+
+    Friend Sub New()
+        Path = IO.Path.Combine(IO.Path.GetTempPath(), "sse-" & Guid.NewGuid().ToString("N") & ".xml")
+        File.Copy(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(Session).Assembly.Location), "SectionSurfaces.xml"), Path)
+        Doc = AcadApp.DocumentManager.Open(Path)
+        Clock.Start()
+        Ed = New TalveRia.Editor(New Autodesk.AECC.Interop.UiLand.AeccApplication(), Doc)
+        Ed.EditForm.Show()
+        Pump()
+    End Sub
+
+    Friend Shared Sub Pump()
+        For i = 1 To 5 : Application.DoEvents() : Next
+    End Sub
+
+    Private Sub Clock_Tick(sender As Object, e As EventArgs) Handles Clock.Tick
+        For Each f In Application.OpenForms.Cast(Of Form)().ToList()
+            If Not f.Visible OrElse Not f.Modal Then Continue For
+            If f.GetType().Name = "MessageBoxForm" Then
+                Messages.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(f)))
+                f.DialogResult = If(Answers.Count > 0, Answers.Dequeue(), DialogResult.OK)
+            ElseIf OnDialog IsNot Nothing Then
+                If OnDialog(f) Then OnDialog = Nothing
+            End If
+        Next
+    End Sub
+
+    Friend ReadOnly Property Form As FormEditSectionSurfaces
+        Get
+            Return Ed.EditForm
+        End Get
+    End Property
+
+    ''' <summary>A control of the editor form or one of its tab controls, by field name.</summary>
+    Friend Shared Function Ctl(Of T)(ByVal owner As Object, ByVal name As String) As T
+        Dim ty = owner.GetType()
+        Do While ty IsNot Nothing
+            Dim p = ty.GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly)
+            If p IsNot Nothing Then Return CType(p.GetValue(owner), T)
+            Dim f = ty.GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly)
+            If f IsNot Nothing Then Return CType(f.GetValue(owner), T)
+            ty = ty.BaseType
+        Loop
+        Throw New ArgumentException(name)
+    End Function
+
+    ''' <summary>A control (tab page control) of the editor form by name.</summary>
+    Friend Function Part(Of T)(ByVal name As String) As T
+        Return Ctl(Of T)(Form, name)
+    End Function
+
+    Friend Shared Sub Click(ByVal owner As Object, ByVal button As String)
+        Ctl(Of Button)(owner, button).PerformClick()
+        Pump()
+    End Sub
+
+    Friend Sub SelectTab(ByVal index As FormEditSectionSurfaces.OperationTabIndex)
+        Ctl(Of TabControl)(Form, "TabControlOperations").SelectedIndex = CInt(index)
+        Pump()
+    End Sub
+
+    Friend Sub SetCombo(ByVal owner As Object, ByVal combo As String, ByVal text As String)
+        Dim c = Ctl(Of ComboBox)(owner, combo)
+        c.SelectedIndex = c.Items.Cast(Of Object)().Select(Function(o) o.ToString()).ToList().IndexOf(text)
+        Pump()
+    End Sub
+
+    Friend ReadOnly Property LastMessage As String
+        Get
+            Return Messages.LastOrDefault()
+        End Get
+    End Property
+
+    ''' <summary>The drawing's entities of a type.</summary>
+    Friend Function All(Of T As DBObject)() As List(Of T)
+        Return Doc.Database.AllObjects.OfType(Of T)().Where(Function(o) Not o.IsErased).ToList()
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Try
+            If Not Form.IsDisposed Then GetType(FormEditSectionSurfaces).GetMethod("ForceToClose", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Form, Nothing)
+        Catch
+        End Try
+        Pump()
+        Clock.Stop()
+        Clock.Dispose()
+        Try : File.Delete(Path) : Catch : End Try
+    End Sub
+End Class

@@ -182,15 +182,19 @@ namespace Autodesk.AutoCAD.Interop.Common
         internal AcadLayers(Database db) { this.db = db; }
         LayerTable T => (LayerTable)db.objects[db.LayerTableId.h];
         public int Count => T.Cast<ObjectId>().Count();
+        [System.Runtime.CompilerServices.IndexerName("Default")]
+        public AcadLayer this[object index] => Item(index);
         public AcadLayer Item(object index)
         {
-            if (index is string s) { if (!T.Has(s)) throw new ArgumentException("Key not found"); return new AcadLayer { L = (LayerTableRecord)db.objects[T[s].h] }; }
-            return new AcadLayer { L = (LayerTableRecord)db.objects[T.Cast<ObjectId>().ElementAt(Convert.ToInt32(index)).h] };
+            {
+                if (index is string s) { if (!T.Has(s)) throw new ArgumentException("Key not found"); return new AcadLayer { L = (LayerTableRecord)db.objects[T[s].h] }; }
+                return new AcadLayer { L = (LayerTableRecord)db.objects[T.Cast<ObjectId>().ElementAt(Convert.ToInt32(index)).h] };
+            }
         }
         public AcadLayer Add(string name)
         {
             if (!T.Has(name)) T.Add(new LayerTableRecord { Name = name });
-            return Item(name);
+            return this[name];
         }
         public IEnumerator GetEnumerator() => T.Cast<ObjectId>().Select(i => new AcadLayer { L = (LayerTableRecord)db.objects[i.h] }).ToList().GetEnumerator();
     }
@@ -292,7 +296,7 @@ namespace Autodesk.AECC.Interop.Land
         readonly Database db;
         internal AeccSurfaces(Database db) { this.db = db; }
         protected override List<AeccSurface> Items => db.AllObjects.OfType<Surface>().Select(s => (AeccSurface)AcadEntity.For(s)).ToList();
-        public AeccSurface Item(object index) => ByName(index, s => s.Name);
+        public AeccSurface this[object index] => ByName(index, s => s.Name);
         /// <summary>A new empty TIN surface named and styled by the creation data.</summary>
         public AeccTinSurface AddTinSurface(AeccTinCreationData data)
         {
@@ -387,7 +391,7 @@ namespace Autodesk.AECC.Interop.Land
         internal AeccSurfaceBreaklines(AeccTinSurface s) { this.s = s; }
         List<AeccSurfaceBreakline> Items => s.T.breaklines.Select(b => new AeccSurfaceBreakline(s, b)).ToList();
         public int Count => s.T.breaklines.Count;
-        public AeccSurfaceBreakline Item(object index) => index is string n ? Items.FirstOrDefault(b => b.Name == n) ?? throw new ArgumentException("The parameter is incorrect: " + n) : Items[Convert.ToInt32(index)];
+        public AeccSurfaceBreakline this[object index] => index is string n ? Items.FirstOrDefault(b => b.Name == n) ?? throw new ArgumentException("The parameter is incorrect: " + n) : Items[Convert.ToInt32(index)];
         public IEnumerator GetEnumerator() => Items.GetEnumerator();
         /// <summary>A standard breakline made from the entities (3D polylines), named by the description.</summary>
         public AeccSurfaceBreakline AddStandardBreakline(object entities, string description, double midOrdinateDistance)
@@ -401,7 +405,7 @@ namespace Autodesk.AECC.Interop.Land
         }
         public void Remove(object index)
         {
-            var b = index is AeccSurfaceBreakline x ? x.B : Item(index).B;
+            var b = index is AeccSurfaceBreakline x ? x.B : this[index].B;
             s.T.breaklines.Remove(b); s.T.Invalidate();
         }
     }
@@ -424,7 +428,7 @@ namespace Autodesk.AECC.Interop.Land
         readonly AeccTinSurface s;
         internal AeccSurfaceBoundaries(AeccTinSurface s) { this.s = s; }
         public int Count => s.T.boundaries.Count;
-        public AeccSurfaceBoundary Item(object index) => new AeccSurfaceBoundary(s.T.boundaries[Convert.ToInt32(index)]);
+        public AeccSurfaceBoundary this[object index] => new AeccSurfaceBoundary(s.T.boundaries[Convert.ToInt32(index)]);
         public IEnumerator GetEnumerator() => s.T.boundaries.Select(b => new AeccSurfaceBoundary(b)).ToList().GetEnumerator();
         public AeccSurfaceBoundary Add(object entity, string name, AeccBoundaryType type, bool nonDestructive, double midOrdinate)
         {
@@ -449,7 +453,7 @@ namespace Autodesk.AECC.Interop.Land
         readonly Database db;
         internal AeccAlignmentsSiteless(Database db) { this.db = db; }
         protected override List<AeccAlignment> Items => db.AllObjects.OfType<Alignment>().Select(a => (AeccAlignment)AcadEntity.For(a)).ToList();
-        public AeccAlignment Item(object index) => ByName(index, a => a.Name);
+        public AeccAlignment this[object index] => ByName(index, a => a.Name);
     }
     public partial class AeccAlignments : AeccAlignmentsSiteless { internal AeccAlignments(Database db) : base(db) { } }
 
@@ -487,7 +491,7 @@ namespace Autodesk.AECC.Interop.Land
         readonly Alignment a;
         internal AeccSampleLineGroups(Alignment a) { this.a = a; }
         protected override List<AeccSampleLineGroup> Items => a.GetSampleLineGroupIds().Select(i => AcadEntity.For<AeccSampleLineGroup>(i)).ToList();
-        public AeccSampleLineGroup Item(object index) => ByName(index, g => g.Name);
+        public AeccSampleLineGroup this[object index] => ByName(index, g => g.Name);
     }
 
     public partial class AeccSampleLineGroup : AcadEntity
@@ -506,7 +510,7 @@ namespace Autodesk.AECC.Interop.Land
         readonly SampleLineGroup g;
         internal AeccSampleLines(SampleLineGroup g) { this.g = g; }
         protected override List<AeccSampleLine> Items => g.SampleLines.Select(s => (AeccSampleLine)AcadEntity.For(s)).ToList();
-        public AeccSampleLine Item(object index) => ByName(index, s => s.Name);
+        public AeccSampleLine this[object index] => ByName(index, s => s.Name);
     }
 
     public partial class AeccSampleLine : AcadEntity
@@ -526,8 +530,8 @@ namespace Autodesk.AECC.Interop.Land
         readonly SampleLine l;
         internal AeccSampleLineVertices(SampleLine l) { this.l = l; }
         public int Count => l.Points.Count;
-        public AeccSampleLineVertex Item(int index) => new AeccSampleLineVertex(l, index);
-        public IEnumerator GetEnumerator() => Enumerable.Range(0, Count).Select(Item).ToList().GetEnumerator();
+        public AeccSampleLineVertex this[int index] => new AeccSampleLineVertex(l, index);
+        public IEnumerator GetEnumerator() => Enumerable.Range(0, Count).Select(i => this[i]).ToList().GetEnumerator();
     }
 
     public partial class AeccSampleLineVertex
@@ -547,7 +551,7 @@ namespace Autodesk.AECC.Interop.Land
         readonly SampleLineGroup g;
         internal AeccSampledSurfaces(SampleLineGroup g) { this.g = g; }
         public int Count => g.sources.Count;
-        public AeccSampledSurface Item(object index) => new AeccSampledSurface(g, g.sources[Convert.ToInt32(index)]);
+        public AeccSampledSurface this[object index] => new AeccSampledSurface(g, g.sources[Convert.ToInt32(index)]);
         public IEnumerator GetEnumerator() => g.sources.Select(s => new AeccSampledSurface(g, s)).ToList().GetEnumerator();
         /// <summary>Samples a surface with a section style (sections are made when Sample is set or the group makes them).</summary>
         public AeccSampledSurface Add(AeccSurface surface, AeccSectionStyle style)
@@ -578,7 +582,7 @@ namespace Autodesk.AECC.Interop.Land
         readonly SampleLine l;
         internal AeccSections(SampleLine l) { this.l = l; }
         protected override List<AeccSection> Items => l.Sections.Select(s => (AeccSection)AcadEntity.For(s)).ToList();
-        public AeccSection Item(object index) => ByName(index, s => s.Name);
+        public AeccSection this[object index] => ByName(index, s => s.Name);
     }
 
     public partial class AeccSection : AcadEntity
@@ -612,7 +616,7 @@ namespace Autodesk.AECC.Interop.Land
         readonly SampleLine l;
         internal AeccSectionViews(SampleLine l) { this.l = l; }
         protected override List<AeccSectionView> Items => l.SectionViews.Select(s => (AeccSectionView)AcadEntity.For(s)).ToList();
-        public AeccSectionView Item(object index) => ByName(index, s => s.Name);
+        public AeccSectionView this[object index] => ByName(index, s => s.Name);
     }
 
     public partial class AeccSectionView : AcadEntity
@@ -660,7 +664,7 @@ namespace Autodesk.AECC.Interop.Land
         readonly Database db;
         internal AeccSectionStyles(Database db) { this.db = db; }
         protected override List<AeccSectionStyle> Items => db.AllObjects.OfType<SectionStyle>().OrderBy(s => s.handle).Select(s => new AeccSectionStyle(s.ObjectId)).ToList();
-        public AeccSectionStyle Item(object index) => ByName(index, s => s.Name);
+        public AeccSectionStyle this[object index] => ByName(index, s => s.Name);
         public AeccSectionStyle Add(string name) => new AeccSectionStyle(db.AddObject(new SectionStyle { Name = name }, db.NamedObjectsDictionaryId));
     }
 
@@ -676,7 +680,7 @@ namespace Autodesk.AECC.Interop.Land
         readonly Database db;
         internal AeccSurfaceStyles(Database db) { this.db = db; }
         protected override List<AeccSurfaceStyle> Items => db.AllObjects.OfType<SurfaceStyle>().OrderBy(s => s.handle).Select(s => new AeccSurfaceStyle(s.ObjectId)).ToList();
-        public AeccSurfaceStyle Item(object index) => ByName(index, s => s.Name);
+        public AeccSurfaceStyle this[object index] => ByName(index, s => s.Name);
         internal AeccSurfaceStyle Find(string name) => Items.FirstOrDefault(s => string.Equals(s.Name, name, StringComparison.OrdinalIgnoreCase));
         public AeccSurfaceStyle Add(string name) => new AeccSurfaceStyle(db.AddObject(new SurfaceStyle { Name = name }, db.NamedObjectsDictionaryId));
     }

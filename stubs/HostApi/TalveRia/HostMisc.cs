@@ -56,8 +56,9 @@ namespace Autodesk.AutoCAD.Interop
             var a = ((IEnumerable)lowerLeft).Cast<object>().Select(Convert.ToDouble).ToArray();
             var b = ((IEnumerable)upperRight).Cast<object>().Select(Convert.ToDouble).ToArray();
             LastZoomWindow = new[] { a[0], a[1], b[0], b[1] };
+            Console.WriteLine(string.Format(System.Globalization.CultureInfo.InvariantCulture, "Zoom window: {0:0.##},{1:0.##} - {2:0.##},{3:0.##}", a[0], a[1], b[0], b[1]));
         }
-        public void ZoomScaled(double scale, AcZoomScaleType scaleType) { LastZoomScale = scale; }
+        public void ZoomScaled(double scale, AcZoomScaleType scaleType) { LastZoomScale = scale; Console.WriteLine("Zoom scale: " + scale.ToString(System.Globalization.CultureInfo.InvariantCulture) + "x"); }
     }
 }
 

@@ -14,4 +14,67 @@ Public Class OperationTests
             Assert.Equal({"0+050.00m:BOTH ENDS OF: P1-FG-Section Based", "0+100.00m:BOTH ENDS OF: P1-FG-Section Based", "0+150.00m:BOTH ENDS OF: P1-FG-Section Based"}, lines)
         End Using
     End Sub
+    Private Const EG As String = "P1-EG-Section Based"
+    Private Const FG As String = "P1-FG-Section Based"
+
+    Private Shared Function Log() As String
+        Return String.Join(vbLf, Autodesk.AECC.Interop.Land.AeccEventLog.Lines)
+    End Function
+
+    <Fact>
+    Public Sub Trim_cuts_an_end_back_to_the_crossing_within_the_allowed_percentage()
+        Using s As New Session()
+            s.Choose(FormEditSectionSurfaces.OperationTabIndex.Extend, FG, EG)
+            Dim c = s.Part(Of ControlBatchExtendAcrossSections)("ControlBatchExtendAcrossSections")
+            c.CheckBoxEditLeft.Checked = True : c.CheckBoxEditRight.Checked = True
+            Session.Click(c, "ButtonTrim")
+            ' At 50 the FG line crosses EG at offset -6.25: the left 13.75 of 40 (34%) go; the right end is 65% away.
+            Assert.Equal("-6.25,101.31 -5,101.35 0,101.5 5,101.35 10,101.2 15,101.05 20,100.9", s.Line(FG, 50))
+            Assert.Contains("At station '0+050.00m', no right trim, length exceeds allowed percentage 40.00%.", Log())
+            ' At 150 FG lies wholly under EG: nothing to trim.
+            Assert.Equal(9, s.Line(FG, 150).Split(" "c).Length)
+            Assert.Contains("At station '0+150.00m', no left trimming done as surface 'P1-FG-Section Based' does not intersect", Log())
+            c.NumericUpDownMaxTrim.Value = 70
+            Session.Click(c, "ButtonTrim")
+            Assert.Equal("-6.25,101.31 -5,101.35 0,101.5 5,101.35 10,101.2 15,101.05 20,100.9", s.Line(FG, 50))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Extend_reaches_the_other_surface_vertically_or_on_the_same_slope()
+        Using s As New Session()
+            s.Choose(FormEditSectionSurfaces.OperationTabIndex.Extend, FG, EG)
+            Dim c = s.Part(Of ControlBatchExtendAcrossSections)("ControlBatchExtendAcrossSections")
+            c.CheckBoxEditLeft.Checked = True : c.CheckBoxEditRight.Checked = False
+            c.RadioButtonLeftVertical.Checked = True
+            Session.Click(c, "ButtonExtend")
+            Assert.StartsWith("-20,102 -20,100.9 -15,101.05", s.Line(FG, 50))
+            Assert.EndsWith("15,101.05 20,100.9", s.Line(FG, 50))
+            c.CheckBoxEditLeft.Checked = False : c.CheckBoxEditRight.Checked = True
+            c.RadioButtonRightSameSlope.Checked = True
+            Session.Click(c, "ButtonExtend")
+            ' FG falls 3% to the right, EG 5%: at 150 they meet at offset 25; at 50 and 100 they part.
+            Assert.EndsWith("20,101.9 25,101.75", s.Line(FG, 150))
+            Assert.EndsWith("15,101.05 20,100.9", s.Line(FG, 50))
+            Assert.Contains("At station '0+100.00m', no right extending done as surface 'P1-FG-Section Based' does not intersect surface 'P1-EG-Section Based' at the right end point.", Log())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Repair_turns_right_to_left_breaklines_around_after_a_confirmation()
+        Using s As New Session()
+            s.Reverse(FG, 100)
+            Assert.StartsWith("20,101.4", s.Line(FG, 100))
+            s.Choose(FormEditSectionSurfaces.OperationTabIndex.Extend, FG, EG)
+            Dim c = s.Part(Of ControlBatchExtendAcrossSections)("ControlBatchExtendAcrossSections")
+            s.Answers.Enqueue(DialogResult.Cancel)
+            Session.Click(c, "ButtonRepair")
+            Assert.StartsWith("Please confirm repair to surface:" & vbLf & vbLf & FG, s.LastMessage)
+            Assert.StartsWith("20,101.4", s.Line(FG, 100))
+            Session.Click(c, "ButtonRepair")
+            Assert.Equal("-20,101.4 -10,101.7 0,102 10,101.7 20,101.4", s.Line(FG, 100))
+            Assert.Contains("At station '0+100.00m', vertices reversed for proper left to right orientation 'P1-FG-Section Based'", Log())
+            Assert.DoesNotContain("At station '0+050.00m', vertices reversed", Log())
+        End Using
+    End Sub
 End Class

@@ -23,6 +23,7 @@ Friend NotInheritable Class Session
     Friend Sub New()
         Path = IO.Path.Combine(IO.Path.GetTempPath(), "sse-" & Guid.NewGuid().ToString("N") & ".xml")
         File.Copy(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(Session).Assembly.Location), "SectionSurfaces.xml"), Path)
+        Autodesk.AECC.Interop.Land.AeccEventLog.Lines.Clear()
         Doc = AcadApp.DocumentManager.Open(Path)
         Clock.Start()
         Ed = New TalveRia.Editor(New Autodesk.AECC.Interop.UiLand.AeccApplication(), Doc)
@@ -96,6 +97,43 @@ Friend NotInheritable Class Session
     Friend Function All(Of T As DBObject)() As List(Of T)
         Return Doc.Database.AllObjects.OfType(Of T)().Where(Function(o) Not o.IsErased).ToList()
     End Function
+
+    ''' <summary>The breakline of a surface at a station as offset,elevation pairs (the alignment runs east from 0,0, so offset = -Y).</summary>
+    Friend Function Line(ByVal surface As String, ByVal station As Double) As String
+        Dim s = CType(Ed.Surfaces.Item(surface), Autodesk.AECC.Interop.Land.AeccTinSurface)
+        Dim b = s.Breaklines.Item(UtilitySectionSurface.FormatSectionBasedBreaklineName(station, surface))
+        Dim v = b.BreaklineVertices
+        Return String.Join(" ", Enumerable.Range(0, v.Length \ 3).Select(Function(i) (-v(3 * i + 1)).ToString("0.##", Globalization.CultureInfo.InvariantCulture) & "," & v(3 * i + 2).ToString("0.##", Globalization.CultureInfo.InvariantCulture)))
+    End Function
+
+    ''' <summary>Every breakline of the section based surfaces and the event log, for a look while writing a test.</summary>
+    Friend Function Dump() As String
+        Dim r As New List(Of String)
+        For Each sn In Ed.Surfaces.Cast(Of Object)().Select(Function(x) CStr(CallByName(x, "Name", CallType.Get))).Where(Function(n) n.EndsWith("Section Based"))
+            For Each st In {50.0, 100.0, 150.0}
+                Try : r.Add(sn & " " & st & ": " & Line(sn, st)) : Catch ex As Exception : r.Add(sn & " " & st & ": " & ex.Message) : End Try
+            Next
+        Next
+        Return String.Join(vbLf, r.Concat(Messages.Select(Function(m) "MSG " & m)).Concat(Autodesk.AECC.Interop.Land.AeccEventLog.Lines))
+    End Function
+
+    ''' <summary>Turns the 3D polyline of a breakline around (right to left), as a user's edit can leave it.</summary>
+    Friend Sub Reverse(ByVal surface As String, ByVal station As Double)
+        Dim s = CType(Ed.Surfaces.Item(surface), Autodesk.AECC.Interop.Land.AeccTinSurface)
+        Dim p = CType(s.Breaklines.Item(UtilitySectionSurface.FormatSectionBasedBreaklineName(station, surface)).BreaklineEntities(0), Autodesk.AutoCAD.Interop.Common.Acad3DPolyline)
+        Dim c = CType(p.Coordinates, Double())
+        p.Coordinates = Enumerable.Range(0, c.Length \ 3).Reverse().SelectMany(Function(i) {c(3 * i), c(3 * i + 1), c(3 * i + 2)}).ToArray()
+        s.Rebuild()
+    End Sub
+
+    ''' <summary>Chooses the tab, the surface to edit (source box), the other surface (destination box) and the station range.</summary>
+    Friend Sub Choose(ByVal tab As FormEditSectionSurfaces.OperationTabIndex, ByVal source As String, ByVal destination As String, Optional ByVal stations As Integer = 2)
+        SelectTab(tab)
+        SetCombo(Form, "cbSourceSurface", source)
+        If destination IsNot Nothing Then SetCombo(Form, "cbDestinationSurface", destination)
+        Form.cbStationOptions.SelectedIndex = stations
+        Pump()
+    End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Try

@@ -212,7 +212,8 @@ namespace Autodesk.AutoCAD.Geometry
 {
     public partial struct Matrix3d
     {
-        public static bool operator ==(Matrix3d a, Matrix3d b) => Enumerable.Range(0, 16).All(i => a.M[i] == b.M[i]);
+        /// <summary>Equal elements; a default (never set) matrix has all elements 0, as the host's.</summary>
+        public static bool operator ==(Matrix3d a, Matrix3d b) => Enumerable.Range(0, 16).All(i => (a.m == null ? 0 : a.m[i]) == (b.m == null ? 0 : b.m[i]));
         public static bool operator !=(Matrix3d a, Matrix3d b) => !(a == b);
         public override bool Equals(object o) => o is Matrix3d m && m == this;
         public override int GetHashCode() => M[3].GetHashCode() ^ M[7].GetHashCode();

@@ -77,4 +77,51 @@ Public Class OperationTests
             Assert.DoesNotContain("At station '0+050.00m', vertices reversed", Log())
         End Using
     End Sub
+    <Fact>
+    Public Sub New_destination_then_Merge_takes_the_higher_or_lower_line_of_two_sources()
+        Using s As New Session()
+            s.Choose(FormEditSectionSurfaces.OperationTabIndex.Merge, FG, Nothing)
+            s.SetCombo(s.Form, "cbSourceTwoSurface", EG)
+            s.NewDestination("MG")
+            Assert.Equal("MG-Section Based", s.Form.cbDestinationSurface.Text)
+            Dim c = s.Part(Of ControlBatchMergeAcrossSections)("ControlBatchMergeAcrossSections")
+            c.RadioButtonHigh.Checked = True
+            Session.Click(c, "ButtonMerge")
+            ' EG to the crossing at -6.25, then FG above it.
+            Assert.Equal("-30,102.5 -25,102.25 -20,102 -15,101.75 -10,101.5 -6.25,101.31 -5,101.35 0,101.5 5,101.35 10,101.2 15,101.05 20,100.9", s.Line("MG-Section Based", 50))
+            Assert.Equal("-30,103.5 -20,103 -10,102.5 0,102 10,101.7 20,101.4", s.Line("MG-Section Based", 100))
+            Session.Click(c, "ButtonMerge")
+            Assert.Contains("No merging has been done as the merge surface 'MG-Section Based' is not empty at station '0+050.00m'", Log())
+            s.NewDestination("LO")
+            c.RadioButtonLow.Checked = True
+            Session.Click(c, "ButtonMerge")
+            Assert.Equal("-20,100.9 -15,101.05 -10,101.2 -6.25,101.31 -5,101.25 0,101 5,100.75 10,100.5 15,100.25 20,100 25,99.75 30,99.5", s.Line("LO-Section Based", 50))
+            Assert.Equal("-20,101.4 -10,101.7 0,102 10,101.5 20,101 30,100.5", s.Line("LO-Section Based", 100))
+        End Using
+    End Sub
+    <Fact>
+    Public Sub Copy_offsets_a_surface_vertically_within_horizontal_limits_with_closed_ends()
+        Using s As New Session()
+            s.Choose(FormEditSectionSurfaces.OperationTabIndex.CopySurface, FG, Nothing)
+            s.NewDestination("CP")
+            Dim c = s.Part(Of ControlCopySurface)("ControlCopySurface")
+            c.m_txtVO.Text = "-0.5"
+            Session.Click(c, "ButtonCopy")
+            Assert.Equal("-20,100.9 -10,101.2 0,101.5 10,101.2 20,100.9", s.Line("CP-Section Based", 100))
+            s.NewDestination("CH")
+            c.m_chkHO.Checked = True
+            c.m_txtHO_Left.Text = "-10"
+            c.m_txtHO_Right.Text = "5"
+            Session.Click(c, "ButtonCopy")
+            Assert.Equal("-10,100.7 -5,100.85 0,101 5,100.85", s.Line("CH-Section Based", 50))
+            s.NewDestination("CE")
+            c.m_chkVOCloseEnds.Checked = True
+            Session.Click(c, "ButtonCopy")
+            ' The ends drop from the source line to the copy: a closed 0.5 step at -10 and at 5.
+            Assert.Equal("-10,101.2 -10,100.7 -5,100.85 0,101 5,100.85 5,101.35", s.Line("CE-Section Based", 50))
+            c.m_txtHO_Right.Text = "-10"
+            Session.Pump()
+            Assert.False(c.ButtonCopy.Enabled)
+        End Using
+    End Sub
 End Class

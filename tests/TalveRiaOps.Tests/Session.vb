@@ -135,6 +135,18 @@ Friend NotInheritable Class Session
         Pump()
     End Sub
 
+    ''' <summary>New destination: FormNewSurface with a typed name, then Create.</summary>
+    Friend Sub NewDestination(ByVal name As String)
+        OnDialog = Function(f)
+                       If TypeOf f IsNot FormNewSurface Then Return False
+                       Dim n = CType(f, FormNewSurface)
+                       n.m_cbSurfaceNames.Text = name
+                       n.m_btnOK.PerformClick()
+                       Return True
+                   End Function
+        Click(Form, "ButtonDestinationNew")
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Try
             If Not Form.IsDisposed Then GetType(FormEditSectionSurfaces).GetMethod("ForceToClose", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Form, Nothing)

@@ -124,4 +124,32 @@ Public Class OperationTests
             Assert.False(c.ButtonCopy.Enabled)
         End Using
     End Sub
+    <Fact>
+    Public Sub Import_reads_surface_station_offset_elevation_rows_and_makes_breaklines_of_a_new_surface()
+        Using s As New Session()
+            Dim csv = IO.Path.Combine(IO.Path.GetTempPath(), "IM-" & Guid.NewGuid().ToString("N") & ".txt")
+            File.WriteAllLines(csv, {"; surface,station,offset,elevation,n", "IM,100,10,99.5,3", "IM,100,-10,99,1", "", "IM,100,0,98,2",
+                                     "IM,50,-10,98.5,1", "IM,50,10,98.5,2", "IM,150,-5,97,1,extra", "IM,150,-10,97,1", "IM,,150,5,97.5"})
+            Try
+                s.Ed.ImportData = s.Ed.FileManager.GetImportData(csv)
+                ' Comments, blank rows and rows without exactly five fields are left out; points go in offset order.
+                Assert.Equal({50.0, 100.0, 150.0}, s.Ed.ImportData.Keys.OrderBy(Function(k) k).ToArray())
+                Assert.Equal({-10.0, 0.0, 10.0}, s.Ed.ImportData(100).StationDataPoints.Select(Function(p) p.Offset).ToArray())
+                Assert.Equal(3, s.Ed.ImportData(100).StationDataPoints(2).PointNumber)
+                Assert.Equal(-10.0, s.Ed.ImportData(150).StationDataPoints.Single().Offset)
+                s.OnDialog = Function(f)
+                                 If TypeOf f IsNot FormImportNewSurface Then Return False
+                                 CType(f, FormImportNewSurface).ButtonOK.PerformClick()
+                                 Return True
+                             End Function
+                Dim op As New OperationApplyImportData(s.Ed)
+                op.Execute()
+                Assert.Equal("-10,99 0,98 10,99.5", s.Line("IM-Section Based", 100))
+                Assert.Equal("-10,98.5 10,98.5", s.Line("IM-Section Based", 50))
+                Assert.Contains("Add surface 'IM-Section Based' to the sampled resources", Log())
+            Finally
+                File.Delete(csv)
+            End Try
+        End Using
+    End Sub
 End Class

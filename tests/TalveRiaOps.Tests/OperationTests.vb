@@ -152,4 +152,48 @@ Public Class OperationTests
             End Try
         End Using
     End Sub
+    <Fact>
+    Public Sub Edit_tab_applies_or_discards_a_changed_section_polyline()
+        Using s As New Session()
+            s.Choose(FormEditSectionSurfaces.OperationTabIndex.Edit, FG, Nothing, 0)
+            Dim c = s.Part(Of ControlEditInSection)("ControlEditInSection")
+            s.Answers.Enqueue(DialogResult.Cancel)
+            Session.Click(c, "ButtonApply")
+            Assert.Equal("No edits detected, do you want to run the apply edits procedure?", s.LastMessage)
+            s.RaiseVertex(FG, 0, 1)
+            Assert.True(s.Ed.SectionManager.SectionModified)
+            Session.Click(c, "ButtonApply")
+            Assert.Equal("-20,101.9 -15,101.05 -10,101.2 -5,101.35 0,101.5 5,101.35 10,101.2 15,101.05 20,100.9", s.Line(FG, 50))
+            Assert.False(s.Ed.SectionManager.SectionModified)
+            s.RaiseVertex(FG, 8, -2)
+            Session.Click(c, "ButtonDiscard")
+            Assert.EndsWith("15,101.05 20,100.9", s.Line(FG, 50))
+            Assert.False(s.Ed.SectionManager.SectionModified)
+            Assert.Equal(-188.1, s.EditLine(FG).GetPoint2dAt(0).Y, 6)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub An_unapplied_edit_asks_before_the_editor_closes()
+        Using s As New Session()
+            s.Choose(FormEditSectionSurfaces.OperationTabIndex.Edit, FG, Nothing, 0)
+            s.RaiseVertex(FG, 0, 1)
+            s.OnDialog = Function(f)
+                             If TypeOf f IsNot DialogConfirmAction Then Return False
+                             CType(f, DialogConfirmAction).ButtonCancel.PerformClick()
+                             Return True
+                         End Function
+            Session.Click(s.Form, "ButtonClose")
+            Assert.True(s.Form.Visible)
+            s.OnDialog = Function(f)
+                             If TypeOf f IsNot DialogConfirmAction Then Return False
+                             CType(f, DialogConfirmAction).ButtonYes.PerformClick()
+                             Return True
+                         End Function
+            Session.Click(s.Form, "ButtonClose")
+            Assert.True(s.Form.IsDisposed OrElse Not s.Form.Visible)
+            Assert.StartsWith("-20,101.9 -15,101.05", s.Line(FG, 50))
+            Assert.Empty(s.All(Of Polyline)())
+        End Using
+    End Sub
 End Class

@@ -147,6 +147,26 @@ Friend NotInheritable Class Session
         Click(Form, "ButtonDestinationNew")
     End Sub
 
+    ''' <summary>The edit polyline of a surface shown in the current section view.</summary>
+    Friend Function EditLine(ByVal surface As String) As Polyline
+        Dim sv = CType(Ed.SectionManager.CurrentSectionSurfaceInfo.SectionView, Autodesk.AECC.Interop.Land.AeccSectionView)
+        Dim x0 = CType(sv.Location, Double())(0)
+        Return All(Of Polyline)().Single(Function(p) p.Layer = UtilitySectionSurface.Format2DPolylineLayerName(surface) AndAlso p.GetPoint2dAt(0).X >= x0 AndAlso p.GetPoint2dAt(0).X <= x0 + 60)
+    End Function
+
+    ''' <summary>A user's edit of an edit polyline: its vertex moved up by dy (the views are not exaggerated), then the host's Modified notice.</summary>
+    Friend Sub RaiseVertex(ByVal surface As String, ByVal index As Integer, ByVal dy As Double)
+        Dim p = EditLine(surface)
+        Using tr = Doc.Database.TransactionManager.StartTransaction()
+            Dim w = CType(tr.GetObject(p.ObjectId, OpenMode.ForWrite), Polyline)
+            Dim v = w.GetPoint2dAt(index)
+            w.SetPointAt(index, New Autodesk.AutoCAD.Geometry.Point2d(v.X, v.Y + dy))
+            tr.Commit()
+        End Using
+        p.RaiseModified()
+        Pump()
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Try
             If Not Form.IsDisposed Then GetType(FormEditSectionSurfaces).GetMethod("ForceToClose", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Form, Nothing)

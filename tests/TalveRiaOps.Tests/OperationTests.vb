@@ -196,4 +196,42 @@ Public Class OperationTests
             Assert.Empty(s.All(Of Polyline)())
         End Using
     End Sub
+    <Fact>
+    Public Sub Preview_player_steps_through_the_stations_forward_and_back_and_is_refused_on_the_Edit_tab()
+        Using s As New Session()
+            s.Choose(FormEditSectionSurfaces.OperationTabIndex.Edit, FG, Nothing, 0)
+            s.Form.m_btnPreview.PerformClick()
+            Session.Pump()
+            Assert.Equal("The preview function is not available in the Edit tab.", s.LastMessage)
+            s.SelectTab(FormEditSectionSurfaces.OperationTabIndex.Detect)
+            s.Form.m_btnPreview.PerformClick()
+            Dim p = CType(Session.Ctl(Of Object)(s.Form, "m_dlgProgress"), ProgressDlg)
+            Assert.True(p.Visible AndAlso s.Form.PreviewMode)
+            p.m_txtDelay.Text = "0.1"
+            Session.Click(p, "m_btnSet")
+            Assert.Equal(0.1, p.setDelay)
+            Session.Click(p, "m_btnForward")
+            Dim wait = Sub(index As Integer)
+                           Dim t = DateTime.Now
+                           Do While s.Form.ComboBoxStation.SelectedIndex <> index AndAlso (DateTime.Now - t).TotalSeconds < 5
+                               Application.DoEvents() : Threading.Thread.Sleep(10)
+                           Loop
+                       End Sub
+            wait(2)
+            Assert.Equal("0+150.00m", s.Form.ComboBoxStation.Text)
+            wait(0)
+            Assert.Equal(0, s.Form.ComboBoxStation.SelectedIndex)
+            Session.Click(p, "m_btnPause")
+            Dim stay = s.Form.ComboBoxStation.SelectedIndex
+            Session.Click(p, "m_btnReverse")
+            wait((stay + 2) Mod 3)
+            Assert.Equal((stay + 2) Mod 3, s.Form.ComboBoxStation.SelectedIndex)
+            Session.Click(p, "m_btnPause")
+            p.m_tb.Value = 1
+            GetType(ProgressDlg).GetMethod("m_tb_Scroll", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(p, {p.m_tb, EventArgs.Empty})
+            Assert.Equal("0+100.00m", s.Form.ComboBoxStation.Text)
+            Session.Click(p, "m_btnCancel")
+            Assert.False(p.Visible OrElse s.Form.PreviewMode)
+        End Using
+    End Sub
 End Class

@@ -82,6 +82,8 @@ Public Class CommandTests
             Assert.Equal({70.0, -200, 130, -175}, Autodesk.AutoCAD.Interop.AcadApplication.LastZoomWindow)
             Host.Ctl(Of Button)(f, "ButtonBack").PerformClick()
             Assert.Equal(0.0, Autodesk.AutoCAD.Interop.AcadApplication.LastZoomWindow(0))
+            Host.Ctl(Of ToolStripButton)(f, "m_btnRefresh").PerformClick()
+            Assert.Equal(3, Host.Ctl(Of ComboBox)(f, "ComboBoxStation").Items.Count)
             ' The UCS follows the section view (offset -30 and elevation 90 at its lower left corner 0,-200) until toggled off.
             Dim ucs = h.Doc.Editor.CurrentUserCoordinateSystem
             Assert.Equal({30.0, -290.0}, {ucs(0, 3), ucs(1, 3)})

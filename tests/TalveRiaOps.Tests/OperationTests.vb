@@ -234,4 +234,70 @@ Public Class OperationTests
             Assert.False(p.Visible OrElse s.Form.PreviewMode)
         End Using
     End Sub
+    <Fact>
+    Public Sub Pick_source_and_destination_take_a_picked_section_after_confirmation_and_same_surfaces_are_refused()
+        Using s As New Session()
+            s.Choose(FormEditSectionSurfaces.OperationTabIndex.Extend, FG, EG)
+            Dim egSection = s.All(Of Autodesk.Civil.DatabaseServices.Section)().First(Function(x) CType(x.SurfaceId.GetObject(OpenMode.ForRead), Autodesk.Civil.DatabaseServices.Entity).Name = EG)
+            Dim answer = DialogResult.Yes
+            s.OnDialog = Function(f)
+                             If TypeOf f IsNot DialogConfirmAction Then Return False
+                             s.Messages.Add(CType(f, DialogConfirmAction).LabelMessage.Text)
+                             f.DialogResult = answer
+                             Return True
+                         End Function
+            Session.Reply(egSection.Handle.ToString())
+            Session.Click(s.Form, "ButtonSourcePick")
+            Assert.Equal("Select 'P1-EG-Section Based' ?", s.LastMessage)
+            Assert.Equal(EG, s.Form.cbSourceSurface.Text)
+            ' The same surface on both sides: Trim and Extend are not offered; Merge refuses it.
+            Dim c = s.Part(Of ControlBatchExtendAcrossSections)("ControlBatchExtendAcrossSections")
+            Assert.False(c.ButtonTrim.Enabled OrElse c.ButtonExtend.Enabled)
+            s.Choose(FormEditSectionSurfaces.OperationTabIndex.Merge, FG, EG)
+            s.SetCombo(s.Form, "cbSourceTwoSurface", FG)
+            Session.Click(s.Part(Of ControlBatchMergeAcrossSections)("ControlBatchMergeAcrossSections"), "ButtonMerge")
+            Assert.Equal("Invalid source surface, the source surface must be different from the target surface. Please select another source surface.", s.LastMessage)
+            s.Form.cbSourceSurface.SelectedIndex = -1
+            Session.Click(s.Part(Of ControlBatchMergeAcrossSections)("ControlBatchMergeAcrossSections"), "ButtonMerge")
+            Assert.Equal("No source surface selected, please select a source surface.", s.LastMessage)
+            ' A cancelled pick leaves the box as it was.
+            Session.Reply("*Cancel*")
+            Session.Click(s.Form, "ButtonDestinationPick")
+            Assert.Equal("No object selected.", s.LastMessage)
+            Assert.Equal(EG, s.Form.cbDestinationSurface.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Add_to_surface_makes_a_picked_polyline_a_breakline_of_a_new_surface()
+        Using s As New Session()
+            s.Choose(FormEditSectionSurfaces.OperationTabIndex.Edit, FG, Nothing, 0)
+            Dim c = s.Part(Of ControlEditInSection)("ControlEditInSection")
+            ' A polyline drawn in the view at 50 (its lower left corner, offset -30 elevation 90, is at 0,-200): offsets -10..10, elevation 99.
+            Dim id As ObjectId
+            Using tr = s.Doc.Database.TransactionManager.StartTransaction()
+                Dim pl As New Polyline()
+                pl.AddVertexAt(0, New Autodesk.AutoCAD.Geometry.Point2d(20, -191), 0, 0, 0)
+                pl.AddVertexAt(1, New Autodesk.AutoCAD.Geometry.Point2d(30, -190), 0, 0, 0)
+                pl.AddVertexAt(2, New Autodesk.AutoCAD.Geometry.Point2d(40, -191), 0, 0, 0)
+                Dim ms = CType(tr.GetObject(s.Doc.Database.CurrentSpaceId, OpenMode.ForWrite), BlockTableRecord)
+                id = ms.AppendEntity(pl)
+                tr.AddNewlyCreatedDBObject(pl, True)
+                tr.Commit()
+            End Using
+            s.OnDialog = Function(f)
+                             If TypeOf f IsNot FormNewSurface Then Return False
+                             CType(f, FormNewSurface).m_cbSurfaceNames.Text = "AD"
+                             CType(f, FormNewSurface).m_btnOK.PerformClick()
+                             Return True
+                         End Function
+            Session.Reply(id.Handle.ToString())
+            Session.Click(c, "ButtonAdd")
+            Assert.Equal("-10,99 0,100 10,99", s.Line("AD-Section Based", 50))
+            ' The same polyline again is refused: it is a breakline now.
+            Session.Reply(s.EditLine("AD-Section Based").Handle.ToString())
+            Session.Click(c, "ButtonAdd")
+            Assert.Contains("The selected polyline is already on a section-based surface layer.", s.LastMessage)
+        End Using
+    End Sub
 End Class

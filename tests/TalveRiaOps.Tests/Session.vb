@@ -167,6 +167,12 @@ Friend NotInheritable Class Session
         Pump()
     End Sub
 
+    ''' <summary>The reply to the next command line prompt (what the program sent before, such as _regen, is dropped).</summary>
+    Friend Shared Sub Reply(ByVal text As String)
+        Autodesk.AutoCAD.Runtime.HostInput.Clear()
+        Autodesk.AutoCAD.Runtime.HostInput.Enqueue(text)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Try
             If Not Form.IsDisposed Then GetType(FormEditSectionSurfaces).GetMethod("ForceToClose", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Form, Nothing)

@@ -300,4 +300,52 @@ Public Class OperationTests
             Assert.Contains("The selected polyline is already on a section-based surface layer.", s.LastMessage)
         End Using
     End Sub
+    <Fact>
+    Public Sub Tabular_editor_moves_inserts_and_deletes_vertices_of_the_picked_section_polyline()
+        Using s As New Session()
+            s.Choose(FormEditSectionSurfaces.OperationTabIndex.Edit, FG, Nothing, 0)
+            Dim line = s.EditLine(FG)
+            Session.Reply(line.Handle.ToString())
+            Session.Click(s.Part(Of ControlEditInSection)("ControlEditInSection"), "ButtonTabularEditor")
+            Dim t = Application.OpenForms.OfType(Of ControlEditInSection_TabularEditor)().Single()
+            Dim g = t.DataGridViewVertices
+            Dim pts = Function() String.Join(" ", Enumerable.Range(0, s.EditLine(FG).NumberOfVertices).Select(Function(i) s.EditLine(FG).GetPoint2dAt(i).ToString()))
+            Assert.False(s.Form.Visible)
+            Assert.Equal(9, g.Rows.Count)
+            Assert.Equal(-20.0, CDbl(g.Rows(0).Cells(1).Value), 6)
+            Assert.Equal(100.9, CDbl(g.Rows(0).Cells(2).Value), 6)
+            ' A cell edit moves the vertex: elevation 101.9 is one unit higher in the view.
+            g.Rows(0).Cells(2).Value = 101.9
+            Assert.StartsWith("(10,-188.1) (15,-188.95)", pts())
+            ' Insert repeats the selected row before it; Delete removes the selected row.
+            g.CurrentCell = g.Rows(1).Cells(1)
+            Session.Click(t, "ButtonInsert")
+            Assert.Equal(10, s.EditLine(FG).NumberOfVertices)
+            g.CurrentCell = g.Rows(1).Cells(1)
+            Session.Click(t, "ButtonDelete")
+            Assert.Equal(9, s.EditLine(FG).NumberOfVertices)
+            ' Pick point puts a typed offset,elevation into the selected row; Pick points goes on row by row until Enter.
+            g.CurrentCell = g.Rows(8).Cells(1)
+            Session.Reply("21,101")
+            Session.Click(t, "ButtonPick")
+            Assert.EndsWith("(51,-189)", pts())
+            g.CurrentCell = g.Rows(6).Cells(1)
+            Autodesk.AutoCAD.Runtime.HostInput.Clear()
+            Autodesk.AutoCAD.Runtime.HostInput.Enqueue("10,101.5", "15,101.5", "")
+            Session.Click(t, "ButtonPicks")
+            Assert.EndsWith("(40,-188.5) (45,-188.5) (51,-189)", pts())
+            ' Pick polyline: the EG line of the same view.
+            s.Ed.SectionManager.LoadCurrentSectionSurfaces("")
+            s.OnDialog = Function(f)
+                             If TypeOf f IsNot DialogConfirmAction Then Return False
+                             f.DialogResult = DialogResult.Yes
+                             Return True
+                         End Function
+            Session.Reply(s.EditLine(EG).Handle.ToString())
+            Session.Click(t, "ButtonPickPoly")
+            Assert.Equal(13, g.Rows.Count)
+            Session.Click(t, "ButtonClose")
+            Assert.True(s.Form.Visible)
+        End Using
+    End Sub
 End Class

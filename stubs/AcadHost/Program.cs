@@ -26,6 +26,8 @@ static class Program
         var doc = HostRunner.OpenDrawing(drawing);
         Console.WriteLine("Drawing: " + doc.Name);
         if (plugins.Count == 0) plugins = BuiltPlugins();
+        // a plug-in that uses another's classes finds it in that one's folder, whatever the loading order
+        foreach (var p in plugins) Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.SupportPaths.Add(Path.GetDirectoryName(Path.GetFullPath(p)));
         foreach (var p in plugins)
         {
             try { HostRunner.NetLoad(p); Console.WriteLine("NETLOAD " + Path.GetFileName(p)); }

@@ -32,20 +32,20 @@ namespace CorridorRunner
     public class CorridorEngine
     {
         static readonly CultureInfo Inv = CultureInfo.InvariantCulture;
-        public Assembly Library { get; private set; }
+        public System.Reflection.Assembly Library { get; private set; }
         public Database Drawing { get; private set; }
         public ObjectId AlignmentId { get; set; }
         public double RegionStart { get; set; }
         public double RegionEnd { get; set; }
         public CorridorInput Input { get; } = new CorridorInput();
 
-        public CorridorEngine(Assembly library)
+        public CorridorEngine(System.Reflection.Assembly library)
         {
             Library = library;
             // The host always has a working drawing; without a drawing file it is an empty one.
             if (HostApplicationServices.WorkingDatabase == null) HostApplicationServices.WorkingDatabase = new Database(true, true);
         }
-        public static CorridorEngine Load(string libraryPath) => new CorridorEngine(Assembly.LoadFrom(libraryPath));
+        public static CorridorEngine Load(string libraryPath) => new CorridorEngine(System.Reflection.Assembly.LoadFrom(libraryPath));
 
         /// <summary>Reads the drawing, makes it the working database and takes its alignment (the named one, or the first).</summary>
         public void OpenDrawing(string path, string alignmentName = null)

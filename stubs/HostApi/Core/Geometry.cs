@@ -131,7 +131,7 @@ namespace Autodesk.AutoCAD.Geometry
     public partial struct Matrix3d
     {
         double[] m;
-        double[] M => m ?? (m = new double[] { 1, 0, 0, 0, 0, 1, 0, 0, 0, 0, 1, 0, 0, 0, 0, 1 });
+        double[] M => m ?? (m = new double[16]); // a default matrix is all zeros, as the host's
         public Matrix3d(double[] values) { m = (double[])values.Clone(); }
         public static Matrix3d Identity => new Matrix3d(new double[] { 1, 0, 0, 0, 0, 1, 0, 0, 0, 0, 1, 0, 0, 0, 0, 1 });
         public double this[int row, int col] => M[row * 4 + col];

@@ -107,8 +107,8 @@ Public Module Host
                 ls.GeneralCurveLabelStyles.Add("EX Radius Length Delta")
                 ls.PointLabelStyles.LabelStyles.Add("Elevation")
                 CType(tr.GetObject(ls.PointLabelStyles.LabelStyles.Add("Name"), OpenMode.ForWrite), LabelStyle).Orientation = OrientationReferenceType.WorldCoordinateSystem
-                ls.ProfileLabelStyles.CurveLabelStyles.Expressions.Add("Grade In to Angle (10:1)", "", "{Grade In}*0.100*(180/PI)")
-                ls.ProfileLabelStyles.CurveLabelStyles.Expressions.Add("Grade Out to Angle (10:1)", "", "{Grade Out}*0.100*(180/PI)")
+                ls.ProfileLabelStyles.CurveLabelStyles.Expressions.Add("Grade In to Angle (10:1)", "", "({Grade In}*0.100)*(180/PI)")
+                ls.ProfileLabelStyles.CurveLabelStyles.Expressions.Add("Grade Out to Angle (10:1)", "", "({Grade Out}*0.100)*(180/PI)")
                 For Each b In {"TREE", "MH", "MH-c3d", "x01"}
                     Dim btr As New BlockTableRecord With {.Name = b}
                     bt.Add(btr)
@@ -166,7 +166,8 @@ Public Module Dialogs
         Dim a = If(Answers.Count > 0, Answers.Dequeue(), "Cancel")
         Seen.Add(text & " -> " & a)
         If a.StartsWith("click:") Then
-            CType(top.Controls.Find(a.Substring(6), True)(0), Button).PerformClick()
+            Dim b = CType(top.Controls.Find(a.Substring(6), True)(0), Button)
+            top.BeginInvoke(New Action(Sub() b.PerformClick()))
             Exit Sub
         ElseIf a.StartsWith("file:") Then
             Dim cb = All(top).OfType(Of ComboBox)().Where(Function(c) Not c.GetType().Name.Contains("Dir")).ElementAt(1)
@@ -177,6 +178,7 @@ Public Module Dialogs
             a = "OK"
         End If
         Dim btn = All(top).OfType(Of Button)().FirstOrDefault(Function(b) b.Text.Replace("&", "") = a)
-        If btn IsNot Nothing Then btn.PerformClick() Else top.Close()
+        ' clicked after this tick, so the dialogs the click opens are answered by the next ticks
+        top.BeginInvoke(New Action(Sub() If btn IsNot Nothing Then btn.PerformClick() Else top.Close()))
     End Sub
 End Module

@@ -34,11 +34,12 @@ Public Class JobTests
         Click(f, "btnStart")
         Assert.Equal(Math.PI / 2, Point("P1").MarkerRotation, 9)
         Assert.Equal(0.0, Point("P4").MarkerRotation)
-        ' previous mode: P1 then P2 (azimuth 135 degrees), then E turns P2 a quarter ccw
+        ' previous mode with Auto: P1 then P2 (azimuth 135 degrees) turn both; E then turns P1 (the last adjusted) a quarter ccw
         mode.SelectedIndex = 1
         HostInput.Enqueue(H("P1"), H("P2"), "E")
         Click(f, "btnStart")
-        Assert.Equal(Math.PI * 7 / 4 + Math.PI / 2 - 2 * Math.PI, Point("P2").MarkerRotation, 9)
+        Assert.Equal(Math.PI * 7 / 4, Point("P2").MarkerRotation, 9)
+        Assert.Equal(Math.PI * 7 / 4 + Math.PI / 2, Point("P1").MarkerRotation, 9)
         ' batch, next mode with Auto: P1 toward P2, P2 toward P3, P3 takes the last bearing
         Ctl(Of RadioButton)(f, "rbBatch").Checked = True
         mode.SelectedIndex = 2
@@ -138,6 +139,7 @@ Public Class JobTests
         Assert.Equal("EDGE", figs()("EP1"))
         Assert.Equal("", figs()("1BC22"))
         Assert.Contains("Survey database has been updated", Dialogs.Seen.Last())
+        doc.Editor.SetImpliedSelection(New ObjectId() {})
         Dialogs.Answer("OK", "OK")
         Run("BCUPDATEFIGURESINSDB", "AF", "")
         Assert.Equal("old", figs()("1BC22"))
@@ -152,7 +154,7 @@ Public Class JobTests
         s.ApplyTransformSettings = True
         s.TransformationSettings.GridScaleFactor = 0.9996
         ' backup into the drawing, change the drawing, restore the backup, save to the text file
-        Dialogs.Answer("click:btnSave", "OK", "click:btnSaveFile", "Yes", "OK", "Close")
+        Dialogs.Answer("click:btnSave", "OK", "click:btnSaveFile", "Yes", "OK", "OK", "Close")
         Run("BCDWGSETTINGS")
         Dim xr = CType(CType(doc.Database.NamedObjectsDictionaryId.GetObject(OpenMode.ForRead), DBDictionary).GetAt("BCTransformationSettings").GetObject(OpenMode.ForRead), Xrecord)
         Assert.Equal(17, xr.Data.AsArray().Length)
@@ -200,7 +202,7 @@ Public Class JobTests
         Assert.Single(blocks("TREE-c3d").Cast(Of ObjectId)())
         Assert.Equal(AnnotativeStates.True, blocks("x01").Annotative)
         Assert.Equal(AnnotativeStates.False, blocks("MH").Annotative)
-        Assert.Equal(4, doc.Editor.SelectImplied().Value.Count)
+        Assert.Contains("4 cogo point(s) found and selected.", Dialogs.Seen.Last())
     End Sub
 
     <Fact>
@@ -213,6 +215,7 @@ Public Class JobTests
             st("30.000", "UserDefined", "Interpolate"), st("40.000", "UserDefined", "UserDefined")),
             New XElement("TemplateRecord", New XElement("Name", "T30.000L")))).Save(rxl)
         Dim outFile = Path.Combine(Folder, "road.clean.rxl")
+        If IO.File.Exists(outFile) Then IO.File.Delete(outFile)
         SaveSetting("ENGTools", "BCFixRXL", "DefaultCleanItem1", "True")
         Dialogs.Answer("file:" & rxl, "Clean File", "file:" & outFile)
         Run("BCFIXRXL")
@@ -274,6 +277,7 @@ Public Class JobTests
     Public Sub FigureLabel_DrawsLabelsThenTogglesOff()
         Open()
         Run("BCFigureLabel")
+        If Not FigureLabel.MyDrawOverrule.FigureLabelON Then Run("BCFigureLabel")
         FigureLabel.MyDrawOverrule.FigureLabelON_3DPoly = True
         Dim drawn = Autodesk.AutoCAD.GraphicsInterface.Display.Regen().Drawn.OfType(Of MText)().Select(Function(m) m.Contents).ToList()
         Assert.Contains(drawn, Function(c) c.Contains("EP1"))

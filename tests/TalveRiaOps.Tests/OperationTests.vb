@@ -97,6 +97,12 @@ Public Class OperationTests
             Session.Click(c, "ButtonMerge")
             Assert.Equal("-20,100.9 -15,101.05 -10,101.2 -6.25,101.31 -5,101.25 0,101 5,100.75 10,100.5 15,100.25 20,100 25,99.75 30,99.5", s.Line("LO-Section Based", 50))
             Assert.Equal("-20,101.4 -10,101.7 0,102 10,101.5 20,101 30,100.5", s.Line("LO-Section Based", 100))
+            ' Limits: the merged line is cut at the specified offsets.
+            s.NewDestination("LM")
+            c.RadioButtonHigh.Checked = True
+            c.CheckBoxLeftLimit.Checked = True : c.NumericUpDownLeftOffset.Value = -15
+            Session.Click(c, "ButtonMerge")
+            Assert.Equal("-15,102.75 -10,102.5 0,102 10,101.7 20,101.4", s.Line("LM-Section Based", 100))
         End Using
     End Sub
     <Fact>
@@ -346,6 +352,39 @@ Public Class OperationTests
             Assert.Equal(13, g.Rows.Count)
             Session.Click(t, "ButtonClose")
             Assert.True(s.Form.Visible)
+        End Using
+    End Sub
+    <Fact>
+    Public Sub Merge_joins_side_by_side_sources_within_the_gap_tolerance_and_copies_a_dominant_source()
+        Using s As New Session()
+            ' Two side by side surfaces made with Copy: FG from -20 to -3, EG from -1 to 30.
+            s.Choose(FormEditSectionSurfaces.OperationTabIndex.CopySurface, FG, Nothing)
+            Dim cc = s.Part(Of ControlCopySurface)("ControlCopySurface")
+            s.NewDestination("LF")
+            cc.m_chkHO.Checked = True
+            cc.m_txtHO_Left.Text = "-20" : cc.m_txtHO_Right.Text = "-3"
+            Session.Click(cc, "ButtonCopy")
+            s.SetCombo(s.Form, "cbSourceSurface", EG)
+            s.NewDestination("RT")
+            cc.m_txtHO_Left.Text = "-1" : cc.m_txtHO_Right.Text = "30"
+            Session.Click(cc, "ButtonCopy")
+            Assert.Equal("-20,101.4 -10,101.7 -3,101.91", s.Line("LF-Section Based", 100))
+            s.Choose(FormEditSectionSurfaces.OperationTabIndex.Merge, "LF-Section Based", Nothing)
+            s.SetCombo(s.Form, "cbSourceTwoSurface", "RT-Section Based")
+            Dim c = s.Part(Of ControlBatchMergeAcrossSections)("ControlBatchMergeAcrossSections")
+            c.RadioButtonHigh.Checked = True
+            s.NewDestination("G0")
+            Session.Click(c, "ButtonMerge")
+            Assert.Throws(Of ArgumentException)(Function() s.Line("G0-Section Based", 100))
+            s.NewDestination("G3")
+            c.CheckBoxGapTolerance.Checked = True : c.NumericUpDownGapTolerance.Value = 3
+            Session.Click(c, "ButtonMerge")
+            Assert.Equal("-20,101.4 -10,101.7 -3,101.91 -1,102.05 0,102 10,101.5 20,101 30,100.5", s.Line("G3-Section Based", 100))
+            s.NewDestination("D2")
+            c.CheckBoxGapTolerance.Checked = False
+            c.RadioButtonDominantTwo.Checked = True
+            Session.Click(c, "ButtonMerge")
+            Assert.Equal(s.Line("RT-Section Based", 100), s.Line("D2-Section Based", 100))
         End Using
     End Sub
 End Class

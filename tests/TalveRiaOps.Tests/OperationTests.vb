@@ -117,7 +117,9 @@ Public Class OperationTests
             s.NewDestination("CH")
             c.m_chkHO.Checked = True
             c.m_txtHO_Left.Text = "-10"
-            c.m_txtHO_Right.Text = "5"
+            Session.Reply("5")
+            Session.Click(c, "m_btnHO_Right")
+            Assert.Equal("5", c.m_txtHO_Right.Text)
             Session.Click(c, "ButtonCopy")
             Assert.Equal("-10,100.7 -5,100.85 0,101 5,100.85", s.Line("CH-Section Based", 50))
             s.NewDestination("CE")
@@ -128,6 +130,9 @@ Public Class OperationTests
             c.m_txtHO_Right.Text = "-10"
             Session.Pump()
             Assert.False(c.ButtonCopy.Enabled)
+            Session.Reply("0.25")
+            Session.Click(c, "m_btnVO")
+            Assert.Equal("0.25", c.m_txtVO.Text)
         End Using
     End Sub
     <Fact>
@@ -385,6 +390,39 @@ Public Class OperationTests
             c.RadioButtonDominantTwo.Checked = True
             Session.Click(c, "ButtonMerge")
             Assert.Equal(s.Line("RT-Section Based", 100), s.Line("D2-Section Based", 100))
+        End Using
+    End Sub
+    <Fact>
+    Public Sub Copy_limits_by_survey_figures_take_each_station_s_figure_offset()
+        Using s As New Session()
+            Dim figure = Function(name As String, ys As Double())
+                             Using tr = s.Doc.Database.TransactionManager.StartTransaction()
+                                 Dim f As New Autodesk.Civil.DatabaseServices.SurveyFigure() With {.Name = name}
+                                 f.SetPoints(New Autodesk.AutoCAD.Geometry.Point3dCollection({New Autodesk.AutoCAD.Geometry.Point3d(20, ys(0), 0), New Autodesk.AutoCAD.Geometry.Point3d(100, ys(1), 0), New Autodesk.AutoCAD.Geometry.Point3d(180, ys(2), 0)}))
+                                 Dim ms = CType(tr.GetObject(s.Doc.Database.CurrentSpaceId, OpenMode.ForWrite), BlockTableRecord)
+                                 Dim id = ms.AppendEntity(f)
+                                 tr.AddNewlyCreatedDBObject(f, True)
+                                 tr.Commit()
+                                 Return id
+                             End Using
+                         End Function
+            Dim left = figure("EP-L", {12, 12, 16})
+            Dim right = figure("EP-R", {-8, -8, -8})
+            s.Choose(FormEditSectionSurfaces.OperationTabIndex.CopySurface, FG, Nothing)
+            s.NewDestination("FI")
+            Dim cc = s.Part(Of ControlCopySurface)("ControlCopySurface")
+            cc.m_chkHO.Checked = True
+            cc.m_cbHO_Options_Left.SelectedIndex = 1
+            cc.m_cbHO_Options_Right.SelectedIndex = 1
+            Assert.False(cc.ButtonCopy.Enabled)
+            Session.Reply(left.Handle.ToString())
+            Session.Click(cc, "m_btnLeftFeature")
+            Session.Reply(right.Handle.ToString())
+            Session.Click(cc, "m_btnRightFeature")
+            Assert.Equal({"EP-L", "EP-R"}, {cc.m_txtLeftFeature.Text, cc.m_txtRightFeature.Text})
+            Session.Click(cc, "ButtonCopy")
+            Assert.Equal("-12,101.14 -10,101.2 -5,101.35 0,101.5 5,101.35 8,101.26", s.Line("FI-Section Based", 50))
+            Assert.StartsWith("-14.5,102.07 -10,102.2", s.Line("FI-Section Based", 150))
         End Using
     End Sub
 End Class

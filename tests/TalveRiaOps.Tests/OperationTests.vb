@@ -12,6 +12,15 @@ Public Class OperationTests
             Dim tree = s.Part(Of ControlDetectOpenSurfaces)("ControlDetectOpenSurfaces").TreeViewSurfaceNames
             Dim lines = tree.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text & ":" & String.Join(",", n.Nodes.Cast(Of TreeNode)().Select(Function(c) c.Text))).ToArray()
             Assert.Equal({"0+050.00m:BOTH ENDS OF: P1-FG-Section Based", "0+100.00m:BOTH ENDS OF: P1-FG-Section Based", "0+150.00m:BOTH ENDS OF: P1-FG-Section Based"}, lines)
+            ' An end trimmed back onto EG is closed: at 50 only the right end stays open.
+            s.Choose(FormEditSectionSurfaces.OperationTabIndex.Extend, FG, EG, 0)
+            Dim t = s.Part(Of ControlBatchExtendAcrossSections)("ControlBatchExtendAcrossSections")
+            t.CheckBoxEditLeft.Checked = True : t.CheckBoxEditRight.Checked = False
+            Session.Click(t, "ButtonTrim")
+            s.SelectTab(FormEditSectionSurfaces.OperationTabIndex.Detect)
+            s.SetCombo(s.Form, "cbSourceSurface", EG)
+            Session.Click(s.Part(Of ControlDetectOpenSurfaces)("ControlDetectOpenSurfaces"), "ButtonDetect")
+            Assert.Equal("RIGHT END OF: P1-FG-Section Based", tree.Nodes(0).Nodes(0).Text)
         End Using
     End Sub
     Private Const EG As String = "P1-EG-Section Based"
@@ -423,6 +432,23 @@ Public Class OperationTests
             Session.Click(cc, "ButtonCopy")
             Assert.Equal("-12,101.14 -10,101.2 -5,101.35 0,101.5 5,101.35 8,101.26", s.Line("FI-Section Based", 50))
             Assert.StartsWith("-14.5,102.07 -10,102.2", s.Line("FI-Section Based", 150))
+        End Using
+    End Sub
+    <Fact>
+    Public Sub Extend_rules_percent_and_ratio_slopes_meet_the_boundary_where_the_lines_cross()
+        Using s As New Session()
+            s.Choose(FormEditSectionSurfaces.OperationTabIndex.Extend, FG, EG, 0)
+            Dim c = s.Part(Of ControlBatchExtendAcrossSections)("ControlBatchExtendAcrossSections")
+            c.CheckBoxEditLeft.Checked = True : c.CheckBoxEditRight.Checked = True
+            ' Left: up 20% from -20,100.9 meets EG (rising 5% to the left) after 1.1/0.15 = 7.33.
+            c.RadioButtonLeftPercentSlope.Checked = True : c.NumericUpDownLeftPercentSlope.Value = 20
+            ' Right: a 4:1 fall (25%) from 20,100.9 meets EG (falling 5%) after 0.9/0.2 = 4.5.
+            c.RadioButtonRightRatioSlope.Checked = True : c.NumericUpDownRightRatioSlope.Value = -4
+            Session.Click(c, "ButtonExtend")
+            Assert.StartsWith("-27.33,102.37 -20,100.9 ", s.Line(FG, 50))
+            Assert.EndsWith(" 20,100.9 24.5,99.78", s.Line(FG, 50))
+            ' Only the current station is edited.
+            Assert.StartsWith("-20,101.4 ", s.Line(FG, 100))
         End Using
     End Sub
 End Class

@@ -127,7 +127,7 @@ Public Class ControlEditInSection
                                                      idSampleLineTemp) Then
       ShowMessageOkStop("This polyline is already a breakline, " & _
                         "please create a new polyline.")
-      m_parent.SetWaitDisplay(True, "", False)
+      m_parent.SetWaitDisplay(False, "...", False)
       Exit Sub
     End If
 

@@ -318,6 +318,16 @@ Public Class OperationTests
             Session.Reply(s.EditLine("AD-Section Based").Handle.ToString())
             Session.Click(c, "ButtonAdd")
             Assert.Contains("The selected polyline is already on a section-based surface layer.", s.LastMessage)
+            ' A copy of a breakline's polyline moved off its layer keeps its record: refused, and the wait display goes away.
+            Dim moved = s.EditLine(FG)
+            Using tr = s.Doc.Database.TransactionManager.StartTransaction()
+                CType(tr.GetObject(moved.ObjectId, OpenMode.ForWrite), Polyline).Layer = "0"
+                tr.Commit()
+            End Using
+            Session.Reply(moved.Handle.ToString())
+            Session.Click(c, "ButtonAdd")
+            Assert.Equal("This polyline is already a breakline, please create a new polyline.", s.LastMessage)
+            Assert.False(s.Form.PanelWait.Visible)
         End Using
     End Sub
     <Fact>

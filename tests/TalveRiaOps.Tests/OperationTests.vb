@@ -289,7 +289,7 @@ Public Class OperationTests
     End Sub
 
     <Fact>
-    Public Sub Add_to_surface_makes_a_picked_polyline_a_breakline_of_a_new_surface()
+    Public Sub Add_to_surface_makes_a_picked_polyline_a_breakline_of_a_new_or_a_chosen_surface()
         Using s As New Session()
             s.Choose(FormEditSectionSurfaces.OperationTabIndex.Edit, FG, Nothing, 0)
             Dim c = s.Part(Of ControlEditInSection)("ControlEditInSection")
@@ -328,6 +328,30 @@ Public Class OperationTests
             Session.Click(c, "ButtonAdd")
             Assert.Equal("This polyline is already a breakline, please create a new polyline.", s.LastMessage)
             Assert.False(s.Form.PanelWait.Visible)
+            ' At 100 a new polyline goes to the existing AD surface, chosen by its name in the list.
+            s.Form.ComboBoxStation.SelectedIndex = 1
+            Session.Pump()
+            Using tr = s.Doc.Database.TransactionManager.StartTransaction()
+                Dim pl As New Polyline()
+                pl.AddVertexAt(0, New Autodesk.AutoCAD.Geometry.Point2d(90, -192), 0, 0, 0)
+                pl.AddVertexAt(1, New Autodesk.AutoCAD.Geometry.Point2d(110, -192), 0, 0, 0)
+                Dim ms = CType(tr.GetObject(s.Doc.Database.CurrentSpaceId, OpenMode.ForWrite), BlockTableRecord)
+                id = ms.AppendEntity(pl)
+                tr.AddNewlyCreatedDBObject(pl, True)
+                tr.Commit()
+            End Using
+            s.OnDialog = Function(f)
+                             If TypeOf f IsNot FormNewSurface Then Return False
+                             Dim n = CType(f, FormNewSurface)
+                             Assert.Contains("AD", n.m_cbSurfaceNames.Items.Cast(Of Object)().Select(Function(x) x.ToString()))
+                             n.m_cbSurfaceNames.Text = "AD"
+                             n.m_btnOK.PerformClick()
+                             Return True
+                         End Function
+            Session.Reply(id.Handle.ToString())
+            Session.Click(c, "ButtonAdd")
+            Assert.Equal("-10,98 10,98", s.Line("AD-Section Based", 100))
+            Assert.Equal(1, s.All(Of Autodesk.Civil.DatabaseServices.TinSurface)().Where(Function(t) t.Name = "AD-Section Based").Count())
         End Using
     End Sub
     <Fact>

@@ -400,6 +400,16 @@ Public Class OperationTests
             Assert.Equal(13, g.Rows.Count)
             Session.Click(t, "ButtonClose")
             Assert.True(s.Form.Visible)
+            ' The cell edits count as an edit: closing the editor asks before it leaves them.
+            Dim asked = False
+            s.OnDialog = Function(f)
+                             If TypeOf f IsNot DialogConfirmAction Then Return False
+                             asked = True
+                             CType(f, DialogConfirmAction).ButtonYes.PerformClick()
+                             Return True
+                         End Function
+            Session.Click(s.Form, "ButtonClose")
+            Assert.True(asked)
         End Using
     End Sub
     <Fact>

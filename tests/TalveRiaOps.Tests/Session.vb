@@ -154,7 +154,7 @@ Friend NotInheritable Class Session
         Return All(Of Polyline)().Single(Function(p) p.Layer = UtilitySectionSurface.Format2DPolylineLayerName(surface) AndAlso p.GetPoint2dAt(0).X >= x0 AndAlso p.GetPoint2dAt(0).X <= x0 + 60)
     End Function
 
-    ''' <summary>A user's edit of an edit polyline: its vertex moved up by dy (the views are not exaggerated), then the host's Modified notice.</summary>
+    ''' <summary>A user's edit of an edit polyline: its vertex moved up by dy (the views are not exaggerated), the host's Modified notice comes with the commit.</summary>
     Friend Sub RaiseVertex(ByVal surface As String, ByVal index As Integer, ByVal dy As Double)
         Dim p = EditLine(surface)
         Using tr = Doc.Database.TransactionManager.StartTransaction()
@@ -163,7 +163,6 @@ Friend NotInheritable Class Session
             w.SetPointAt(index, New Autodesk.AutoCAD.Geometry.Point2d(v.X, v.Y + dy))
             tr.Commit()
         End Using
-        p.RaiseModified()
         Pump()
     End Sub
 

@@ -213,6 +213,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         readonly Dictionary<long, System.Xml.Linq.XElement> before = new Dictionary<long, System.Xml.Linq.XElement>();
         readonly List<DBObject> added = new List<DBObject>();
         bool done;
+        [ThreadStatic] static bool notifying;
         internal Transaction(Database db, TransactionManager tm) { this.db = db; this.tm = tm; }
         public TransactionManager TransactionManager => tm;
         public DBObject GetObject(ObjectId id, OpenMode mode) => GetObject(id, mode, false, false);
@@ -245,6 +246,13 @@ namespace Autodesk.AutoCAD.DatabaseServices
             }
             foreach (var a in added) a.isNew = false;
             End();
+            // the objects it changed tell their listeners; a change made while they are being told raises nothing more
+            if (outer == null && !notifying)
+            {
+                notifying = true;
+                try { foreach (var h in before.Keys.ToList()) if (db.objects.TryGetValue(h, out var o) && !o.IsErased) o.RaiseModified(); }
+                finally { notifying = false; }
+            }
         }
         public virtual void Abort()
         {
@@ -288,6 +296,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public bool IsModified => true;
         public ObjectId ExtensionDictionary => extensionDictionary;
         public virtual bool IsAProxy => false;
+
+        [field: NonSerialized] public event EventHandler Modified;
+        /// <summary>Tells the listeners that the object was changed (raised when a transaction that changed it ends with Commit).</summary>
+        public void RaiseModified() => Modified?.Invoke(this, EventArgs.Empty);
 
         public void UpgradeOpen() { writeEnabled = true; db?.TransactionManager.TopTransaction?.Touch(this); }
         public void DowngradeOpen() { writeEnabled = false; }

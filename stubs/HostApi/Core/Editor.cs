@@ -325,7 +325,8 @@ namespace Autodesk.AutoCAD.EditorInput
 
         public void WriteMessage(string message) => Console.Write(message);
         public void WriteMessage(string format, params object[] args) => Console.Write(args == null || args.Length == 0 ? format : string.Format(format, args));
-        public void Regen() { }
+        /// <summary>Regenerates the drawing as the host's REGEN command does.</summary>
+        public void Regen() => HostRunner.BuiltIns["REGEN"]();
         public void UpdateScreen() { }
         public void UpdateTiledViewportsFromDatabase() { }
         public void UpdateTiledViewportsInDatabase() { }
@@ -528,7 +529,7 @@ namespace Autodesk.AutoCAD.EditorInput
             var ids = new List<ObjectId>();
             while (true)
             {
-                var s = Ask(options.MessageForAdding + options.Keywords.GetDisplayString(true));
+                var s = Ask(options.MessageForAdding.Contains("[") ? options.MessageForAdding : options.MessageForAdding + options.Keywords.GetDisplayString(true));
                 if (Cancelled(s)) return new PromptSelectionResult(PromptStatus.Cancel, null);
                 s = s.Trim();
                 if (s == "") break;

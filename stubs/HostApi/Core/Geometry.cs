@@ -33,7 +33,7 @@ namespace Autodesk.AutoCAD.Geometry
         public static Point2d operator +(Point2d p, Vector2d v) => p.Add(v);
         public static Point2d operator -(Point2d p, Vector2d v) => p.Subtract(v);
         public static Vector2d operator -(Point2d a, Point2d b) => b.GetVectorTo(a);
-        public static bool operator ==(Point2d a, Point2d b) => a.X == b.X && a.Y == b.Y;
+        public static bool operator ==(Point2d a, Point2d b) => a.IsEqualTo(b); // within the global tolerance, as the host's
         public static bool operator !=(Point2d a, Point2d b) => !(a == b);
         public override bool Equals(object o) => o is Point2d p && p == this;
         public override int GetHashCode() => X.GetHashCode() ^ (Y.GetHashCode() * 31);
@@ -60,7 +60,7 @@ namespace Autodesk.AutoCAD.Geometry
         public static Point3d operator +(Point3d p, Vector3d v) => p.Add(v);
         public static Point3d operator -(Point3d p, Vector3d v) => p.Subtract(v);
         public static Vector3d operator -(Point3d a, Point3d b) => b.GetVectorTo(a);
-        public static bool operator ==(Point3d a, Point3d b) => a.X == b.X && a.Y == b.Y && a.Z == b.Z;
+        public static bool operator ==(Point3d a, Point3d b) => a.IsEqualTo(b); // within the global tolerance, as the host's
         public static bool operator !=(Point3d a, Point3d b) => !(a == b);
         public override bool Equals(object o) => o is Point3d p && p == this;
         public override int GetHashCode() => X.GetHashCode() ^ (Y.GetHashCode() * 31) ^ (Z.GetHashCode() * 17);

@@ -125,7 +125,20 @@ namespace Autodesk.AutoCAD.Interop.Common
         public bool Closed { get => P.Closed; set => P.Closed = value; }
         public bool LinetypeGeneration { get => P.Plinegen; set => P.Plinegen = value; }
         public double Length => P.Length;
-        public object Offset(double distance) => throw new NotImplementedException("AcadLWPolyline.Offset");
+        /// <summary>A new polyline beside this one: each vertex moved by the distance along its segments' averaged normal (right of travel for a positive distance).</summary>
+        public object Offset(double distance)
+        {
+            var p = P.vertices; var pl = new Polyline { Layer = P.Layer, Elevation = P.Elevation };
+            for (int i = 0; i < p.Count; i++)
+            {
+                var n = new Vector2d(0, 0);
+                if (i > 0) { var d = p[i - 1].GetVectorTo(p[i]).GetNormal(); n += new Vector2d(d.Y, -d.X); }
+                if (i + 1 < p.Count) { var d = p[i].GetVectorTo(p[i + 1]).GetNormal(); n += new Vector2d(d.Y, -d.X); }
+                pl.AddVertexAt(i, p[i] + n.GetNormal() * distance, 0, 0, 0);
+            }
+            ((BlockTableRecord)P.Database.objects[P.OwnerId.h]).AppendEntity(pl);
+            return new object[] { For(pl) };
+        }
     }
 
     /// <summary>The model space's face: its entities, and new polylines added to it.</summary>

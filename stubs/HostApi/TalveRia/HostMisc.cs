@@ -120,11 +120,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         /// <summary>The id of the object a COM face stands for.</summary>
         public static ObjectId FromAcadObject(object acadObject) => ((AcadEntity)acadObject).id;
-        [field: NonSerialized] public event EventHandler Modified;
         [field: NonSerialized] public event EventHandler ModifyUndone;
         public bool IsUndoing => false;
-        /// <summary>Tells the listeners that the object was changed (the stand-in raises it where a COM face or editor changes a polyline).</summary>
-        public void RaiseModified() => Modified?.Invoke(this, EventArgs.Empty);
     }
 
     public partial class AnnotationScale { public double Scale { get; set; } = 1; public string Name { get; set; } = "1:1"; }

@@ -14,6 +14,17 @@ static class Program
     [STAThread]
     static int Main(string[] args)
     {
+        // The host is no managed program: the plug-ins run where there is no entry assembly (My.Application.Info
+        // then describes the plug-in itself), so the runner works in a second application domain.
+        var domain = AppDomain.CreateDomain("Host", null, AppDomain.CurrentDomain.SetupInformation);
+        domain.SetData("args", args);
+        domain.DoCallBack(Run);
+        return 0;
+    }
+
+    static void Run()
+    {
+        var args = (string[])AppDomain.CurrentDomain.GetData("args");
         string drawing = null, script = null;
         var plugins = new List<string>();
         for (int i = 0; i < args.Length; i++)
@@ -36,7 +47,6 @@ static class Program
         using (var input = script != null ? (TextReader)new StreamReader(script) : Console.In)
             HostRunner.Run(input);
         HostRunner.Terminate();
-        return 0;
     }
 
     /// <summary>The main assembly of every project of the repository's parts (0*/src/*.*proj) that is built.</summary>

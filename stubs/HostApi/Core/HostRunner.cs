@@ -63,7 +63,7 @@ namespace Autodesk.AutoCAD.Runtime
         {
             lock (pending) if (pending.Count > 0) { line = pending.First.Value; pending.RemoveFirst(); return true; }
             line = null;
-            if (source == null || ended) { ended = true; return source == null ? true : true; }
+            if (source == null || ended) { ended = true; return true; }
             if (source.TryTake(out line)) return true;
             if (source.IsCompleted) { ended = true; line = null; return true; }
             return false;

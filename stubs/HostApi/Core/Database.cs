@@ -352,8 +352,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public virtual object Clone() => DrawingFile.Copy(this);
 
-        /// <summary>The ids this object refers to (for Purge): every ObjectId field but its own owner.</summary>
-        internal virtual IEnumerable<ObjectId> ReferencedIds() => DrawingFile.IdsIn(this).Where(i => i != ownerId);
+        /// <summary>The ids this object refers to (for Purge): every ObjectId field but its owner and the objects it owns
+        /// (a table's records, a block's entities, a dictionary's entries are not kept in use by their owner).</summary>
+        internal IEnumerable<ObjectId> ReferencedIds() => DrawingFile.IdsIn(this)
+            .Where(i => i != ownerId && !(db.objects.TryGetValue(i.h, out var o) && o.ownerId == ObjectId));
         internal virtual void ForgetChild(ObjectId id) { }
 
         public override void Dispose() { }

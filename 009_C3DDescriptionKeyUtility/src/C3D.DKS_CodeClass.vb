@@ -1204,7 +1204,13 @@ EndSubSilent:
                                             oPntDesKey.ApplyLabelRotationParameter, "Yes", "No")
 
                                     'Add fixed label rotation
-                                    strTemp &= vbTab & oPntDesKey.FixedLabelRotation.ToString
+                                    If AngleType = "R" Then
+                                        strTemp &= vbTab & oPntDesKey.FixedLabelRotation.ToString("R")
+                                    ElseIf AngleType = "G" Then
+                                        strTemp &= vbTab & (oPntDesKey.FixedLabelRotation * 200 / Math.PI).ToString("R")
+                                    Else
+                                        strTemp &= vbTab & (oPntDesKey.FixedLabelRotation * 180 / Math.PI).ToString("R")
+                                    End If
 
                                     'Add apply fixed label rotation
                                     strTemp &=

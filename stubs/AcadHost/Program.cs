@@ -44,8 +44,8 @@ static class Program
             try { HostRunner.NetLoad(p); Console.WriteLine("NETLOAD " + Path.GetFileName(p)); }
             catch (System.Exception e) { Console.WriteLine("NETLOAD " + Path.GetFileName(p) + " failed: " + e.Message); }
         }
-        using (var input = script != null ? (TextReader)new StreamReader(script) : Console.In)
-            HostRunner.Run(input);
+        if (script == null) HostRunner.Run(Console.In);
+        else using (var input = new StreamReader(script)) HostRunner.Run(input);
         HostRunner.Terminate();
     }
 

@@ -221,6 +221,16 @@ Public Class DescriptionKeyUtilityTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub A_set_copied_and_pasted_back_unchanged_keeps_its_label_rotation()
+        Using s As New Session()
+            s.Key("02 - Geotech", "BH*").FixedLabelRotation = Math.PI / 6
+            s.Click("btnCopy1")
+            s.Click("btnUpdate1")
+            Assert.Equal(Math.PI / 6, s.Key("02 - Geotech", "BH*").FixedLabelRotation, 12)
+        End Using
+    End Sub
+
     <Theory>
     <InlineData(AngleUnitType.Grad, "100", Math.PI / 2)>
     <InlineData(AngleUnitType.Radian, "1.5", 1.5)>

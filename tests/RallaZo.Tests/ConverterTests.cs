@@ -89,6 +89,18 @@ namespace RallaZo.Tests
             Assert.DoesNotContain("4", doc.Descendants(Lx + "Chain").Single().Value.Split(' '));
         }
 
+        [Fact]
+        public void Txt_DuplicateName_KeepsThePointOfTheFirstLine()
+        {
+            const string text = "PointName,Northing,Easting,Elevation,Description\n1,1000,2000,10,TR\n1,1500,2500,15,TR\n2,1010,2005,11,TR\n";
+            for (int run = 0; run < 20; run++)     // the points come from worker threads in any order
+            {
+                var points = Points(XDocument.Load(Convert(new TxtFileConverter(), text, "txt", 4)));
+                Assert.Equal(new[] { "1", "2" }, points.Select(p => (string)p.Attribute("name")));
+                Assert.Equal("1000 2000 10", points[0].Value);
+            }
+        }
+
         [Theory]
         [InlineData(0, "EP1")]
         [InlineData(1, "SVEP1")]

@@ -193,6 +193,8 @@ namespace RallaZo
                     SymeZo.LandXML.CgPoints cgPoints = new SymeZo.LandXML.CgPoints();
                     cgPoints.name = _SurveyGroup1;
 
+                    _PointsCollection.Sort(new CgPointGlobalIndexComparer());    // Sort by global index
+
                     List<CgPoint> distinctPoints = _PointsCollection.Distinct(new CgPointNameEqualityComparer()).ToList();
                     if (distinctPoints.Count != _PointsCollection.Count)
                     {
@@ -206,8 +208,6 @@ namespace RallaZo
 
                     // Use only the distinct set of points.
                     _PointsCollection = distinctPoints;
-
-                    _PointsCollection.Sort(new CgPointGlobalIndexComparer());    // Sort by global index
 
                     foreach (CgPoint p in _PointsCollection)
                     {

@@ -1751,9 +1751,9 @@ namespace RallaZo.UI
                                         eFeature = eCoordGeom;
                                         if (eFeature.HasAttribute("name"))
                                         {
-                                            if (m_niDuplicatePoints.ContainsKey(sName_Orig))
+                                            if (m_niDuplicateFigures.ContainsKey(sName_Orig))
                                             {
-                                                eFeature.SetAttribute("name", m_niDuplicatePoints[sName_Orig].NewName);
+                                                eFeature.SetAttribute("name", m_niDuplicateFigures[sName_Orig].NewName);
                                                 appendLogFile(String.Format(sInfo_PlanFeatureAndFeature_Name, sName_Orig, eFeature.GetAttribute("name")));
                                             }
                                         }

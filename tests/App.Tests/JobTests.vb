@@ -32,7 +32,7 @@ Public Class JobTests
         Click(f, "btnAlign")
         HostInput.Enqueue(H("P1"), H("P4"))
         Click(f, "btnStart")
-        Assert.Equal(Math.PI / 2, Point("P1").MarkerRotation, 9)
+        Assert.Equal(0.0, Point("P1").MarkerRotation, 9)
         Assert.Equal(0.0, Point("P4").MarkerRotation)
         ' previous mode with Auto: P1 then P2 (azimuth 135 degrees) turn both; E then turns P1 (the last adjusted) a quarter ccw
         mode.SelectedIndex = 1
@@ -281,7 +281,7 @@ Public Class JobTests
         FigureLabel.MyDrawOverrule.FigureLabelON_3DPoly = True
         Dim drawn = Autodesk.AutoCAD.GraphicsInterface.Display.Regen().Drawn.OfType(Of MText)().Select(Function(m) m.Contents).ToList()
         Assert.Contains(drawn, Function(c) c.Contains("EP1"))
-        Assert.Contains(drawn, Function(c) c.Contains("90°00'00"""))
+        Assert.Contains(drawn, Function(c) c.StartsWith("{\Fromans;90°00'00"""))     ' the 3D polyline's own label: no figure name
         Run("BCFigureLabel")
         Assert.Empty(Autodesk.AutoCAD.GraphicsInterface.Display.Regen().Drawn)
     End Sub

@@ -181,7 +181,7 @@ namespace Autodesk.Civil.DatabaseServices
         public void PointLocation(double station, double offset, double tolerance, ref double easting, ref double northing, ref double bearing)
         {
             var p = PointAt(station, offset, out var dir);
-            easting = p.X; northing = p.Y; bearing = dir.Angle;
+            easting = p.X; northing = p.Y; bearing = (Math.Atan2(dir.X, dir.Y) + 2 * Math.PI) % (2 * Math.PI);   // north azimuth, clockwise
         }
 
         internal Point2d PointAt(double station, double offset, out Vector2d dir)

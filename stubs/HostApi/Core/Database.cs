@@ -126,6 +126,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             o.db = this; o.handle = h; o.ownerId = owner; o.isNew = true;
             objects[h] = o;
             TransactionManager.TopTransaction?.Added(o);
+            o.Joined();
             return o.ObjectId;
         }
 
@@ -357,6 +358,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal IEnumerable<ObjectId> ReferencedIds() => DrawingFile.IdsIn(this)
             .Where(i => i != ownerId && !(db.objects.TryGetValue(i.h, out var o) && o.ownerId == ObjectId));
         internal virtual void ForgetChild(ObjectId id) { }
+        /// <summary>Called when the object has joined a database (it has its handle).</summary>
+        internal virtual void Joined() { }
 
         public override void Dispose() { }
     }

@@ -224,6 +224,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         IEnumerable<PolylineVertex3d> Vertices => db == null ? (pending ?? new List<PolylineVertex3d>())
             : vertexIds.Select(i => db.objects.TryGetValue(i.h, out var o) ? o as PolylineVertex3d : null).Where(v => v != null && !v.IsErased);
         internal override List<Point3d> Pts { get { FlushPending(); return Vertices.Select(v => v.Position).ToList(); } }
+        internal override void Joined() => FlushPending();
         void FlushPending()
         {
             if (db == null || pending == null || pending.Count == 0) return;

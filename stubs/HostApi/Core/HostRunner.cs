@@ -331,17 +331,18 @@ namespace Autodesk.AutoCAD.Runtime
             }
             static string PrintList(TypedValue[] items)
             {
-                var sb = new StringBuilder();
+                var sb = new StringBuilder(); int last = 0;   // where the last atom starts: a dotted pair's dot goes before it
                 foreach (var tv in items)
                 {
                     switch ((LispDataType)tv.TypeCode)
                     {
                         case LispDataType.ListBegin: sb.Append("("); continue;
                         case LispDataType.ListEnd: if (sb.Length > 0 && sb[sb.Length - 1] == ' ') sb.Length--; sb.Append(") "); continue;
-                        case LispDataType.DottedPair: if (sb.Length > 0 && sb[sb.Length - 1] == ' ') sb.Length--; sb.Append(") "); continue;
-                        case LispDataType.T_atom: sb.Append("T "); continue;
-                        case LispDataType.Nil: sb.Append("nil "); continue;
+                        case LispDataType.DottedPair: if (sb.Length > 0 && sb[sb.Length - 1] == ' ') sb.Length--; sb.Insert(last, ". ").Append(") "); continue;
+                        case LispDataType.T_atom: last = sb.Length; sb.Append("T "); continue;
+                        case LispDataType.Nil: last = sb.Length; sb.Append("nil "); continue;
                     }
+                    last = sb.Length;
                     sb.Append(Print(tv.Value)).Append(' ');
                 }
                 var r = sb.ToString().TrimEnd();

@@ -1,4 +1,4 @@
-// Stand-in for the host's API: Civil 3D drawing transformation settings and LandXML settings, kept in one object of
+// Stand-in for the host's API: Civil 3D drawing transformation, zone and LandXML settings, kept in one object of
 // the drawing (named objects dictionary entry "AeccDbDrawingSettings002") so they are saved with the drawing.
 using System;
 using Autodesk.AutoCAD.DatabaseServices;
@@ -17,6 +17,7 @@ namespace Autodesk.Civil.Settings
         public GridScaleFactorType GridScaleFactorComputation;
         public SpecifyRotationType RotationType;
         public Point2d LocalReferencePoint, GridReferencePoint, LocalRotationPoint, GridRotationPoint;
+        public string Zone = "";
 
         const string Key = "AeccDbDrawingSettings002";
         /// <summary>The record of the working drawing (made on first use).</summary>

@@ -57,7 +57,7 @@ namespace Autodesk.Civil.Settings
 
     public partial class SettingsUnitZone
     {
-        public string CoordinateSystemCode { get; set; } = "";
+        public string CoordinateSystemCode { get => DrawingSettingsRecord.Current.Zone ?? ""; set => DrawingSettingsRecord.Change(r => r.Zone = value); }
         public DrawingUnitType DrawingUnits { get; set; } = DrawingUnitType.Meters;
         public AngleUnitType AngularUnits { get; set; } = AngleUnitType.Degree;
         public ImperialToMetricConversionType ImperialToMetricConversion { get; set; } = ImperialToMetricConversionType.InternationalFoot;

@@ -346,7 +346,14 @@ namespace Autodesk.AutoCAD.Runtime
                     sb.Append(Print(tv.Value)).Append(' ');
                 }
                 var r = sb.ToString().TrimEnd();
-                return items.Length > 0 && (LispDataType)items[0].TypeCode == LispDataType.ListBegin ? r : "(" + r + ")";
+                int depth = 0, end = -1;   // one list is printed as it is; several items make a list
+                for (int i = 0; i < items.Length && end < 0; i++)
+                {
+                    var t = (LispDataType)items[i].TypeCode;
+                    if (t == LispDataType.ListBegin) depth++;
+                    else if ((t == LispDataType.ListEnd || t == LispDataType.DottedPair) && --depth == 0) end = i;
+                }
+                return items.Length > 0 && (LispDataType)items[0].TypeCode == LispDataType.ListBegin && end == items.Length - 1 ? r : "(" + r + ")";
             }
         }
     }

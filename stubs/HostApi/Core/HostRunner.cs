@@ -332,13 +332,16 @@ namespace Autodesk.AutoCAD.Runtime
             static string PrintList(TypedValue[] items)
             {
                 var sb = new StringBuilder(); int last = 0;   // where the last atom starts: a dotted pair's dot goes before it
+                int depth = 0, tops = 0;                      // items at the top level: several make a list
                 foreach (var tv in items)
                 {
-                    switch ((LispDataType)tv.TypeCode)
+                    var t = (LispDataType)tv.TypeCode;
+                    if (depth == 0 && t != LispDataType.ListEnd && t != LispDataType.DottedPair) tops++;
+                    switch (t)
                     {
-                        case LispDataType.ListBegin: sb.Append("("); continue;
-                        case LispDataType.ListEnd: if (sb.Length > 0 && sb[sb.Length - 1] == ' ') sb.Length--; sb.Append(") "); continue;
-                        case LispDataType.DottedPair: if (sb.Length > 0 && sb[sb.Length - 1] == ' ') sb.Length--; sb.Insert(last, ". ").Append(") "); continue;
+                        case LispDataType.ListBegin: depth++; sb.Append("("); continue;
+                        case LispDataType.ListEnd: depth--; if (sb.Length > 0 && sb[sb.Length - 1] == ' ') sb.Length--; sb.Append(") "); continue;
+                        case LispDataType.DottedPair: depth--; if (sb.Length > 0 && sb[sb.Length - 1] == ' ') sb.Length--; sb.Insert(last, ". ").Append(") "); continue;
                         case LispDataType.T_atom: last = sb.Length; sb.Append("T "); continue;
                         case LispDataType.Nil: last = sb.Length; sb.Append("nil "); continue;
                     }
@@ -346,14 +349,7 @@ namespace Autodesk.AutoCAD.Runtime
                     sb.Append(Print(tv.Value)).Append(' ');
                 }
                 var r = sb.ToString().TrimEnd();
-                int depth = 0, end = -1;   // one list is printed as it is; several items make a list
-                for (int i = 0; i < items.Length && end < 0; i++)
-                {
-                    var t = (LispDataType)items[i].TypeCode;
-                    if (t == LispDataType.ListBegin) depth++;
-                    else if ((t == LispDataType.ListEnd || t == LispDataType.DottedPair) && --depth == 0) end = i;
-                }
-                return items.Length > 0 && (LispDataType)items[0].TypeCode == LispDataType.ListBegin && end == items.Length - 1 ? r : "(" + r + ")";
+                return tops == 1 && (LispDataType)items[0].TypeCode == LispDataType.ListBegin ? r : "(" + r + ")";
             }
         }
     }

@@ -3,6 +3,7 @@ Imports System.Xml.Linq
 Imports Autodesk.AutoCAD.ApplicationServices
 Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.EditorInput
+Imports Autodesk.AutoCAD.Geometry
 Imports Autodesk.AutoCAD.Runtime
 Imports Autodesk.Civil.ApplicationServices
 Imports Autodesk.Civil.DatabaseServices
@@ -275,12 +276,20 @@ Public Class JobTests
 
     <Fact>
     Public Sub FigureLabel_DrawsLabelsThenTogglesOff()
-        Open()
+        Dim db = Open().Database
+        Using tr = db.TransactionManager.StartTransaction()      ' a figure on an even slope: planar, not flat
+            Dim bt = CType(tr.GetObject(db.BlockTableId, OpenMode.ForRead), BlockTable)
+            Dim tilt As New SurveyFigure With {.Name = "TILT3"}
+            tilt.SetPoints(New Point3dCollection({New Point3d(0, 80, 5), New Point3d(10, 80, 8), New Point3d(20, 90, 6)}))
+            CType(tr.GetObject(bt(BlockTableRecord.ModelSpace), OpenMode.ForWrite), BlockTableRecord).AppendEntity(tilt)
+            tr.Commit()
+        End Using
         Run("BCFigureLabel")
         If Not FigureLabel.MyDrawOverrule.FigureLabelON Then Run("BCFigureLabel")
         FigureLabel.MyDrawOverrule.FigureLabelON_3DPoly = True
         Dim drawn = Autodesk.AutoCAD.GraphicsInterface.Display.Regen().Drawn.OfType(Of MText)().Select(Function(m) m.Contents).ToList()
         Assert.Contains(drawn, Function(c) c.Contains("EP1"))
+        Assert.Contains(drawn, Function(c) c.Contains("TILT3"))
         Assert.Contains(drawn, Function(c) c.StartsWith("{\Fromans;90°00'00"""))     ' the 3D polyline's own label: no figure name
         Run("BCFigureLabel")
         Assert.Empty(Autodesk.AutoCAD.GraphicsInterface.Display.Regen().Drawn)

@@ -450,7 +450,13 @@ namespace Autodesk.AECC.Interop.Land
             s.T.boundaries.Add(b); s.T.Invalidate();
             return new AeccSurfaceBoundary(b);
         }
-        public void Remove(object index, AeccDeleteDefinitionFromType from) { s.T.boundaries.RemoveAt(Convert.ToInt32(index)); s.T.Invalidate(); }
+        /// <summary>Removes the boundary from the surface; with the drawing in <paramref name="from"/> (1 or 3), its entity is erased too.</summary>
+        public void Remove(object index, AeccDeleteDefinitionFromType from)
+        {
+            var b = s.T.boundaries[Convert.ToInt32(index)];
+            s.T.boundaries.Remove(b); s.T.Invalidate();
+            if (((int)from & 1) != 0 && b.EntityId.IsValid && !b.EntityId.IsErased) b.EntityId.Database.objects[b.EntityId.h].Erase();
+        }
     }
 
     public partial class AeccSurfaceBoundary

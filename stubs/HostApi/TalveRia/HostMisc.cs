@@ -319,13 +319,13 @@ namespace Autodesk.Civil.DatabaseServices
 
     public partial class SurveyFigure
     {
-        /// <summary>The figure's line: a polyline at its elevation when the figure is flat, else a 3D polyline through its points.</summary>
+        /// <summary>The figure's line: a polyline at its first point's elevation when its points lie in one plane, else a 3D polyline through its points.</summary>
         public Autodesk.AutoCAD.DatabaseServices.Entity BaseCurve
         {
             get
             {
-                if (points.Count == 0 || points.Any(p => Math.Abs(p.Z - points[0].Z) > 1e-9))
-                    return new Polyline3d(Poly3dType.SimplePoly, new Point3dCollection(points.ToArray()), false);
+                var p3 = new Polyline3d(Poly3dType.SimplePoly, new Point3dCollection(points.ToArray()), false);
+                if (points.Count == 0 || !p3.IsPlanar) return p3;
                 var pl = new Polyline { Elevation = points[0].Z };
                 foreach (var p in points) pl.AddVertexAt(pl.NumberOfVertices, new Point2d(p.X, p.Y), 0, 0, 0);
                 return pl;

@@ -308,6 +308,7 @@ namespace SymeZo.LandXML
             set
             {
                 this.rotationAngleField = value;
+                this.rotationAngleFieldSpecified = true;
             }
         }
 

@@ -9,7 +9,7 @@ namespace SymeZo.LandXML
     [System.Xml.Serialization.XmlTypeAttribute(AnonymousType=true)]
     [System.Xml.Serialization.XmlRootAttribute(IsNullable=false)]
     [SymeZo.LandXMLEditorAttributes.IdProperties(new string[] {
-                "nntRef"})]
+                "mntRef"})]
     public class SurveyMonument : LandXmlElementBase
     {
         private string stateField;

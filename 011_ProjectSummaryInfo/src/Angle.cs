@@ -39,6 +39,10 @@ public class Angle
             case AngleUnit.Radians:
                 m_dAngle = ConvertAngle.toRadians(dAngle, kAngleUnit);
                 break;
+
+            case AngleUnit.Mils:
+                m_dAngle = ConvertAngle.toRadians(dAngle, kAngleUnit);
+                break;
         }
     }
     public double getAngleRadians()

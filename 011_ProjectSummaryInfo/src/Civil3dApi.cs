@@ -356,12 +356,12 @@ public class Civil3dApi
 				{
 					StyleBase sb = getStyle(scb, j);
 					PropertyInfo[] bottem = getStyleProperties(sb);
-					if (bottem.Length > 0) { alPropertyNames.Add(bottem[j]); }
+					if (bottem.Length > 0) { alPropertyNames.AddRange(bottem); }
 				}
 			}
 		}
 		catch (Exception e)
-		{ m_ts.Dispose(); }
+		{ System.Windows.Forms.MessageBox.Show(e.ToString()); }
 		m_ts.Dispose();
 		return alPropertyNames;
 	}
@@ -629,7 +629,8 @@ public class Civil3dApi
 	{
 		try
 		{
-			SvNetworks.FindItem(sNetwork);
+			m_oAeccSvNetwork = SvNetworks.FindItem(sNetwork);
+			m_sSvCurrentNetwork = m_oAeccSvNetwork.Name;
 			getTraverses();
 		}
 		catch (Autodesk.AutoCAD.Runtime.Exception e)
@@ -789,6 +790,7 @@ public class Civil3dApi
 				dir.Save();
 				break;
 			case AeccSurvey.AeccSurveyDirectionType.aeccSurveyDirectionTypeBearingNE:
+				dAz = dir.Direction;
 				newBearingFromRotationAngle(ref dir, dAz, dRotationAngle); dir.Save();
 				break;
 			case AeccSurvey.AeccSurveyDirectionType.aeccSurveyDirectionTypeBearingSE:
@@ -853,6 +855,7 @@ public class Civil3dApi
 					break;
 
 				case AeccSurvey.AeccSurveyAngleType.aeccSurveyAngleTypeBearingNE:
+					dAz = obs.Angle;
 					newObsBearingFromRotationAngle(ref obs, dAz, dRotationAngle);
 					break;
 				case AeccSurvey.AeccSurveyAngleType.aeccSurveyAngleTypeBearingSE:
@@ -1473,7 +1476,7 @@ public class Civil3dApi
 							try { sName = oUDP.Name; }
 							catch (Exception e) { }
 							try { sValue = oAeccParcel.GetUserDefinedPropertyValue(oUDP).ToString(); }
-							catch (Exception e) { }
+							catch (Exception e) { sValue = ""; }
 							try { sDescription = oUDP.Description; }
 							catch (Exception e) { }
 							try { sFieldType = oUDP.PropertyFieldType.ToString(); }
@@ -1576,7 +1579,7 @@ public class Civil3dApi
 			}
 		}
 		catch (Exception ex)
-		{ }
+		{ MessageBox.Show(ex.ToString()); }
 	}
 
 	public void TEST_getParcelSegmentLabels()

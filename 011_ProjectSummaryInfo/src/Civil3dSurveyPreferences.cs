@@ -27,7 +27,7 @@ public class Civil3dSurveyPreferences
     private string getSurveyVersion(string profile)
     {
         int i = 80;
-        while ((i < 1000) && ((string)Registry.GetValue(profile + i.ToString().Trim(), "SdbSettingsPath", "xx") != "xx"))
+        while ((i < 1000) && (((string)Registry.GetValue(profile + i.ToString().Trim(), "SdbSettingsPath", "xx") ?? "xx") == "xx"))
         {
             i++;
         }

@@ -21,7 +21,7 @@ public sealed class ConvertAngle
         {
             case AngleUnit.DegreesMinutesSeconds:
                 int i1 = (int)dAngle;
-                int i2 = (int)((dAngle - i1) * 100);
+                int i2 = (int)Math.Round((dAngle - i1) * 100, 9);
                 double dTmp = 10000 * (dAngle - i1 - (i2 / 100.00));
                 double d2 = i2 / 60.00;
                 double d3 = dTmp / 3600.00;

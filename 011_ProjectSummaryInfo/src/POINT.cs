@@ -342,7 +342,6 @@ public class SurveyPoint
             return m_UDPs;
         }
         set {
-            m_UDPs.Clear();
             m_UDPs = value;
         }
     }

@@ -589,6 +589,11 @@ namespace ProjectSummaryInfo
             set
             {
                 m_parcels = value;
+                if (m_xeParcels == null)
+                {
+                    m_xeParcels = xml.OwnerDocument.CreateElement("Parcels");
+                    xml.AppendChild(m_xeParcels);
+                }
                 XmlElement xeCollection = m_xeParcels;
                 List<ParcelInfo> myCollection = m_parcels;
                 xeCollection.SetAttribute("Count", myCollection.Count.ToString());
@@ -606,6 +611,11 @@ namespace ProjectSummaryInfo
             set
             {
                 m_featurelines = value;
+                if (m_xeFeatureLines == null)
+                {
+                    m_xeFeatureLines = xml.OwnerDocument.CreateElement("FeatureLines");
+                    xml.AppendChild(m_xeFeatureLines);
+                }
                 XmlElement xeCollection = m_xeFeatureLines;
                 List<FeatureLineInfo> myCollection = m_featurelines;
                 xeCollection.SetAttribute("Count", myCollection.Count.ToString());

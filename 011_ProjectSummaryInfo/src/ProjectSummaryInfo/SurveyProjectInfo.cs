@@ -60,24 +60,26 @@ namespace ProjectSummaryInfo
                 m_docCur = m_dm.MdiActiveDocument;
                 m_dbCur = m_docCur.Database;
 
-                m_docCur.LockDocument();
-
-                
-                m_svDoc = m_c3d.pSvDoc;
-                
-
-                if (m_svDoc.CurrentProject != null)
+                using (m_docCur.LockDocument())
                 {
-                    m_svCurProj = m_svDoc.CurrentProject;
-                    m_sdbCur = new SurveyDatabase(ref xmlDoc, m_svCurProj.Name, m_svCurProj.Path);
-                    m_sdbCur.SvDoc = m_svDoc;
-                    m_sdbCur.SvProj = m_svCurProj;
 
-                    m_sdbCur.getUnitInfo();
+                
+                    m_svDoc = m_c3d.pSvDoc;
+                
+
+                    if (m_svDoc.CurrentProject != null)
+                    {
+                        m_svCurProj = m_svDoc.CurrentProject;
+                        m_sdbCur = new SurveyDatabase(ref xmlDoc, m_svCurProj.Name, m_svCurProj.Path);
+                        m_sdbCur.SvDoc = m_svDoc;
+                        m_sdbCur.SvProj = m_svCurProj;
+
+                        m_sdbCur.getUnitInfo();
+                    }
+
+                    m_dwgCur = new Drawing(ref xmlDoc);
+                    m_dwgCur.getUnitInfo();
                 }
-
-                m_dwgCur = new Drawing(ref xmlDoc);
-                m_dwgCur.getUnitInfo();
             }
             catch (Exception ex)
             {

@@ -111,6 +111,11 @@ namespace RallaZo
 
             int currentLineIndex = 1;
             ResetLog();
+            lock (_FigurePointsThreadLock)
+            {
+                _FigurePoints.Clear();
+                _FigureData.Clear();
+            }
             _AddValueArgs = new LandXmlUtilities.AddValueArgs();
             _AddValueArgs.SetAddPointToFigureMethod(AddPointToFigure);
             _AddValueArgs.SetGetPointDescriptionFeaturePropertyElementMethod(GetPointDescriptionFeaturePropertyElement);

@@ -371,7 +371,7 @@ namespace RallaZo
                                         {
                                             try
                                             {
-                                                fromStation = Convert.ToDouble(figData);
+                                                fromStation = Convert.ToDouble(figData, System.Globalization.CultureInfo.InvariantCulture);
                                             }
                                             catch (Exception)
                                             {

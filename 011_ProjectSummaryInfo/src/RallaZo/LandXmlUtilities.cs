@@ -146,7 +146,7 @@ namespace RallaZo
           
           if (pi != null && element != null)
           {
-            Object tc = Convert.ChangeType(value.Trim(), pi.PropertyType);
+            Object tc = Convert.ChangeType(value.Trim(), pi.PropertyType, System.Globalization.CultureInfo.InvariantCulture);
             pi.SetValue(element, tc, null);
           }
           else

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
 
 namespace RallaZo.Utilities
@@ -39,7 +40,7 @@ namespace RallaZo.Utilities
             double resultValue = double.NaN;
             double temp = double.NaN;
 
-            if (double.TryParse(value, out temp))
+            if (double.TryParse(value, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out temp))
             {
                 resultValue = temp;
             }

@@ -1,4 +1,5 @@
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
 
 namespace RallaZo.Utilities
@@ -35,7 +36,7 @@ namespace RallaZo.Utilities
         public static double ConvertToDouble(string value) {
             var result = double.NaN;
             double dblResult;
-            if (double.TryParse(value, out dblResult)) result = dblResult;
+            if (double.TryParse(value, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out dblResult)) result = dblResult;
             return result;
         }
 

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
 
 
@@ -45,7 +46,7 @@ namespace RallaZo.Utilities
 			double val = double.NaN;
 			
 			double val2 = double.NaN;
-			if (double.TryParse(value, out val2))
+			if (double.TryParse(value, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out val2))
 				val = val2;
 
 			return val;

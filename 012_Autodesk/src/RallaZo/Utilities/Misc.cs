@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
 
 namespace RallaZo.Utilities
@@ -49,7 +50,7 @@ namespace RallaZo.Utilities
             Double dReturn = Double.NaN;
 
             Double dTemp = Double.NaN;
-            if (Double.TryParse(value, out dTemp))
+            if (Double.TryParse(value, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out dTemp))
                 dReturn = dTemp;
             return dReturn;
         }

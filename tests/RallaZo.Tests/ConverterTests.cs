@@ -1,6 +1,8 @@
 using System;
+using System.Globalization;
 using System.IO;
 using System.Linq;
+using System.Threading;
 using System.Xml.Linq;
 using RallaZo.Mts;
 using RallaZo.Txt;
@@ -98,6 +100,32 @@ namespace RallaZo.Tests
                 var points = Points(XDocument.Load(Convert(new TxtFileConverter(), text, "txt", 4)));
                 Assert.Equal(new[] { "1", "2" }, points.Select(p => (string)p.Attribute("name")));
                 Assert.Equal("1000 2000 10", points[0].Value);
+            }
+        }
+
+        [Fact]
+        public void Txt_SameConverterTwice_WritesOnlyTheSecondFilesFigures()
+        {
+            var converter = new TxtFileConverter();
+            Convert(converter, Txt, "txt", 0);
+            var doc = XDocument.Load(Convert(converter, "PointName,Northing,Easting,Elevation,Description\n1,500,600,1,TR1\n2,510,605,2,TR1\n", "txt", 0));
+            Assert.Equal("TR1", (string)doc.Descendants(Lx + "PlanFeature").Single().Attribute("name"));
+            Assert.Contains("Figures:  1", File.ReadAllText(Path.Combine(_dir, "survey.log")));
+        }
+
+        [Fact]
+        public void Txt_CommaDecimalLocale_ReadsPeriodDecimals()
+        {
+            CultureInfo defaultCulture = CultureInfo.DefaultThreadCurrentCulture, culture = Thread.CurrentThread.CurrentCulture;
+            CultureInfo.DefaultThreadCurrentCulture = Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
+            try
+            {
+                Assert.Equal("1000.5 2000.25 10", Points(XDocument.Load(Convert(new TxtFileConverter(), Txt, "txt", 0)))[0].Value);
+            }
+            finally
+            {
+                CultureInfo.DefaultThreadCurrentCulture = defaultCulture;
+                Thread.CurrentThread.CurrentCulture = culture;
             }
         }
 

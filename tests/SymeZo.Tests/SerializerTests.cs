@@ -25,7 +25,7 @@ namespace SymeZo.Tests
             var figures = new PlanFeatures { name = "Survey" };
             figures.AddPlanFeature(figure);
             var metric = new Metric { linearUnit = metLinear.meter, areaUnit = metArea.squareMeter };
-            var root = new LandXML.LandXML { version = "1.2", date = "2026-01-02", time = "03:04:05", Items = new LandXmlElementBase[] { new Application { name = "test" }, new Units { Item = metric }, points, figures } };
+            var root = new LandXML.LandXML { version = "1.2", date = "2026-01-02", time = "03:04:05", Items = new LandXmlElementBase[] { new Application { name = "test" }, new Units { Item = metric }, new CoordinateSystem { name = "grid", rotationAngle = 1.5 }, points, figures } };
 
             string file = Path.GetTempFileName();
             Serializer.Serialize(file, root, LandXmlVersionInfo.VersionIdEnum.OnePointTwo);
@@ -39,6 +39,7 @@ namespace SymeZo.Tests
 
             Assert.Equal("1.2", read.version);
             Assert.Equal(metLinear.meter, ((Metric)read.Items.OfType<Units>().Single().Item).linearUnit);
+            Assert.Equal(1.5, read.Items.OfType<CoordinateSystem>().Single().rotationAngle);
             var readPoints = read.Items.OfType<CgPoints>().Single().Items;
             var cgp = readPoints.OfType<CgPoint>().ToArray();
             Assert.Equal(new[] { "EP1", "EP2" }, cgp.Select(p => p.name));

@@ -19,7 +19,7 @@ namespace System.Runtime.CompilerServices
 
 namespace Autodesk.AECC.Interop.UiSurvey
 {
-    internal static class Part009Registration
+    internal static class SurveyApplicationRegistration
     {
         /// <summary>Hands out the survey application to AcadApplication.GetInterfaceObject("AeccXUiSurvey.AeccSurveyApplication[.version]").</summary>
         [ModuleInitializer]

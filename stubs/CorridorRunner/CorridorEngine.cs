@@ -89,13 +89,12 @@ namespace CorridorRunner
 
         public CorridorState NewState(CorridorMode mode, double station, double offset, double elevation)
         {
-            var cs = new CorridorState
+            return new CorridorState
             {
                 Mode = mode, CurrentStation = station, CurrentOffset = offset, CurrentElevation = elevation,
                 CurrentRegionStartStation = RegionStart, CurrentRegionEndStation = RegionEnd,
                 CurrentAlignmentId = mode == CorridorMode.Layout ? ObjectId.Null : AlignmentId
             };
-            return cs;
         }
 
         /// <summary>Fills the state with the subassembly's defaults, the given values and targets, and has it draw.</summary>

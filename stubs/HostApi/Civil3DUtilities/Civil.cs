@@ -37,7 +37,7 @@ namespace Autodesk.Civil.DatabaseServices
     {
         internal List<Point3d> points = new List<Point3d>();
         public Point3dCollection GetPoints(Autodesk.Civil.FeatureLinePointType type) => new Point3dCollection(points.ToArray());
-        public void AddPoints(Point3dCollection pts) { points.AddRange(pts.Cast<Point3d>()); }
+        public void AddPoints(Point3dCollection pts) { points.AddRange(pts); }
         internal override IEnumerable<Point3d> Outline() => points;
     }
 

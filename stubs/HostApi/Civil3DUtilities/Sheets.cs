@@ -60,11 +60,11 @@ namespace ACSMCOMPONENTS20Lib
             int i = items.FindIndex(p => p.Key == name);
             if (i >= 0) items[i] = new KeyValuePair<string, AcSmCustomPropertyValue>(name, value); else items.Add(new KeyValuePair<string, AcSmCustomPropertyValue>(name, value));
         }
-        public IAcSmEnumProperty GetPropertyEnumerator() => new Enum(items.ToList());
-        class Enum : IAcSmEnumProperty
+        public IAcSmEnumProperty GetPropertyEnumerator() => new PropertyEnum(items.ToList());
+        class PropertyEnum : IAcSmEnumProperty
         {
             readonly List<KeyValuePair<string, AcSmCustomPropertyValue>> l; int i;
-            public Enum(List<KeyValuePair<string, AcSmCustomPropertyValue>> l) { this.l = l; }
+            public PropertyEnum(List<KeyValuePair<string, AcSmCustomPropertyValue>> l) { this.l = l; }
             /// <summary>The next property; an empty name and no value after the last.</summary>
             public void Next(out string propName, out AcSmCustomPropertyValue value)
             {
@@ -122,8 +122,7 @@ namespace ACSMCOMPONENTS20Lib
         internal AcSmDatabase(string file)
         {
             this.file = Path.GetFullPath(file);
-            var root = XDocument.Load(file).Root;
-            Read(root, sheetSet);
+            Read(XDocument.Load(file).Root, sheetSet);
         }
         void Read(XElement e, AcSmSubset into)
         {

@@ -108,7 +108,7 @@ namespace Autodesk.AECC.Interop.Survey
             if (project == null) { Console.WriteLine("Warning: no survey database is open for edit; figure " + fig.Name + " not updated."); return; }
             var f = project.Figures.FirstOrDefault(x => x.DrawingHandle == h);
             if (f == null) { Console.WriteLine("Warning: figure " + fig.Name + " is not in survey database " + project.Name + "."); return; }
-            f.Name = fig.Name; f.Description = fig.Description; f.Points = fig.GetPoints().Cast<Point3d>().ToList();
+            f.Name = fig.Name; f.Description = fig.Description; f.Points = fig.GetPoints().ToList();
             project.Save();
             Console.WriteLine("Figure " + fig.Name + " updated in survey database " + project.Name + ".");
         }

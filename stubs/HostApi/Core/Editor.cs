@@ -584,8 +584,7 @@ namespace Autodesk.AutoCAD.EditorInput
         public void Command(params object[] parameters)
         {
             if (parameters == null || parameters.Length == 0) return;
-            var items = parameters.Skip(1).Select(ToInput).ToList();
-            HostInput.PushFront(items);
+            HostInput.PushFront(parameters.Skip(1).Select(ToInput).ToList());
             HostRunner.Execute(ToInput(parameters[0]));
         }
         public System.Threading.Tasks.Task CommandAsync(params object[] parameters) { Command(parameters); return System.Threading.Tasks.Task.FromResult(0); }

@@ -29,8 +29,7 @@ namespace Autodesk.AutoCAD.Runtime
         {
             source = new BlockingCollection<string>();
             ended = false;
-            var t = new Thread(() => { string l; while ((l = reader.ReadLine()) != null) source.Add(l); source.CompleteAdding(); }) { IsBackground = true };
-            t.Start();
+            new Thread(() => { string l; while ((l = reader.ReadLine()) != null) source.Add(l); source.CompleteAdding(); }) { IsBackground = true }.Start();
         }
 
         /// <summary>Adds lines to the input (tests and scripts).</summary>

@@ -89,7 +89,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal List<ObjectId> entities = new List<ObjectId>();
         public Point3d Origin { get; set; }
         public string Comments { get; set; } = "";
-        public bool IsLayout => Name.StartsWith("*Model_Space", StringComparison.OrdinalIgnoreCase) || Name.StartsWith("*Paper_Space", StringComparison.OrdinalIgnoreCase);
+        public bool IsLayout => Name.StartsWith(ModelSpace, StringComparison.OrdinalIgnoreCase) || Name.StartsWith(PaperSpace, StringComparison.OrdinalIgnoreCase);
         public bool IsAnonymous => Name.StartsWith("*") && !IsLayout;
         public bool IsFromExternalReference => false;
         public bool HasAttributeDefinitions => false;

@@ -42,8 +42,7 @@ namespace Autodesk.AutoCAD.ApplicationServices
 
         public IConfigurationSection OpenCurrentProfile()
         {
-            string current = EnsureCurrentProfile();
-            return new RegistryConfigurationSection(Registry.CurrentUser.CreateSubKey(ProfilesKeyPath + @"\" + current));
+            return new RegistryConfigurationSection(Registry.CurrentUser.CreateSubKey(ProfilesKeyPath + @"\" + EnsureCurrentProfile()));
         }
     }
 

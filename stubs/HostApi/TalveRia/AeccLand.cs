@@ -357,7 +357,7 @@ namespace Autodesk.AECC.Interop.Land
         public double FindElevationAtXY(double x, double y) => S.FindElevationAtXY(x, y);
         /// <summary>Points along the line from x1,y1 to x2,y2, as a flat x,y,z list.</summary>
         public object SampleElevations(double x1, double y1, double x2, double y2)
-            => S.SampleElevations(new Point3d(x1, y1, 0), new Point3d(x2, y2, 0)).Cast<Point3d>().SelectMany(p => new[] { p.X, p.Y, p.Z }).ToArray();
+            => S.SampleElevations(new Point3d(x1, y1, 0), new Point3d(x2, y2, 0)).SelectMany(p => new[] { p.X, p.Y, p.Z }).ToArray();
         public AeccSurfaceStatistics Statistics => new AeccSurfaceStatistics(S);
     }
 
@@ -492,8 +492,8 @@ namespace Autodesk.AECC.Interop.Land
         public string GetStationStringWithEquations(double station)
         {
             var neg = station < 0; station = Math.Abs(Math.Round(station, 2));
-            int hundreds = (int)Math.Floor(station / 1000); double rest = station - hundreds * 1000;
-            return (neg ? "-" : "") + hundreds + "+" + rest.ToString("000.00", System.Globalization.CultureInfo.InvariantCulture);
+            int thousands = (int)Math.Floor(station / 1000); double rest = station - thousands * 1000;
+            return (neg ? "-" : "") + thousands + "+" + rest.ToString("000.00", System.Globalization.CultureInfo.InvariantCulture);
         }
         /// <summary>A new lightweight polyline along the alignment.</summary>
         public AcadLWPolyline GetLWPolyline()

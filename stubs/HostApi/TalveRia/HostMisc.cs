@@ -183,7 +183,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     if (x == null) continue;
                     var t = s1.Length == 0 ? 0 : s1.StartPoint.GetDistanceTo(x[0]) / s1.Length;
                     var q = new Point3d(x[0].X, x[0].Y, a[i].Z + (a[i + 1].Z - a[i].Z) * t);
-                    if (!points.Cast<Point3d>().Any(p => p.DistanceTo(q) < 1e-9)) points.Add(q);
+                    if (!points.Any(p => p.DistanceTo(q) < 1e-9)) points.Add(q);
                 }
         }
     }

@@ -132,7 +132,7 @@ namespace Autodesk.Civil.DatabaseServices
     {
         internal List<Point3d> points = new List<Point3d>();
         public Point3dCollection GetPoints() => new Point3dCollection(points.ToArray());
-        public void SetPoints(Point3dCollection pts) { points = pts.Cast<Point3d>().ToList(); }
+        public void SetPoints(Point3dCollection pts) { points = pts.ToList(); }
         internal override IEnumerable<Point3d> Outline() => points;
     }
 }

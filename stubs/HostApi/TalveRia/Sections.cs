@@ -87,7 +87,7 @@ namespace Autodesk.Civil.DatabaseServices
         public SectionViewGroupCollection SectionViewGroups => new SectionViewGroupCollection(this);
         internal SampleLineGroup Touch() { db?.TransactionManager.TopTransaction?.Touch(this); return this; }
 
-        /// <summary>Adds a sampled surface (at the end) and makes its sections.</summary>
+        /// <summary>Adds a sampled surface (at the end); CreateSectionsAtSampleLines makes its sections.</summary>
         internal SectionSourceData AddSource(ObjectId surfaceId, ObjectId styleId)
         {
             Touch();

@@ -697,20 +697,20 @@ public class Civil3dApi
 		{
 			// decimal degrees
 			case AeccSurvey.AeccSurveyAngleUnit.aeccSurveyAngleUnitDecimalDegree:
-				dAngle = ConvertAngle.toRadians(dAngle, 1);
+				dAngle = ConvertAngle.toRadians(dAngle, AngleUnit.DecimalDegrees);
 				break;
 
 			// degrees - minutes - seconds
 			case AeccSurvey.AeccSurveyAngleUnit.aeccSurveyAngleUnitDegreeDMS:
-				dAngle = ConvertAngle.toRadians(dAngle, 2);
+				dAngle = ConvertAngle.toRadians(dAngle, AngleUnit.DegreesMinutesSeconds);
 				break;
 			// grads
 			case AeccSurvey.AeccSurveyAngleUnit.aeccSurveyAngleUnitGrads:
-				dAngle = ConvertAngle.toRadians(dAngle, 3);
+				dAngle = ConvertAngle.toRadians(dAngle, AngleUnit.Gradians);
 				break;
 			//mils
 			case AeccSurvey.AeccSurveyAngleUnit.aeccSurveyAngleUnitMils:
-				dAngle = ConvertAngle.toRadians(dAngle, 4);
+				dAngle = ConvertAngle.toRadians(dAngle, AngleUnit.Mils);
 				break;
 			//radians
 			case AeccSurvey.AeccSurveyAngleUnit.aeccSurveyAngleUnitRadians:
@@ -728,20 +728,20 @@ public class Civil3dApi
 		{
 			// decimal degrees
 			case AeccSurvey.AeccSurveyAngleUnit.aeccSurveyAngleUnitDecimalDegree:
-				dAngle = ConvertAngle.toDecimalDegrees(dAngle, 0);
+				dAngle = ConvertAngle.toDecimalDegrees(dAngle, AngleUnit.Radians);
 				break;
 
 			// degrees - minutes - seconds
 			case AeccSurvey.AeccSurveyAngleUnit.aeccSurveyAngleUnitDegreeDMS:
-				dAngle = ConvertAngle.toDegreesMinutesSeconds(dAngle, 0);
+				dAngle = ConvertAngle.toDegreesMinutesSeconds(dAngle, AngleUnit.Radians);
 				break;
 			// grads
 			case AeccSurvey.AeccSurveyAngleUnit.aeccSurveyAngleUnitGrads:
-				dAngle = ConvertAngle.toGradians(dAngle, 0);
+				dAngle = ConvertAngle.toGradians(dAngle, AngleUnit.Radians);
 				break;
 			//mils
 			case AeccSurvey.AeccSurveyAngleUnit.aeccSurveyAngleUnitMils:
-				dAngle = ConvertAngle.toMils(dAngle, 0);
+				dAngle = ConvertAngle.toMils(dAngle, AngleUnit.Radians);
 				break;
 			//radians
 			case AeccSurvey.AeccSurveyAngleUnit.aeccSurveyAngleUnitRadians:
@@ -759,22 +759,22 @@ public class Civil3dApi
 		{
 			// decimal degrees
 			case AeccSurvey.AeccSurveyAngleUnit.aeccSurveyAngleUnitDecimalDegree:
-				return 1;
+				return AngleUnit.DecimalDegrees;
 
 			// degrees - minutes - seconds
 			case AeccSurvey.AeccSurveyAngleUnit.aeccSurveyAngleUnitDegreeDMS:
-				return 2;
+				return AngleUnit.DegreesMinutesSeconds;
 			// grads
 			case AeccSurvey.AeccSurveyAngleUnit.aeccSurveyAngleUnitGrads:
-				return 3;
+				return AngleUnit.Gradians;
 			//mils
 			case AeccSurvey.AeccSurveyAngleUnit.aeccSurveyAngleUnitMils:
-				return 4;
+				return AngleUnit.Mils;
 			//radians
 			case AeccSurvey.AeccSurveyAngleUnit.aeccSurveyAngleUnitRadians:
-				return 0;
+				return AngleUnit.Radians;
 			default:
-				return 0;
+				return AngleUnit.Radians;
 		}
 	}
 

@@ -50,7 +50,7 @@ public sealed class ConvertDistance
                 break;
 
             case DistanceUnit.InternationalFoot:
-                dDistance = dDistance * 0.3048 * Constants.InchesPerMeter / 12.00;
+                dDistance = dDistance * Constants.MeterPerInternationalFoot * Constants.InchesPerMeter / 12.00;
                 break;
 
             case DistanceUnit.None:

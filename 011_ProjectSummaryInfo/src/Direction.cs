@@ -26,7 +26,7 @@ public class Direction
         m_iToNumber = 0;
         m_sAtName = "";
         m_sToName = "";
-        m_dDirection = -1e+20;      // direction in Radian
+        m_dDirection = SurveyConstants.kNullValue;      // direction in Radian
         m_iDirectionType = DirectionType.kAzimuth;  // dirction type
     }
     public void setAtNumber(uint iAtNumber)

@@ -244,7 +244,7 @@ namespace RallaZo.Txt
 
         protected override void ProcessDataElementImplement(object state)
         {
-            int liNbr = -3;
+            int liNbr = _UnknownLocationLogIndex;
 
             try
             {

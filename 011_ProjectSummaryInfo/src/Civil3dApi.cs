@@ -355,8 +355,8 @@ public class Civil3dApi
 				for (int j = 0; j < scb.Count; j++)
 				{
 					StyleBase sb = getStyle(scb, j);
-					PropertyInfo[] bottem = getStyleProperties(sb);
-					if (bottem.Length > 0) { alPropertyNames.AddRange(bottem); }
+					PropertyInfo[] styleProperties = getStyleProperties(sb);
+					if (styleProperties.Length > 0) { alPropertyNames.AddRange(styleProperties); }
 				}
 			}
 		}

@@ -1098,22 +1098,22 @@ namespace ProjectSummaryInfo
                 int du = (int)m_cvDoc.Settings.DrawingSettings.UnitZoneSettings.DrawingUnits;                
                 int au = (int)m_cvDoc.Settings.DrawingSettings.UnitZoneSettings.AngularUnits;                
                 int i2m = (int)m_cvDoc.Settings.DrawingSettings.UnitZoneSettings.ImperialToMetricConversion;                
-                int anglebasius = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.Angle.Unit.Value;
-                int distancebasius = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.Distance.Unit.Value;
-                int areabasius = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.Area.Unit.Value;
-                int coordbasius = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.Coordinate.Unit.Value;
-                int timebasius = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.Time.Unit.Value;
-                int dimensionbasius = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.Dimension.Unit.Value;
-                int elevationbasius = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.Elevation.Unit.Value;
-                int volumebasius = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.Volume.Unit.Value;
-                int speedbasius = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.Speed.Unit.Value;
-                int latlongbasius = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.LatLong.Unit.Value;
-                int stationbasius = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.Station.Unit.Value;
-                int accelerationbasius = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.Acceleration.Unit.Value;
-                int pressurebaseius = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.Pressure.Unit.Value;
-                int directionbasius = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.Direction.Unit.Value;
-                int directionmeasurebasius = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.Direction.MeasurementType.Value;
-                switch (directionmeasurebasius)
+                int angleUnitValue = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.Angle.Unit.Value;
+                int distanceUnitValue = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.Distance.Unit.Value;
+                int areaUnitValue = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.Area.Unit.Value;
+                int coordinateUnitValue = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.Coordinate.Unit.Value;
+                int timeUnitValue = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.Time.Unit.Value;
+                int dimensionUnitValue = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.Dimension.Unit.Value;
+                int elevationUnitValue = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.Elevation.Unit.Value;
+                int volumeUnitValue = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.Volume.Unit.Value;
+                int speedUnitValue = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.Speed.Unit.Value;
+                int latLongUnitValue = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.LatLong.Unit.Value;
+                int stationUnitValue = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.Station.Unit.Value;
+                int accelerationUnitValue = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.Acceleration.Unit.Value;
+                int pressureUnitValue = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.Pressure.Unit.Value;
+                int directionUnitValue = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.Direction.Unit.Value;
+                int directionMeasurementValue = (int)m_cvDoc.Settings.DrawingSettings.AmbientSettings.Direction.MeasurementType.Value;
+                switch (directionMeasurementValue)
                 {
                     case 2785:
                         this.DirectionMeasurementType = "Bearings";
@@ -1125,7 +1125,7 @@ namespace ProjectSummaryInfo
                         this.DirectionMeasurementType = "Sourth Azimuth";
                         break;
                 }
-                switch (directionbasius)
+                switch (directionUnitValue)
                 {
                     case 179:
                         this.DirectionUnit = "degree";
@@ -1137,7 +1137,7 @@ namespace ProjectSummaryInfo
                         this.DirectionUnit = "radian";
                         break;
                 }
-                switch (pressurebaseius)
+                switch (pressureUnitValue)
                 {
                     case 240:
                         this.PressureUnit = "kilopascal";
@@ -1155,7 +1155,7 @@ namespace ProjectSummaryInfo
                         this.PressureUnit = "bar";
                         break;
                 }
-                switch (accelerationbasius)
+                switch (accelerationUnitValue)
                 {
                     case 203:
                         this.AccelerationUnit = "foot/sec.^2";
@@ -1164,7 +1164,7 @@ namespace ProjectSummaryInfo
                         this.AccelerationUnit = "meter/sec.^2";
                         break;
                 }
-                switch (stationbasius)
+                switch (stationUnitValue)
                 {
                     case 24:
                         this.StationUnit = "centimeter";
@@ -1194,7 +1194,7 @@ namespace ProjectSummaryInfo
                         this.StationUnit = "yard";
                         break;
                 }
-                switch (latlongbasius)
+                switch (latLongUnitValue)
                 {
                     case 179:
                         this.LatLongUnit = "degree";
@@ -1206,7 +1206,7 @@ namespace ProjectSummaryInfo
                         this.LatLongUnit = "radian";
                         break;
                 }
-                switch (volumebasius)
+                switch (volumeUnitValue)
                 {
                     case 130:
                         this.VolumeUnit = "cubic foot";
@@ -1218,7 +1218,7 @@ namespace ProjectSummaryInfo
                         this.VolumeUnit = "cubic yard";
                         break;
                 }
-                switch (elevationbasius)
+                switch (elevationUnitValue)
                 {
                     case 24:
                         this.ElevationUnit = "centimeter";
@@ -1248,7 +1248,7 @@ namespace ProjectSummaryInfo
                         this.ElevationUnit = "yard";
                         break;
                 }
-                switch (dimensionbasius)
+                switch (dimensionUnitValue)
                 {
                     case 24:
                         this.DimensionUnit = "centimeter";
@@ -1278,7 +1278,7 @@ namespace ProjectSummaryInfo
                         this.DimensionUnit = "yard";
                         break;
                 }
-                switch (timebasius)
+                switch (timeUnitValue)
                 {
                     case 303:
                         this.TimeUnit = "day";
@@ -1296,7 +1296,7 @@ namespace ProjectSummaryInfo
                         this.TimeUnit = "year";
                         break;
                 }
-                switch (coordbasius)
+                switch (coordinateUnitValue)
                 {
                     case 24:
                         this.CoordinateUnit = "centimeter";
@@ -1326,7 +1326,7 @@ namespace ProjectSummaryInfo
                         this.CoordinateUnit = "yard";
                         break;
                 }
-                switch (areabasius)
+                switch (areaUnitValue)
                 {
                     case 57:
                         this.AreaUnit = "acre";
@@ -1350,7 +1350,7 @@ namespace ProjectSummaryInfo
                         this.AreaUnit = "square yard";
                         break;
                 }
-                switch (distancebasius)
+                switch (distanceUnitValue)
                 {
                     case 24:
                         this.DistanceUnit = "centimeter";
@@ -1380,7 +1380,7 @@ namespace ProjectSummaryInfo
                         this.DistanceUnit = "yard";
                         break;
                 }
-                switch (anglebasius)
+                switch (angleUnitValue)
                 {
                     case 179:
                         this.AngleUnit = "degree";

@@ -1474,29 +1474,29 @@ namespace RallaZo.UI
             string sDelimeter = m_txtDelimeter.Text;
             string sName = string.Empty;
             int iInt = 1;
-            bool bUseSuffix = false;
+            bool bUsePrefix = false;
             bool bUseInt = false;
 
             switch (m_iRenameOption)
             {
                 case ((int)RenameOption.UsePrefixInteger):
                     sName = iInt.ToString() + sDelimeter;
-                    bUseSuffix = true;
+                    bUsePrefix = true;
                     bUseInt = true;
                     break;
                 case ((int)RenameOption.UsePrefixString):
                     sName = sPrefix_Suffix + sDelimeter;
-                    bUseSuffix = true;
+                    bUsePrefix = true;
                     bUseInt = false;
                     break;
                 case ((int)RenameOption.UseSuffixInteger):
                     sName = sDelimeter + iInt.ToString();
-                    bUseSuffix = false;
+                    bUsePrefix = false;
                     bUseInt = true;
                     break;
                 case ((int)RenameOption.UseSuffixString):
                     sName = sDelimeter + sPrefix_Suffix;
-                    bUseSuffix = false;
+                    bUsePrefix = false;
                     bUseInt = false;
                     break;
             }
@@ -1510,7 +1510,7 @@ namespace RallaZo.UI
                     foreach (string key in keys)
                     {
                         string sNewName = string.Empty;
-                        if (bUseSuffix && bUseInt != false)
+                        if (bUsePrefix && bUseInt != false)
                         {
                             sNewName = sName + m_niDuplicatePoints[key].Name;
                             if (!curSdb.PointNames.ContainsValue(sNewName))
@@ -1519,7 +1519,7 @@ namespace RallaZo.UI
                                 appendLogFile(String.Format(sInfo_CgPointName, m_niDuplicatePoints[key].Name, sNewName));
                             }
                         }
-                        else if (bUseSuffix == false)
+                        else if (bUsePrefix == false)
                         {
                             if (bUseInt)
                             {
@@ -1531,7 +1531,7 @@ namespace RallaZo.UI
                                 }
                             }
                         }
-                        if (bUseSuffix && bUseInt == false)
+                        if (bUsePrefix && bUseInt == false)
                         {
                             sNewName = sName + m_niDuplicatePoints[key].Name;
                             if (!curSdb.PointNames.ContainsValue(sNewName))
@@ -1540,7 +1540,7 @@ namespace RallaZo.UI
                                 appendLogFile(String.Format(sInfo_CgPointName, m_niDuplicatePoints[key].Name, sNewName));
                             }
                         }
-                        else if (bUseSuffix == false && bUseInt == false)
+                        else if (bUsePrefix == false && bUseInt == false)
                         {
                             sNewName = m_niDuplicatePoints[key].Name + sName;
                             if (!curSdb.PointNames.ContainsValue(sNewName))
@@ -1559,7 +1559,7 @@ namespace RallaZo.UI
                     foreach (string key in keys)
                     {
                         string sNewName = string.Empty;
-                        if (bUseSuffix && bUseInt != false)
+                        if (bUsePrefix && bUseInt != false)
                         {
                             sNewName = sName + m_niDuplicateFigures[key].Name;
                             if (!curSdb.FigureNames.ContainsValue(sNewName))
@@ -1568,7 +1568,7 @@ namespace RallaZo.UI
                                 appendLogFile(String.Format(sInfo_PlanFeatureName, m_niDuplicateFigures[key].Name, sNewName));
                             }
                         }
-                        else if (bUseSuffix == false)
+                        else if (bUsePrefix == false)
                         {
                             if (bUseInt)
                             {
@@ -1580,7 +1580,7 @@ namespace RallaZo.UI
                                 }
                             }
                         }
-                        if (bUseSuffix && bUseInt == false)
+                        if (bUsePrefix && bUseInt == false)
                         {
                             sNewName = sName + m_niDuplicateFigures[key].Name;
                             if (!curSdb.FigureNames.ContainsValue(sNewName))
@@ -1589,7 +1589,7 @@ namespace RallaZo.UI
                                 appendLogFile(String.Format(sInfo_PlanFeatureName, m_niDuplicateFigures[key].Name, sNewName));
                             }
                         }
-                        else if (bUseSuffix == false && bUseInt == false)
+                        else if (bUsePrefix == false && bUseInt == false)
                         {
                             sNewName = m_niDuplicateFigures[key].Name + sName;
                             if (!curSdb.FigureNames.ContainsValue(sNewName))
@@ -1899,7 +1899,7 @@ namespace RallaZo.UI
 
         private bool setRegistryTempFile_Orig()
         {
-            bool bCancel = true;
+            bool bSucceeded = true;
 
             String sRegistry = Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.Current.UserRegistryProductRootKey;
             String stop = sRegistry.Split('\\')[0];
@@ -1910,8 +1910,8 @@ namespace RallaZo.UI
             String sApplications = "Applications";
             String sProfiles = "Profiles";
             String sTemp = "";
-            String sDrawing = "Preferences";
-            String company = "SurveyDataTranslator";
+            String sPreferences = "Preferences";
+            String sSurveyDataTranslator = "SurveyDataTranslator";
             String sApp = "SDT_TempFiles";
             Microsoft.Win32.RegistryKey hkcu = null;
             Microsoft.Win32.RegistryKey keyStop = null;
@@ -1936,8 +1936,8 @@ namespace RallaZo.UI
                 Microsoft.Win32.RegistryKey keyPrfls = keyAps.OpenSubKey(sProfiles);
                 sTemp = keyPrfls.GetValue("").ToString();
                 keyRoot = keyPrfls.OpenSubKey(sTemp);
-                keyStgs = keyRoot.OpenSubKey(sDrawing, true);
-                keyComp = keyStgs.CreateSubKey(company);
+                keyStgs = keyRoot.OpenSubKey(sPreferences, true);
+                keyComp = keyStgs.CreateSubKey(sSurveyDataTranslator);
                 keyData = keyComp.CreateSubKey(sApp);
 
                 if (keyData != null)
@@ -1948,17 +1948,17 @@ namespace RallaZo.UI
             catch (Exception ex)
             {
                 System.Windows.MessageBox.Show(ex.ToString());
-                bCancel = false;
+                bSucceeded = false;
             }
 
-            return bCancel;
+            return bSucceeded;
 
 
         }
 
         private bool setRegistryTempFile_Temp()
         {
-            bool bCancel = true;
+            bool bSucceeded = true;
 
             String sRegistry = Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.Current.UserRegistryProductRootKey;
             String stop = sRegistry.Split('\\')[0];
@@ -1969,8 +1969,8 @@ namespace RallaZo.UI
             String sApplications = "Applications";
             String sProfiles = "Profiles";
             String sTemp = "";
-            String sDrawing = "Preferences";
-            String company = "SurveyDataTranslator";
+            String sPreferences = "Preferences";
+            String sSurveyDataTranslator = "SurveyDataTranslator";
             String sApp = "SDT_TempFiles";
             Microsoft.Win32.RegistryKey hkcu = null;
             Microsoft.Win32.RegistryKey keyStop = null;
@@ -1995,8 +1995,8 @@ namespace RallaZo.UI
                 Microsoft.Win32.RegistryKey keyPrfls = keyAps.OpenSubKey(sProfiles);
                 sTemp = keyPrfls.GetValue("").ToString();
                 keyRoot = keyPrfls.OpenSubKey(sTemp);
-                keyStgs = keyRoot.OpenSubKey(sDrawing, true);
-                keyComp = keyStgs.CreateSubKey(company);
+                keyStgs = keyRoot.OpenSubKey(sPreferences, true);
+                keyComp = keyStgs.CreateSubKey(sSurveyDataTranslator);
                 keyData = keyComp.CreateSubKey(sApp);
 
                 if (keyData != null)
@@ -2007,10 +2007,10 @@ namespace RallaZo.UI
             catch (Exception ex)
             {
                 System.Windows.MessageBox.Show(ex.ToString());
-                bCancel = false;
+                bSucceeded = false;
             }
 
-            return bCancel;
+            return bSucceeded;
 
 
         }

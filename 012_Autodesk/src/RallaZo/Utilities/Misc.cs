@@ -28,12 +28,12 @@ namespace RallaZo.Utilities
             List<Char> characters = new List<Char>();
 
             // Check for characters in a reverse order
-            Boolean bReturn = false;
+            Boolean bNonDigitFound = false;
             foreach (Char val in value.ToCharArray().Reverse())
             {
-                if (!bReturn && !IsNumeric(val))
-                    bReturn = true;
-                if (bReturn)
+                if (!bNonDigitFound && !IsNumeric(val))
+                    bNonDigitFound = true;
+                if (bNonDigitFound)
                     characters.Add(val);
             }
 

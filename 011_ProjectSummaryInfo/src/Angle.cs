@@ -51,22 +51,18 @@ public class Angle
     }
     public double getAngleDegreesMinutesSeconds()
     {
-        double dAngle = ConvertAngle.toDegreesMinutesSeconds(m_dAngle, AngleUnit.Radians);
-        return dAngle;
+        return ConvertAngle.toDegreesMinutesSeconds(m_dAngle, AngleUnit.Radians);
     }
     public double getAngleDecimalDegrees()
     {
-        double dAngle = ConvertAngle.toDecimalDegrees(m_dAngle, AngleUnit.Radians);
-        return dAngle;
+        return ConvertAngle.toDecimalDegrees(m_dAngle, AngleUnit.Radians);
     }
     public double getAngleGradians()
     {
-        double dAngle = ConvertAngle.toGradians(m_dAngle, AngleUnit.Radians);
-        return dAngle;
+        return ConvertAngle.toGradians(m_dAngle, AngleUnit.Radians);
     }
     public double getAngleMils()
     {
-        double dAngle = ConvertAngle.toMils(m_dAngle, AngleUnit.Radians);
-        return dAngle;
+        return ConvertAngle.toMils(m_dAngle, AngleUnit.Radians);
     }
 }

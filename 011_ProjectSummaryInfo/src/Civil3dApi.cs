@@ -75,9 +75,7 @@ public class Civil3dApi
 		//Returns the current instance of Civil document
 		get
 		{
-			Autodesk.Civil.ApplicationServices.CivilDocument oCvdoc = null;
-			oCvdoc = Autodesk.Civil.ApplicationServices.CivilApplication.ActiveDocument;
-			return oCvdoc;
+			return Autodesk.Civil.ApplicationServices.CivilApplication.ActiveDocument;
 		}
 	}
 
@@ -130,8 +128,7 @@ public class Civil3dApi
 	{
 		get
 		{
-			AutoCAD.IAcadApplication acApp = (AutoCAD.IAcadApplication)Marshal.GetActiveObject(m_sAcadProdID);
-			return acApp;
+			return (AutoCAD.IAcadApplication)Marshal.GetActiveObject(m_sAcadProdID);
 		}
 	}
 
@@ -139,8 +136,7 @@ public class Civil3dApi
 	{
 		get
 		{
-			AutoCAD.IAcadDocument acDoc = pAcApp.ActiveDocument;
-			return acDoc;
+			return pAcApp.ActiveDocument;
 		}
 	}
 
@@ -148,9 +144,7 @@ public class Civil3dApi
 	{
 		get
 		{
-			AeccDrawings.IAeccDocument aeccDoc = null;
-			aeccDoc = (AeccDrawings.IAeccDocument)pAeccApp.ActiveDocument;
-			return aeccDoc;
+			return (AeccDrawings.IAeccDocument)pAeccApp.ActiveDocument;
 		}
 	}
 
@@ -158,9 +152,7 @@ public class Civil3dApi
 	{
 		get
 		{
-			AeccDrawings.IAeccApplication aeccApp = null;
-			aeccApp = (AeccDrawings.IAeccApplication)pAcApp.GetInterfaceObject(m_sAeccAppProgId);
-			return aeccApp;
+			return (AeccDrawings.IAeccApplication)pAcApp.GetInterfaceObject(m_sAeccAppProgId);
 		}
 	}
 
@@ -168,8 +160,7 @@ public class Civil3dApi
 	{
 		get
 		{
-			AutoCAD.Common.AcadDatabase acDb = pAcApp.ActiveDocument.Database;
-			return acDb;
+			return pAcApp.ActiveDocument.Database;
 		}
 	}
 
@@ -177,9 +168,7 @@ public class Civil3dApi
 	{
 		get
 		{
-			AeccDb.IAeccDatabase aeccDb = (AeccDb.IAeccDatabase)pAeccDoc.Database;
-
-			return aeccDb;
+			return (AeccDb.IAeccDatabase)pAeccDoc.Database;
 		}
 	}
 
@@ -187,9 +176,7 @@ public class Civil3dApi
 	{
 		get
 		{
-			AeccSurveyDrawings.IAeccSurveyApplication oAeccSvApp = null;
-			oAeccSvApp = (AeccSurveyDrawings.IAeccSurveyApplication)pAcApp.GetInterfaceObject(m_sAeccSvAppProgId);
-			return oAeccSvApp;
+			return (AeccSurveyDrawings.IAeccSurveyApplication)pAcApp.GetInterfaceObject(m_sAeccSvAppProgId);
 		}
 	}
 
@@ -197,9 +184,7 @@ public class Civil3dApi
 	{
 		get
 		{
-			AeccSurveyDrawings.IAeccSurveyDocument oAECCSurveyDoc = null;
-			oAECCSurveyDoc = (AeccSurveyDrawings.IAeccSurveyDocument)pSvApp.ActiveDocument;
-			return oAECCSurveyDoc;
+			return (AeccSurveyDrawings.IAeccSurveyDocument)pSvApp.ActiveDocument;
 		}
 	}
 
@@ -207,9 +192,7 @@ public class Civil3dApi
 	{
 		get
 		{
-			AeccSurvey.IAeccSurveyUserSettings oSvUserSettings = null;
-			oSvUserSettings = pSvDoc.GetUserSettings();
-			return oSvUserSettings;
+			return pSvDoc.GetUserSettings();
 		}
 	}
 
@@ -243,9 +226,7 @@ public class Civil3dApi
 	{
 		get
 		{
-			AeccSurvey.IAeccSurveyFigurePrefixDatabase oAeccSvFPDb = null;
-			oAeccSvFPDb = getFigurePrefixDatabase(pSvUserSettings.CurrentFigurePrefixDatabase);
-			return oAeccSvFPDb;
+			return getFigurePrefixDatabase(pSvUserSettings.CurrentFigurePrefixDatabase);
 		}
 	}
 
@@ -253,9 +234,7 @@ public class Civil3dApi
 	{
 		get
 		{
-			AeccSurvey.IAeccSurveyFigurePrefixDatabases oSvFPDbs = null;
-			oSvFPDbs = pSvDoc.FigurePrefixDatabases;
-			return oSvFPDbs;
+			return pSvDoc.FigurePrefixDatabases;
 		}
 	}
 
@@ -1242,7 +1221,7 @@ public class Civil3dApi
 		oLandXMLXPropDefRoot = pSvDb.GetLandXMLXPropertyDefinitionsRoot(AeccSurvey.AeccSurveyFeatureType.aeccSurveyFeatureTypeFigure);
 		oLandXMLXPropDefs = oLandXMLXPropDefRoot.GetItems();
 
-		uint iType = (uint)(int)oLandXMLXPropDefs.Item(sXMLName).Type;
+		uint iType = (uint)oLandXMLXPropDefs.Item(sXMLName).Type;
 
 		if (iType == 18)
 		{
@@ -1262,7 +1241,7 @@ public class Civil3dApi
 		oLandXMLXPropDefRoot = pSvDb.GetLandXMLXPropertyDefinitionsRoot(AeccSurvey.AeccSurveyFeatureType.aeccSurveyFeatureTypePoint);
 		oLandXMLXPropDefs = oLandXMLXPropDefRoot.GetItems();
 
-		uint iType = (uint)(int)oLandXMLXPropDefs.Item(sXMLName).Type;
+		uint iType = (uint)oLandXMLXPropDefs.Item(sXMLName).Type;
 
 		if (iType == 18)
 		{
@@ -1278,7 +1257,7 @@ public class Civil3dApi
 	{
 		AeccSurvey.IAeccSurveyUserDefinedXPropertyDefinitions oUDXPropDefs;
 		oUDXPropDefs = pSvDb.GetUserDefinedXPropertyDefinitions(AeccSurvey.AeccSurveyFeatureType.aeccSurveyFeatureTypeFigure);
-		uint iType = (uint)(int)oUDXPropDefs.Item(sXMLName).Type;
+		uint iType = (uint)oUDXPropDefs.Item(sXMLName).Type;
 		if (iType == 18)
 		{
 			string[] saListedValues = oUDXPropDefs.Item(sXMLName).StringArray;
@@ -1292,7 +1271,7 @@ public class Civil3dApi
 	{
 		AeccSurvey.IAeccSurveyUserDefinedXPropertyDefinitions oUDXPropDefs;
 		oUDXPropDefs = pSvDb.GetUserDefinedXPropertyDefinitions(AeccSurvey.AeccSurveyFeatureType.aeccSurveyFeatureTypePoint);
-		uint iType = (uint)(int)oUDXPropDefs.Item(sXMLName).Type;
+		uint iType = (uint)oUDXPropDefs.Item(sXMLName).Type;
 		if (iType == 18)
 		{
 			string[] saListedValues = oUDXPropDefs.Item(sXMLName).StringArray;

@@ -106,7 +106,7 @@ namespace ProjectSummaryInfo
 
             for (int i = 0; i < arrayPointNums.Length; i++)
             {
-                AeccSurveyPoint pt = (AeccSurveyPoint)m_svProj.GetPointByNumber((int)arrayPointNums.GetValue(i));
+                AeccSurveyPoint pt = m_svProj.GetPointByNumber((int)arrayPointNums.GetValue(i));
                 dictionary.Add(pt.Name, pt.Name);
             }
             PointNames = dictionary;
@@ -135,7 +135,7 @@ namespace ProjectSummaryInfo
 
             for (int i = 0; i < arrayPointNums.Length; i++)
             {
-                AeccSurveyPoint pt = (AeccSurveyPoint)m_svProj.GetPointByNumber((int)arrayPointNums.GetValue(i));
+                AeccSurveyPoint pt = m_svProj.GetPointByNumber((int)arrayPointNums.GetValue(i));
                 list.Add(pt.Name);
             }
             SvPointNames = list;

@@ -25,8 +25,7 @@ namespace RallaZo
             /// <remarks></remarks>
             public bool Equals(CgPoint x, CgPoint y)
             {
-                bool retVal = x != null && y != null && x.name == y.name;
-                return retVal;
+                return x != null && y != null && x.name == y.name;
             }
 
             /// <summary>
@@ -37,8 +36,7 @@ namespace RallaZo
             /// <remarks></remarks>
             public int GetHashCode(CgPoint obj)
             {
-                int retVal = obj.name.GetHashCode();
-                return retVal;
+                return obj.name.GetHashCode();
             }
         }
 

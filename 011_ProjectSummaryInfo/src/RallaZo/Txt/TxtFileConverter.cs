@@ -223,9 +223,7 @@ namespace RallaZo.Txt
 
         private List<HeaderItem> SelectHeaderItems(string HeaderString)
         {
-            List<HeaderItem> result = (from s in HeaderString.Split(@",".ToCharArray()) select s.Trim()).Select(s => _HeaderMap.FindHeaderItem(s, false)).ToList();
-
-            return result;
+            return (from s in HeaderString.Split(@",".ToCharArray()) select s.Trim()).Select(s => _HeaderMap.FindHeaderItem(s, false)).ToList();
         }
 
         private bool IsPointOnFigureByFeature(string rawFeatureCode, string strippedFeatureCode)

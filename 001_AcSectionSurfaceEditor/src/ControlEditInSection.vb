@@ -104,7 +104,7 @@ Public Class ControlEditInSection
 
         options.Initialize()
 
-        Dim oww As OperationAddToSection
+        Dim addOperation As OperationAddToSection
 
         ' If this surface has a surface style with breaklines and a boundary, it is section based
         Dim surfaceName As String = String.Empty
@@ -137,11 +137,11 @@ Public Class ControlEditInSection
         End If
 
         ' Create operation:
-        oww = CType(m_parent.Editor.OperationManager.CreateOperation(OperationId.AddToSection), OperationAddToSection)
+        addOperation = CType(m_parent.Editor.OperationManager.CreateOperation(OperationId.AddToSection), OperationAddToSection)
 
         ' Initialize operation for AddBreaklineDataToSection if successful then PerformOperation:
-        If oww.Initialize(selectedPolyline, options) Then
-            m_parent.Editor.OperationManager.PerformOperation(oww)
+        If addOperation.Initialize(selectedPolyline, options) Then
+            m_parent.Editor.OperationManager.PerformOperation(addOperation)
             Dim doc As Autodesk.AutoCAD.Interop.IAcadDocument = m_parent.Editor.Document
             ' The underscore runs the English command name, and the trailing space acts as Enter
             ' to run it.

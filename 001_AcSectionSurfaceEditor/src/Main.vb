@@ -4,7 +4,6 @@ Imports AcSectionSurfaceEditor.Utility
 Imports Acad = Autodesk.AutoCAD.ApplicationServices
 Imports AcCom = Autodesk.AutoCAD.Interop.Common
 Imports DB = Autodesk.AutoCAD.DatabaseServices
-Imports Find = Autodesk.AutoCAD.ApplicationServices
 Imports [Event] = Autodesk.AutoCAD.ApplicationServices.Application
 
 Public Module Main
@@ -48,8 +47,8 @@ Public Module Main
     ''' </summary>
     Public ReadOnly Property DocumentManager() As Acad.DocumentCollection
         Get
-            If Find.Core.Application.DocumentManager IsNot Nothing Then
-                Return Find.Core.Application.DocumentManager
+            If Acad.Core.Application.DocumentManager IsNot Nothing Then
+                Return Acad.Core.Application.DocumentManager
             End If
             Return Nothing
         End Get
@@ -98,9 +97,9 @@ Public Module Main
     ''' sections end up beneath the section views.
     ''' </summary>
     Public Sub SetSectionViewDisplayOrder()
-        Dim acadDoc As Find.Document = Nothing
+        Dim acadDoc As Acad.Document = Nothing
         Dim acadDB As DB.Database = Nothing
-        Dim acadDocLock As Find.DocumentLock = Nothing
+        Dim acadDocLock As Acad.DocumentLock = Nothing
         Dim acadTransaction As DB.Transaction = Nothing
         Dim objReg As DB.Entity = Nothing
 
@@ -112,10 +111,10 @@ Public Module Main
         Dim pDrawOrderTable As DB.DrawOrderTable = Nothing
 
         Dim ObjectIDs As DB.ObjectIdCollection = New DB.ObjectIdCollection()
-        Dim JsonObjectIDs As DB.ObjectIdCollection = New DB.ObjectIdCollection()
+        Dim materialSectionIds As DB.ObjectIdCollection = New DB.ObjectIdCollection()
 
         Try
-            acadDoc = Find.Core.Application.DocumentManager.MdiActiveDocument
+            acadDoc = Acad.Core.Application.DocumentManager.MdiActiveDocument
             ' Writing the draw order table needs the document lock.
             acadDocLock = acadDoc.LockDocument()
             Using acadDocLock
@@ -137,7 +136,7 @@ Public Module Main
                             ' classes are moved, and everything else keeps its place.
                             Select Case sObjName
                                 Case "AECC_QUANTITY_TAKEOFF_MATERIAL_SECTION"
-                                    JsonObjectIDs.Add(acDbObject)
+                                    materialSectionIds.Add(acDbObject)
                                 Case "AECC_GRAPH_SECTION_VIEW"
                                     ObjectIDs.Add(acDbObject)
                             End Select
@@ -150,8 +149,8 @@ Public Module Main
                         If ObjectIDs.Count > 0 Then
                             pDrawOrderTable.MoveToBottom(ObjectIDs)
                         End If
-                        If JsonObjectIDs.Count > 0 Then
-                            pDrawOrderTable.MoveToBottom(JsonObjectIDs)
+                        If materialSectionIds.Count > 0 Then
+                            pDrawOrderTable.MoveToBottom(materialSectionIds)
                         End If
                         ' An exception before this line leaves the draw order unchanged, because
                         ' the transaction is never committed.

@@ -309,16 +309,16 @@ Public Class ControlCopySurface
             m_surfaceStyle = CType(m_allSurfaces.Item(m_parent.cbDestinationSurface.Text), AeccSurface).Style
 
             Try
-                Dim SpL As AeccSampledSurface
+                Dim sampledSurface As AeccSampledSurface
                 Dim i As Integer
                 ' Takes the section style of the sampled surface whose name matches the
                 ' destination. If no name matches, m_sectionStyle keeps its previous value.
                 For i = 0 To m_sampleLineGroup.SampledSurfaces.Count - 1
 
-                    SpL = CType(m_sampleLineGroup.SampledSurfaces.Item(i), AeccSampledSurface)
+                    sampledSurface = CType(m_sampleLineGroup.SampledSurfaces.Item(i), AeccSampledSurface)
 
-                    If SpL.Surface.Name = m_parent.cbDestinationSurface.Text Then
-                        m_sectionStyle = SpL.SectionStyle
+                    If sampledSurface.Surface.Name = m_parent.cbDestinationSurface.Text Then
+                        m_sectionStyle = sampledSurface.SectionStyle
                         Exit For
                     End If
 

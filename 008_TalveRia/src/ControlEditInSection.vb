@@ -104,7 +104,7 @@ Public Class ControlEditInSection
     m_parent.SetWaitDisplay(True, "selecting polyline", False)
 
     ' GetSelectedPolyline fills idSectionViewTemp by reference, and that value is passed on to
-    ' OldAdd.
+    ' AddPolylineToSurface.
     selectedPolyline = m_parent.GetSelectedPolyline(True, idSectionViewTemp)
     If selectedPolyline Is Nothing Then
       m_parent.SetWaitDisplay(False, "...", False)
@@ -137,11 +137,11 @@ Public Class ControlEditInSection
     m_parent.NewSurfaceForm.NewOnly = False
     m_parent.NewSurfaceForm.Text = "Add Polyline to Surface - Type New Name or Pick from List"
     If m_parent.NewSurfaceForm.ShowDialog = DialogResult.OK Then
-      ' The combo boxes are refreshed before OldAdd, because its ValidateChildren checks the
+      ' The combo boxes are refreshed before AddPolylineToSurface, because its ValidateChildren checks the
       ' parent's combo box selection.
       m_parent.UpdateSurfaceComboBoxes()
 
-      OldAdd(selectedPolyline, _
+      AddPolylineToSurface(selectedPolyline, _
              idSectionViewTemp, _
              m_parent.NewSurfaceForm.NewSurfaceName, _
              m_parent.NewSurfaceForm.SectionStyle)
@@ -149,7 +149,7 @@ Public Class ControlEditInSection
 
   End Sub
 
-  Private Sub OldAdd(ByRef selectedPolyline As Polyline, _
+  Private Sub AddPolylineToSurface(ByRef selectedPolyline As Polyline, _
                      ByRef objId As ObjectId, _
                      ByRef newSurface As String, _
                      ByRef newSectionStyle As AeccSectionStyle)

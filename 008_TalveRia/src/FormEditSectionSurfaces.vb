@@ -538,16 +538,16 @@ Partial Public Class FormEditSectionSurfaces
     End Function
 
     Public Function SelectSurfacePolylineOrBreakline(ByVal selectBreakline As Boolean, ByRef selectedAcadEntity As Autodesk.AutoCAD.Interop.Common.AcadEntity, ByRef selectedEntity As Autodesk.AutoCAD.DatabaseServices.Entity) As String
-        Dim keepTrying As Boolean
+        Dim selectionDone As Boolean
         Dim selectedSurfaceName As String = String.Empty
 
-        keepTrying = False
+        selectionDone = False
         Dim promptedIndex As Integer
         Dim dlgResult As DialogResult
 
-        ' The loop continues while keepTrying is False. Yes returns the name, No picks again, and
+        ' The loop continues while selectionDone is False. Yes returns the name, No picks again, and
         ' any other answer returns an empty name.
-        While keepTrying = False
+        While selectionDone = False
 
             promptedIndex = m_editor.PolylineManager.SelectSectionPolylineOrBreaklineByPick(selectBreakline, _
                         selectedAcadEntity, selectedEntity)
@@ -585,12 +585,12 @@ Partial Public Class FormEditSectionSurfaces
                     dlgResult = confirmAction.ShowDialog(Me)
 
                     If dlgResult = DialogResult.Yes Then
-                        keepTrying = True
+                        selectionDone = True
                     ElseIf dlgResult = DialogResult.No Then
-                        keepTrying = False
+                        selectionDone = False
                     Else
                         selectedSurfaceName = String.Empty
-                        keepTrying = True
+                        selectionDone = True
                     End If
                 Else
                     ' An invalid pick shows the error and starts another pick.
@@ -601,7 +601,7 @@ Partial Public Class FormEditSectionSurfaces
                 ' no polyline selected
                 ShowMessageOkError("No object selected.", Nothing)
                 ' When nothing is picked, the loop ends and an empty name is returned.
-                keepTrying = True
+                selectionDone = True
             End If
 
         End While
@@ -619,14 +619,14 @@ Partial Public Class FormEditSectionSurfaces
 
             Dim selectedAcadEntity As Autodesk.AutoCAD.Interop.Common.AcadEntity = Nothing
             Dim selectedEntity As Autodesk.AutoCAD.DatabaseServices.Entity = Nothing
-            Dim test As String
+            Dim selectedSurfaceName As String
 
-            test = SelectSurfacePolylineOrBreakline(selectBreakline, selectedAcadEntity, selectedEntity)
+            selectedSurfaceName = SelectSurfacePolylineOrBreakline(selectBreakline, selectedAcadEntity, selectedEntity)
             ' The combo box changes only for a valid section-based name that differs from the
             ' current text.
-            If (UtilitySectionSurface.IsSectionBasedSurfaceName(test) = True) Then
-                If test <> comboBoxSurface.Text Then
-                    comboBoxSurface.Text = test
+            If (UtilitySectionSurface.IsSectionBasedSurfaceName(selectedSurfaceName) = True) Then
+                If selectedSurfaceName <> comboBoxSurface.Text Then
+                    comboBoxSurface.Text = selectedSurfaceName
                 End If
             End If
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
@@ -1360,9 +1360,9 @@ Partial Public Class FormEditSectionSurfaces
             Call Main.SetSectionViewDisplayOrder()
 
             LoadComboBoxAlignment(ComboBoxAlignment, 0)
-            Dim een As Integer = ComboBoxStation.SelectionStart
-            Dim twee As Integer = ComboBoxStation.SelectedIndex
-            LoadComboBoxStation(een, twee)
+            Dim selectionStart As Integer = ComboBoxStation.SelectionStart
+            Dim selectedIndex As Integer = ComboBoxStation.SelectedIndex
+            LoadComboBoxStation(selectionStart, selectedIndex)
             UpdateSurfaceComboBoxes()
         Catch ex As ACAD_Runtime.Exception
             ' If reloading fails, the station list restarts at the first station.

@@ -28,7 +28,7 @@ Inherits ManagerBase
         Dim station As Double
         Dim offset As Double
         Dim elevation As Double
-        Dim lat As Integer
+        Dim pointNumber As Integer
         Dim surfaceName As String
         If File.Exists(fileName) Then
             Dim rows() As String = File.ReadAllLines(fileName)
@@ -50,9 +50,9 @@ Inherits ManagerBase
                     station = Double.Parse(strArray(1))
                     offset = Double.Parse(strArray(2))
                     elevation = Double.Parse(strArray(3))
-                    lat = Integer.Parse(strArray(4))
+                    pointNumber = Integer.Parse(strArray(4))
 
-                    Dim objOffsetData As New StationOffsetData(surfaceName, station, offset, elevation, lat)
+                    Dim objOffsetData As New StationOffsetData(surfaceName, station, offset, elevation, pointNumber)
                     offsetListValues.Add(objOffsetData)
                 End If
             Next
@@ -83,12 +83,12 @@ Inherits ManagerBase
                     station = Double.Parse(strArray(1))
                     offset = Double.Parse(strArray(2))
                     elevation = Double.Parse(strArray(3))
-                    lat = Integer.Parse(strArray(4))
+                    pointNumber = Integer.Parse(strArray(4))
 
-                    ' Imported points get lap 0. The file's fifth field is kept as the point
+                    ' Imported points get surface code 0. The file's fifth field is kept as the point
                     ' number.
-                    Dim lap As Integer = 0
-                    Dim stationDataPoint As New StationDataPoint(lat, offset, elevation, surfaceName, lap)
+                    Dim surfaceCode As Integer = 0
+                    Dim stationDataPoint As New StationDataPoint(pointNumber, offset, elevation, surfaceName, surfaceCode)
                     'now add to the station data dictionary
                     If stationData.ContainsKey(station) Then
                         stationData(station).StationDataPoints.Add(stationDataPoint)
@@ -120,18 +120,18 @@ Inherits ManagerBase
         For Each stationValue As Double In exportData.Keys
             Dim stationData As StationData = exportData(stationValue)
             ' The fifth column is renumbered from 1 within each station, so it gives the position
-            ' in the list, not the stored lap. GetImportData re-sorts on read, so row order here
+            ' in the list, not the stored point number. GetImportData re-sorts on read, so row order here
             ' does not affect a round trip.
-            Dim lap As Integer = 1
+            Dim pointNumber As Integer = 1
             For Each stationDataPoint As StationDataPoint In stationData.StationDataPoints
                 Dim row As New System.Text.StringBuilder
                 row.Append(surfaceName) : row.Append(",")
                 row.Append(stationValue.ToString) : row.Append(",")
                 row.Append(stationDataPoint.Offset.ToString) : row.Append(",")
                 row.Append(stationDataPoint.Elevation.ToString) : row.Append(",")
-                row.Append(lap.ToString)
+                row.Append(pointNumber.ToString)
                 fileWriter.WriteLine(row.ToString)
-                lap += 1
+                pointNumber += 1
             Next
         Next
         fileWriter.Close()
@@ -162,8 +162,8 @@ Inherits ManagerBase
         Dim result As IList(Of StationData) = New List(Of StationData)
         For Each breakline As AeccSurfaceBreakline In sortedBreaklines.Values
             For Each ent As AcadEntity In breakline.BreaklineEntities
-                ' Lap numbering restarts for every breakline entity.
-                Dim lap As Integer = 1
+                ' Point numbering restarts for every breakline entity.
+                Dim pointNumber As Integer = 1
                 Dim dbObj As DBObject = ts.GetObject(DBObject.FromAcadObject(ent), OpenMode.ForRead)
                 If TypeOf dbObj Is Polyline3d Then
                     Dim pl3d As Polyline3d = dbObj
@@ -180,15 +180,15 @@ Inherits ManagerBase
                                 ' perpendicular distance into pointOffset.
                                 m_editor.SectionManager.CurrentSectionSurfaceInfo.Alignment.StationOffset(pt.Position.X, pt.Position.Y, offset, pointOffset)
                                 elevation = surface.FindElevationAtXY(pt.Position.X, pt.Position.Y)
-                                Dim data As New StationDataPoint(lap, pointOffset, elevation, surface.Name, surfaceIndex)
+                                Dim data As New StationDataPoint(pointNumber, pointOffset, elevation, surface.Name, surfaceIndex)
                                 ' Rounding to 3 decimals makes near-equal stations match. For
                                 ' example, 1250.0004 and 1249.9996 both become 1250.0. Each vertex
                                 ' overwrites Station, so the last successful vertex sets it.
                                 stationDataValue.Station = Math.Round(offset, 3)
                                 stationDataValue.StationDataPoints.Add(data)
                                 ' A vertex whose station or elevation lookup throws is skipped,
-                                ' and lap is not advanced, so numbering stays contiguous.
-                                lap += 1
+                                ' and pointNumber is not advanced, so numbering stays contiguous.
+                                pointNumber += 1
                             Catch ex As Exception
                             End Try
                         End If
@@ -204,7 +204,7 @@ Inherits ManagerBase
 
     ''' <summary>
     ''' Same breakline walk as GetExportData, but merges points into one StationData per rounded
-    ''' station. Points from several polylines at one station end up together, each polyline's laps
+    ''' station. Points from several polylines at one station end up together, each polyline's point numbers
     ''' starting at 1.
     ''' </summary>
     Public Function GetExportDataEx(ByVal surfaceName As String) As Dictionary(Of Double, StationData)
@@ -216,7 +216,7 @@ Inherits ManagerBase
         Dim stationData As IList(Of StationData) = New List(Of StationData)
         For Each breakline As AeccSurfaceBreakline In sortedBreaklines.Values
             For Each ent As AcadEntity In breakline.BreaklineEntities
-                Dim lap As Integer = 1
+                Dim pointNumber As Integer = 1
                 Dim dbObj As DBObject = ts.GetObject(DBObject.FromAcadObject(ent), OpenMode.ForRead)
                 If TypeOf dbObj Is Polyline3d Then
                     Dim pl3d As Polyline3d = dbObj
@@ -232,7 +232,7 @@ Inherits ManagerBase
                                 m_editor.SectionManager.CurrentSectionSurfaceInfo.Alignment.StationOffset(pt.Position.X, pt.Position.Y, offset, pointOffset)
                                 elevation = surface.FindElevationAtXY(pt.Position.X, pt.Position.Y)
                                 Dim surfIndex As Integer = 0
-                                Dim data As New StationDataPoint(lap, pointOffset, elevation, surface.Name, surfIndex)
+                                Dim data As New StationDataPoint(pointNumber, pointOffset, elevation, surface.Name, surfIndex)
                                 Dim stationDataValueStation As Double = Math.Round(offset, 3)
                                 stationDataValue.Station = stationDataValueStation
                                 ' The key is the rounded station, so float noise between polylines
@@ -246,7 +246,7 @@ Inherits ManagerBase
                                     result.Add(stationDataValue.Station, stationDataValue)
                                 End If
 
-                                lap += 1
+                                pointNumber += 1
                             Catch ex As Exception
                             End Try
                         End If

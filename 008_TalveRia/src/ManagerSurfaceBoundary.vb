@@ -49,10 +49,10 @@ Public Class ManagerSurfaceBoundary
 					Dim breaklineEntities() As Object = breakline.BreaklineEntities
 
 					For Each breaklineEntity As AcadEntity In breaklineEntities
-						Dim pasasteClipboardData As DBObject = transaction.GetObject(DBObject.FromAcadObject(breaklineEntity), OpenMode.ForRead)
+						Dim breaklineObject As DBObject = transaction.GetObject(DBObject.FromAcadObject(breaklineEntity), OpenMode.ForRead)
 
-						If TypeOf pasasteClipboardData Is Polyline3d Then
-							Dim polyline3d As Polyline3d = pasasteClipboardData
+						If TypeOf breaklineObject Is Polyline3d Then
+							Dim polyline3d As Polyline3d = breaklineObject
 
 							' Starts fill the array from the front and ends fill it from the
 							' back. With 3 breaklines (length 6), the first goes to slots 0
@@ -116,10 +116,10 @@ Public Class ManagerSurfaceBoundary
 						Dim breaklineEntities() As Object = breakline.BreaklineEntities
 
 						For Each breaklineEntity As AcadEntity In breaklineEntities
-							Dim pasasteClipboardData As DBObject = transaction.GetObject(DBObject.FromAcadObject(breaklineEntity), OpenMode.ForRead)
+							Dim breaklineObject As DBObject = transaction.GetObject(DBObject.FromAcadObject(breaklineEntity), OpenMode.ForRead)
 
-							If TypeOf pasasteClipboardData Is Polyline3d Then
-								Dim polyline3d As Polyline3d = pasasteClipboardData
+							If TypeOf breaklineObject Is Polyline3d Then
+								Dim polyline3d As Polyline3d = breaklineObject
 
 								p3dArray(p3dIndex) = polyline3d.StartPoint
 								p3dIndex += 1

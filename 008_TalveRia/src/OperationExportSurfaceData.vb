@@ -18,9 +18,9 @@ Public Class OperationExportSurfaceData
 
         Dim tr As Autodesk.AutoCAD.DatabaseServices.Transaction = Main.DocumentTransactionManager.StartTransaction()
         For Each surface As String In m_surfaces
-            Dim tinsurfaces As Autodesk.AECC.Interop.Land.AeccTinSurface = m_editor.Surfaces.Item(surface)
+            Dim tinSurface As Autodesk.AECC.Interop.Land.AeccTinSurface = m_editor.Surfaces.Item(surface)
 
-            Dim breaklines = m_editor.SurfaceBreaklineManager.GetSortedSurfaceBreaklines(tinsurfaces)
+            Dim breaklines = m_editor.SurfaceBreaklineManager.GetSortedSurfaceBreaklines(tinSurface)
             Dim breaklines2 As IList(Of StationData) = New List(Of StationData)
 
             For Each b As Autodesk.AECC.Interop.Land.AeccSurfaceBreakline In breaklines.Values
@@ -37,7 +37,7 @@ Public Class OperationExportSurfaceData
                         For Each objId As Autodesk.AutoCAD.DatabaseServices.ObjectId In breakline3d
                             Dim ent1 As Autodesk.AutoCAD.DatabaseServices.DBObject = tr.GetObject(objId, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead)
                             If TypeOf ent1 Is Autodesk.AutoCAD.DatabaseServices.PolylineVertex3d Then
-                                Dim HorizontalPoint As Autodesk.AutoCAD.DatabaseServices.PolylineVertex3d = CType(ent1, Autodesk.AutoCAD.DatabaseServices.PolylineVertex3d)
+                                Dim vertex As Autodesk.AutoCAD.DatabaseServices.PolylineVertex3d = CType(ent1, Autodesk.AutoCAD.DatabaseServices.PolylineVertex3d)
                                 Dim ele As Double = 0
                                 Dim offset As Double = 0
                                 Try
@@ -45,11 +45,11 @@ Public Class OperationExportSurfaceData
                                     ' relative to the current section's alignment, into
                                     ' startstationN and offset.
                                     CType(
-                                    CType(m_editor.SectionManager.CurrentSectionSurfaceInfo, SectionSurfaceInfo).Alignment, Autodesk.AECC.Interop.Land.IAeccAlignment).StationOffset(HorizontalPoint.Position.X, HorizontalPoint.Position.Y, startstationN, offset)
+                                    CType(m_editor.SectionManager.CurrentSectionSurfaceInfo, SectionSurfaceInfo).Alignment, Autodesk.AECC.Interop.Land.IAeccAlignment).StationOffset(vertex.Position.X, vertex.Position.Y, startstationN, offset)
                                     ' The elevation is sampled from the surface at the vertex XY,
                                     ' not taken from the vertex Z.
-                                    ele = CType(tinsurfaces, Autodesk.AECC.Interop.Land.IAeccTinSurface).FindElevationAtXY(HorizontalPoint.Position.X, HorizontalPoint.Position.Y) '找到所对应的高程
-                                    Dim point_Station As New StationDataPoint(0, offset, ele, CType(tinsurfaces, Autodesk.AECC.Interop.Land.IAeccTinSurface).Name, 0)
+                                    ele = CType(tinSurface, Autodesk.AECC.Interop.Land.IAeccTinSurface).FindElevationAtXY(vertex.Position.X, vertex.Position.Y) '找到所对应的高程
+                                    Dim point_Station As New StationDataPoint(0, offset, ele, CType(tinSurface, Autodesk.AECC.Interop.Land.IAeccTinSurface).Name, 0)
                                     ' Rounding to 3 decimals lets nearby vertices share one key.
                                     ' For example, 100.0004 and 99.9996 both become 100.000.
                                     ' Math.Round rounds midpoints to even.

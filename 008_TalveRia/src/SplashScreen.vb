@@ -25,10 +25,10 @@ Public Class SplashScreen
         Handles Me.Load
 
         ProgressLabel = "loading"
-        Dim ass As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly
-        Dim an As System.Reflection.AssemblyName = ass.GetName()
+        Dim executingAssembly As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly
+        Dim assemblyName As System.Reflection.AssemblyName = executingAssembly.GetName()
         ' Replaces the designer's placeholder with the executing assembly's version.
-        Me.LabelVersion.Text = "Version: " + an.Version.ToString()
+        Me.LabelVersion.Text = "Version: " + assemblyName.Version.ToString()
 
         ' Int floors the double-based WPF values. A main window at (0,0) sized 1000x800 with this
         ' 400x150 form gives (300,325).

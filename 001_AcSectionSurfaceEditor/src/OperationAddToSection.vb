@@ -103,7 +103,7 @@ Public Class OperationAddToSection
     ''' </summary>
     Protected Overrides Function Execute(ByRef breakline As AeccSurfaceBreakline) As Boolean
 
-        UtilityGeometry.SetSSEOperation = 1
+        UtilityGeometry.SetSSEOperation = SSE_Operation.Edit
 
         Dim sampleLineGroup As AeccSampleLineGroup = m_ssInfo.SampleLineGroup
         Dim sampledSurface As AeccSampledSurface = Nothing
@@ -151,7 +151,7 @@ Public Class OperationAddToSection
 
     Public Overrides Sub Execute()
 
-        UtilityGeometry.SetSSEOperation = 1
+        UtilityGeometry.SetSSEOperation = SSE_Operation.Edit
 
         Dim sampleLineGroup As AeccSampleLineGroup = m_ssInfo.SampleLineGroup
 

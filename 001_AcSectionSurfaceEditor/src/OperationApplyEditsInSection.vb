@@ -13,7 +13,7 @@ Public Class OperationApplyEditsInSection
 
     Public Overrides Sub Execute()
 
-        UtilityGeometry.SetSSEOperation = 1
+        UtilityGeometry.SetSSEOperation = SSE_Operation.Edit
         m_editor.SectionManager.RebuildCurrentSectionSurfaces()
 
         Dim updateSSorSoundingOnly As Boolean = False

@@ -86,7 +86,7 @@ Public Class ControlDetectOpenSurfaces
         Dim osmgr As ManagerOperation = m_parent.Editor.OperationManager
 
         ' Detect open surfaces
-        Dim strSelectedSurface As String = CStr(m_parent.cbSourceSurface.Text)
+        Dim strSelectedSurface As String = m_parent.cbSourceSurface.Text
         Dim operDetectOpen As OperationDetectOpenSurfaces = CType(osmgr.CreateOperation(OperationId.DetectOpenSurfaces), OperationDetectOpenSurfaces)
 
         If operDetectOpen.Initialize(strSelectedSurface) Then

@@ -96,7 +96,7 @@ Public Class CreateXSsurfaces
             ' 14 is the length of "-Section Based". For example, with prefix "P-", the name
             ' "P-EG-Section Based" gives "EG". The prefix is stripped only when the current
             ' txtPrefix text starts the name. The suffix match here is case-sensitive.
-            Lookfor = Name.Substring(0, CType(Name.Length - 14, Integer))
+            Lookfor = Name.Substring(0, Name.Length - 14)
             If Lookfor.StartsWith(txtPrefix.Text) Then
                 Lookfor = Lookfor.Substring(txtPrefix.Text.Length)
             End If

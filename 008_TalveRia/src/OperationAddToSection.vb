@@ -116,7 +116,7 @@ Public Class OperationAddToSection
 
     ' Execute the operation
     Protected Overloads Overrides Function Execute(ByRef breakline As AeccSurfaceBreakline) As Boolean
-        UtilityGeometry.SetSSEOperation = 1
+        UtilityGeometry.SetSSEOperation = SSE_Operation.Edit
         Dim dataLink As AeccSampledSurface = Nothing
         Dim sampleLineGroup As AeccSampleLineGroup = m_ssInfo.SampleLineGroup
 
@@ -166,7 +166,7 @@ Public Class OperationAddToSection
 
     ' Execute the operation
     Public Overrides Sub Execute()
-        UtilityGeometry.SetSSEOperation = 1
+        UtilityGeometry.SetSSEOperation = SSE_Operation.Edit
         Dim sampleLineGroup As AeccSampleLineGroup = m_ssInfo.SampleLineGroup
 
         ' Initialize m_destinationSurface, m_destinationBreaklines and m_destinationBreakline

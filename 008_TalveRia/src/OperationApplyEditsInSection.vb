@@ -29,7 +29,7 @@ Public Class OperationApplyEditsInSection
 
     ' Execute the operation
     Public Overrides Sub Execute()
-        UtilityGeometry.SetSSEOperation = 1
+        UtilityGeometry.SetSSEOperation = SSE_Operation.Edit
 
 
         m_editor.SectionManager.RebuildCurrentSectionSurfaces()

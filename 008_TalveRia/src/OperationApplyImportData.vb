@@ -307,7 +307,6 @@ Public Class OperationApplyImportData
                 Dim strStationName As String
 
                 For Each dataPoint As StationDataPoint In station.StationDataPoints
-                    Dim strKey As String = CStr("Robin" & station.Station.ToString)
                     strImportSurfaceName = dataPoint.SurfaceName
                     dPosX = 0
                     dPosY = 0

@@ -191,13 +191,13 @@ Public Class OperationBatchMergeAcrossSections
         ' A profile needs at least two vertices, because the gap and combine steps read the
         ' segment before the last vertex.
         If m_sourcePolyline Is Nothing OrElse m_sourcePolyline.NumberOfVertices < 1 Then
-            m_editor.EventMessageLogger.LogMessage(CType(2, AeccEventMessageType), m_name, "No merging has been done as the first source surface '" & CType(m_sourceSurface, AeccTinSurface).Name & "' has no links at station '" & Me.GetStationNameWithUnit() & "'")
+            m_editor.EventMessageLogger.LogMessage(CType(2, AeccEventMessageType), m_name, "No merging has been done as the first source surface '" & m_sourceSurface.Name & "' has no links at station '" & Me.GetStationNameWithUnit() & "'")
 
             Return False
         End If
 
         If m_sourcePolyline.NumberOfVertices = 1 Then 'count of Source.Beginning point and Source.Ending point
-            m_editor.EventMessageLogger.LogMessage(CType(3, AeccEventMessageType), m_name, "No merging has been done as the first source surface '" & CType(m_sourceSurface, AeccTinSurface).Name & "' has only 1 vertex at station '" & Me.GetStationNameWithUnit() & "'")
+            m_editor.EventMessageLogger.LogMessage(CType(3, AeccEventMessageType), m_name, "No merging has been done as the first source surface '" & m_sourceSurface.Name & "' has only 1 vertex at station '" & Me.GetStationNameWithUnit() & "'")
 
             Return False
         End If
@@ -209,13 +209,13 @@ Public Class OperationBatchMergeAcrossSections
         m_targetPolyline = m_editor.PolylineManager.Create2DPolylineFrom3DPolyline(m_ssInfo, m_targetBreakline)
 
         If m_targetPolyline Is Nothing OrElse m_targetPolyline.NumberOfVertices < 1 Then
-            m_editor.EventMessageLogger.LogMessage(CType(3, AeccEventMessageType), m_name, "No merging has been done as the second source surface '" & CType(m_targetSurface, AeccTinSurface).Name & "' has no links at station '" & Me.GetStationNameWithUnit() & "'")
+            m_editor.EventMessageLogger.LogMessage(CType(3, AeccEventMessageType), m_name, "No merging has been done as the second source surface '" & m_targetSurface.Name & "' has no links at station '" & Me.GetStationNameWithUnit() & "'")
 
             Return False
         End If
 
         If m_targetPolyline.NumberOfVertices = 1 Then 'count of Target.Beginning point and Target.Ending point 
-            m_editor.EventMessageLogger.LogMessage(CType(3, AeccEventMessageType), m_name, "No merging has been done as the second source surface '" & CType(m_targetSurface, AeccTinSurface).Name & "' has only 1 vertex at station '" & Me.GetStationNameWithUnit() & "'")
+            m_editor.EventMessageLogger.LogMessage(CType(3, AeccEventMessageType), m_name, "No merging has been done as the second source surface '" & m_targetSurface.Name & "' has only 1 vertex at station '" & Me.GetStationNameWithUnit() & "'")
 
             Return False
         End If
@@ -226,7 +226,7 @@ Public Class OperationBatchMergeAcrossSections
         ' operation never replaces an existing result.
         If Not m_destinationBreakline Is Nothing Then
             ' Existing breakline, skip it
-            m_editor.EventMessageLogger.LogMessage(CType(2, AeccEventMessageType), m_name, "No merging has been done as the merge surface '" & CType(m_destinationSurface, AeccTinSurface).Name & "' is not empty at station '" & Me.GetStationNameWithUnit() & "'")
+            m_editor.EventMessageLogger.LogMessage(CType(2, AeccEventMessageType), m_name, "No merging has been done as the merge surface '" & m_destinationSurface.Name & "' is not empty at station '" & Me.GetStationNameWithUnit() & "'")
 
             Return False
         End If

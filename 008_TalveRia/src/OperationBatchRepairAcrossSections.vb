@@ -1,7 +1,6 @@
 Imports Autodesk.AECC.Interop.Land
 Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.Geometry
-Imports utiliti = Autodesk.AECC.Interop.UiLand
 
 
 Public Class OperationBatchRepairAcrossSections
@@ -34,7 +33,7 @@ Public Class OperationBatchRepairAcrossSections
         Dim repaired As Boolean
 
         breakline = Nothing
-        UtilityGeometry.SetSSEOperation = 6
+        UtilityGeometry.SetSSEOperation = SSE_Operation.Repair
         m_editor.EditForm.SetWaitDisplay(True, "repair " & GetStationNameWithUnit(), False)
 
         Try

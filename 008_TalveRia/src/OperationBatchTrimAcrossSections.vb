@@ -1,7 +1,6 @@
 Imports Autodesk.AECC.Interop.Land
 Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.Geometry
-Imports utiliti = Autodesk.AECC.Interop.UiLand
 
 
 Public Class OperationBatchTrimAcrossSections
@@ -41,7 +40,7 @@ Public Class OperationBatchTrimAcrossSections
         Dim rightSkipped As Boolean = False
         Dim onlyOneSectionBreakline As Boolean
 
-        UtilityGeometry.SetSSEOperation = 2
+        UtilityGeometry.SetSSEOperation = SSE_Operation.Trim
         m_editor.EditForm.SetWaitDisplay(True, "trim " & GetStationNameWithUnit(), False)
 
         Try

@@ -3,7 +3,6 @@ Imports System.Runtime.InteropServices
 Imports aeccdb = Autodesk.AECC.Interop.Land
 Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.Geometry
-Imports utiliti = Autodesk.AECC.Interop.UiLand
 
 
 Public Class OperationCopySurface

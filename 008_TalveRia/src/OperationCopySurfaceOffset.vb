@@ -700,7 +700,7 @@ Public Class OperationCopySurfaceOffset
             Dim ii As Integer
             Dim j As Integer
 
-            UtilityGeometry.SetSSEOperation = 4
+            UtilityGeometry.SetSSEOperation = SSE_Operation.Copy
             m_sourceSurface = m_editor.Surfaces.Item(m_editOption.SourceSurface)
             m_destinationSurface = m_editor.Surfaces.Item(m_editOption.DestinationSurface)
 

@@ -78,7 +78,7 @@ Public Class ProgressDlg
             Me.m_tb.Value = Me.m_tb.Maximum
         Else
             Dim iInc As Integer
-            iInc = CInt(If(PlayMode = ProgressDlg.Modetype.Forward, 1, If(PlayMode = ProgressDlg.Modetype.Reverse, -1, 0)))
+            iInc = If(PlayMode = ProgressDlg.Modetype.Forward, 1, If(PlayMode = ProgressDlg.Modetype.Reverse, -1, 0))
             Me.m_tb.Value = Me.m_tb.Value + iInc
         End If
         ' Preview and label update happen only after setParent has been called.

@@ -258,7 +258,7 @@ Public Module UtilityGeometry
         '
         ' For operations other than batch extend (3) it always returns the first intersect point as the
         ' return variable intersectPoints(0) even if multiple intersect points were found.
-        If m_iSSE_Operation <> 3 Then
+        If m_iSSE_Operation <> SSE_Operation.Extend Then
             ' The first hit in scan order wins and the loop stops.
             For indexVertex = indexStart To indexEnd Step indexInterval
                 lineSegment = polyline.GetLineSegment2dAt(indexVertex)
@@ -279,7 +279,7 @@ Public Module UtilityGeometry
         '
         ' For batch extend (3), find the index to first matching line segment first
         ' and intersect point. Store the intersect point to m_intersectPoint.
-        If m_iSSE_Operation = 3 Then
+        If m_iSSE_Operation = SSE_Operation.Extend Then
             ' Every segment is scanned. indexExtract ends at the last hitting segment in scan
             ' order, while the point is chosen below by distance.
             For indexVertex = indexStart To indexEnd Step indexInterval
@@ -361,12 +361,12 @@ Public Module UtilityGeometry
         If indexIntersect < 0 Then
             intersectPoint = New acGe.Point2d()
         Else
-            If m_iSSE_Operation <> 3 Then
+            If m_iSSE_Operation <> SSE_Operation.Extend Then
                 intersectPoint = intersectPoints(0)
             End If
             ' Mode 3 returns the hit nearest the destination end rather than the first in scan
             ' order.
-            If m_iSSE_Operation = 3 Then
+            If m_iSSE_Operation = SSE_Operation.Extend Then
                 intersectPoint = m_intersectPoint
             End If
         End If
@@ -698,15 +698,15 @@ Public Module UtilityGeometry
         ' (1,0), (0,1) sums to -1, which is counter-clockwise and returns False. Collinear
         ' points sum to 0 and return True.
         Dim bRetVal As Boolean = False
-        Dim double1, double2, double3, double4, bulge2 As Double
+        Dim term1, term2, term3, term4, signedAreaSum As Double
         Dim ptMP As acGe.Point3d = GetLineMidPoint(pt1, pt2)
-        bulge2 = 0
-        double1 = ((ptMP.X - pt1.X) * (ptMP.Y + pt1.Y))
-        double2 = ((pt2.X - ptMP.X) * (pt2.Y + ptMP.Y))
-        double3 = ((pt3.X - pt2.X) * (pt3.Y + pt2.Y))
-        double4 = ((pt1.X - pt3.X) * (pt1.Y + pt3.Y))
-        bulge2 = double1 + double2 + double3 + double4
-        If bulge2 < 0 Then
+        signedAreaSum = 0
+        term1 = ((ptMP.X - pt1.X) * (ptMP.Y + pt1.Y))
+        term2 = ((pt2.X - ptMP.X) * (pt2.Y + ptMP.Y))
+        term3 = ((pt3.X - pt2.X) * (pt3.Y + pt2.Y))
+        term4 = ((pt1.X - pt3.X) * (pt1.Y + pt3.Y))
+        signedAreaSum = term1 + term2 + term3 + term4
+        If signedAreaSum < 0 Then
             bRetVal = False
         Else
             bRetVal = True

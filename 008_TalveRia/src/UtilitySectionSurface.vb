@@ -3,7 +3,6 @@ Imports System.Linq
 Imports System.Windows.Forms
 
 Imports acDb = Autodesk.AutoCAD.DatabaseServices
-Imports acEd = Autodesk.AutoCAD.Interop.Common.AcadEntity
 Imports acGe = Autodesk.AutoCAD.Geometry
 
 Imports aeccDb = Autodesk.Civil.DatabaseServices

@@ -3,7 +3,7 @@ Imports Autodesk.AutoCAD.Runtime
 ''' <summary>
 ''' AutoCAD calls Initialize on load and Terminate on unload; both are empty.
 ''' </summary>
-Public Class Class1
+Public Class AcSectionSurfaceEditorApplication
     Implements IExtensionApplication
 
     Public Sub Initialize() Implements IExtensionApplication.Initialize

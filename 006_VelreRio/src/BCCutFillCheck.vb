@@ -327,11 +327,11 @@ Public Class BCCutFillCheck
             ' Layout mode draws only a preview link from the origin to (dMult * width, ±width *
             ' |grade|) and exits before any target is read. Cut draws upward and Fill downward;
             ' for example, width 6, grade 1, Fill, side 0 gives (6, -6).
-            Dim lFacotr As Double = 1.0 ' positive
-            If lLayoutType = 0 Then lFacotr = -1.0 'negative
+            Dim dLayoutSign As Double = 1.0 ' positive
+            If lLayoutType = 0 Then dLayoutSign = -1.0 'negative
             Dim PointCenter As Point = points.Add(0, 0, "")
             PointCenter.IsHidden = False
-            Dim PointLayout As Point = points.Add(dMult * dLayoutWidth, lFacotr * dLayoutWidth * Math.Abs(dLayoutGrade), "")
+            Dim PointLayout As Point = points.Add(dMult * dLayoutWidth, dLayoutSign * dLayoutWidth * Math.Abs(dLayoutGrade), "")
             Dim oLayoutPoints(1) As Point
             Dim oLayoutLinks(1) As Link
             oLayoutPoints(0) = PointCenter

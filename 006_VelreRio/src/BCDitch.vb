@@ -223,7 +223,7 @@ Public Class BCDitch
         Dim dElev7 As Double, dElev8 As Double, dElev9 As Double, dElev10 As Double
         Dim dSurf7 As Double, dSurf8 As Double, dSurf9 As Double, dSurf10 As Double
         Dim dOS0() As Double, dOD0() As Double
-        Dim oPoint7 As Double, oPoint11 As Double
+        Dim dSideMult As Double, dSlopeDirMult As Double
         Dim dOS1 As Double, dOD7 As Double, dZigZagY As Double
         Dim dOS13 As Double, dOD13 As Double
         Dim iSuccessorPt As Integer
@@ -297,12 +297,12 @@ Public Class BCDitch
 
         ' Offsets are built for side 0 and mirrored by this factor. Side 1 makes every outward
         ' step negative.
-        oPoint7 = 1.0
-        If nSW = 1 Then oPoint7 = -1.0
+        dSideMult = 1.0
+        If nSW = 1 Then dSideMult = -1.0
 
         ' SlopeDirection 1 flips the sign of the default and subgrade slopes.
-        oPoint11 = 1.0
-        If nSD.Equals(1) Then oPoint11 = -1.0
+        dSlopeDirMult = 1.0
+        If nSD.Equals(1) Then dSlopeDirMult = -1.0
 
         theAlignment = Nothing
         tmPoint = New PointInMem 'Station and offset from the alignment for the baseline
@@ -324,12 +324,12 @@ Public Class BCDitch
 
             ' In mode 1 the default slope is used with the direction sign applied.
             ' SubgradeSuperelevation 0 makes the subgrade follow that slope too.
-            dOS1 = dDefaultSlopeDef * oPoint11
+            dOS1 = dDefaultSlopeDef * dSlopeDirMult
 
             If nSubgradeSuperelevation = 0 Then
                 dOD7 = dOS1
             Else
-                dOD7 = dSubgradeDefaultSlope * oPoint11
+                dOD7 = dSubgradeDefaultSlope * dSlopeDirMult
             End If
 
         Else
@@ -348,7 +348,7 @@ Public Class BCDitch
                         Utilities.RecordError(corridorState, CType(-2147221482, CorridorError), "Ditch offset target", SASName)
                         Exit Sub
                     Else
-                        dOffTarget = Math.Abs(dOffTargetOffset - tmPoint.Offset) * oPoint7
+                        dOffTarget = Math.Abs(dOffTargetOffset - tmPoint.Offset) * dSideMult
                         bOffsetTargetFound = True
                     End If
                 Else
@@ -397,8 +397,8 @@ Public Class BCDitch
             nSubgradeSuperelevation = SubgradeSuperType
 
             ' The direction sign is applied only after GetSubgradeSuper has run.
-            dOS1 = dOS1 * oPoint11
-            dOD7 = dOD7 * oPoint11
+            dOS1 = dOS1 * dSlopeDirMult
+            dOD7 = dOD7 * dSlopeDirMult
 
             'Get targets, if present
             Try
@@ -438,7 +438,7 @@ Public Class BCDitch
         ' is kept and its extra characters are not read here.
         If sPointLabelToggles.Length < 14 Then sPointLabelToggles = sPointLabelToggles & StrDup(14 - sPointLabelToggles.Length, "N"c)
 
-        Call BCCommon.SideSlopeCalc(dOS0, dOD0, dGran1Depth, dGran2Depth, dGran3Depth, 0.0, oPoint7, dOS1, dGran12S, dGran3S, dOD7, CBool(nSD.Equals(1)))
+        Call BCCommon.SideSlopeCalc(dOS0, dOD0, dGran1Depth, dGran2Depth, dGran3Depth, 0.0, dSideMult, dOS1, dGran12S, dGran3S, dOD7, CBool(nSD.Equals(1)))
         Call BCCommon.SideSlopeDraw(Points2, Links2, Shapes2, Points, Links, Shapes, dOS0, dOD0, dGran1Depth, dGran2Depth, dGran3Depth, False, 0.0, sPointLabelToggles)
 
         'Check for gravel-free subgrade
@@ -484,7 +484,7 @@ Public Class BCDitch
         iLastBasePoint = If(dGran3Depth + dGran2Depth = 0, 3, If(dGran3Depth = 0, 5, 7))
 
         'Foreslope end point used for intersections
-        dOS0(0) = dOS0(7) + oPoint7 * 100
+        dOS0(0) = dOS0(7) + dSideMult * 100
         dOD0(0) = dOD0(7) - 100 * dFS
 
         If bOffsetTargetFound Or bElevationTargetFound Then
@@ -558,10 +558,10 @@ Public Class BCDitch
 
                 ' Point 9 steps IDW outward and IDS down, and point 10 steps ODW outward and ODS
                 ' up. For example, IDW 1 and IDS 0.05 drop point 9 by 0.05 below point 8.
-                dOS0(9) = dOS0(8) + oPoint7 * dDitchWidth
+                dOS0(9) = dOS0(8) + dSideMult * dDitchWidth
                 dOD0(9) = dOD0(8) - dDitchWidth * dDitchSlope
 
-                dOS0(10) = dOS0(9) + oPoint7 * dDitchWidth2
+                dOS0(10) = dOS0(9) + dSideMult * dDitchWidth2
                 dOD0(10) = dOD0(9) + dDitchWidth2 * dDitchSlope2
 
             ElseIf nDTarget.Equals(2) Then 'Ditch bottom target is based on a ditch depth rather than an actual offset/elevation
@@ -603,11 +603,11 @@ Public Class BCDitch
                     dOD0(9) = dElevTarget
                     ' For example, point 8 at -0.8 with a target of -0.9 and IDS 0.05 puts point 9
                     ' 2.0 outward.
-                    dOS0(9) = dOS0(8) + oPoint7 * Math.Abs((dOD0(8) - dOD0(9)) / dDitchSlope)
+                    dOS0(9) = dOS0(8) + dSideMult * Math.Abs((dOD0(8) - dOD0(9)) / dDitchSlope)
 
                 End If
 
-                dOS0(10) = dOS0(9) + oPoint7 * dDitchWidth2
+                dOS0(10) = dOS0(9) + dSideMult * dDitchWidth2
                 dOD0(10) = dOD0(9) + dDitchWidth2 * dDitchSlope2
 
             Else
@@ -661,7 +661,7 @@ Public Class BCDitch
 
                         dOS0(8) = dOS6
                         dOD0(8) = dOD6
-                        dOS0(9) = dOS6 + oPoint7 * dDitchWidth
+                        dOS0(9) = dOS6 + dSideMult * dDitchWidth
                         dOD0(9) = dOD6 - dDitchWidth * dDitchSlope
 
                     End If
@@ -675,7 +675,7 @@ Public Class BCDitch
                         ' between points 7 and 9.
                         dOS0(9) = dOffTarget
                         dOD0(9) = dElevTarget
-                        dOS5 = dOS0(9) + oPoint7 * 100
+                        dOS5 = dOS0(9) + dSideMult * 100
                         dOD5 = dOD0(9) - 100 * dDitchSlope
 
                         If BCCommon.Intersect(dOS0(7), dOD0(7), dOS0(0), dOD0(0), dOS0(9), dOD0(9), dOS5, dOD5, dOS6, dOD6, BCCommon.ExtensionType.kBoth) Then
@@ -705,8 +705,8 @@ Public Class BCDitch
                     ' foreslope. For example, on side 0 with point 7 at 3, 0.5 below the origin,
                     ' target 6, IDW 1 and dFS 0.25, point 8 is at offset 5 and 1.0 below the
                     ' origin.
-                    dOS4 = dOffTarget - oPoint7 * dDitchWidth
-                    dOD4 = dOD0(7) - (dOS4 - dOS0(7)) / oPoint7 * dFS
+                    dOS4 = dOffTarget - dSideMult * dDitchWidth
+                    dOD4 = dOD0(7) - (dOS4 - dOS0(7)) / dSideMult * dFS
                     dOS5 = dOffTarget
                     dOD5 = dOD4 - dDitchWidth * dDitchSlope
 
@@ -737,8 +737,8 @@ Public Class BCDitch
                     ' on the foreslope. For example, target -1, IDW 1, IDS 0.05, point 7 at -0.5
                     ' and dFS 0.25 put point 8 at -0.95, 1.8 outward from point 7.
                     dOD4 = dElevTarget + dDitchWidth * dDitchSlope
-                    dOS4 = dOS0(7) + oPoint7 * (dOD0(7) - dOD4) / dFS
-                    dOS5 = dOS4 + oPoint7 * dDitchWidth
+                    dOS4 = dOS0(7) + dSideMult * (dOD0(7) - dOD4) / dFS
+                    dOS5 = dOS4 + dSideMult * dDitchWidth
                     dOD5 = dElevTarget
 
                     'Bail if ditch target is not pointing to the outside of the corridor
@@ -764,7 +764,7 @@ Public Class BCDitch
 
                 End If
 
-                dOS0(10) = dOS0(9) + oPoint7 * dDitchWidth2
+                dOS0(10) = dOS0(9) + dSideMult * dDitchWidth2
                 dOD0(10) = dOD0(9) + dDitchWidth2 * dDitchSlope2
 
             End If
@@ -786,10 +786,10 @@ Public Class BCDitch
             dOS0(8) = dOS6
             dOD0(8) = dOD6
 
-            dOS0(9) = dOS0(8) + oPoint7 * dDitchWidth
+            dOS0(9) = dOS0(8) + dSideMult * dDitchWidth
             dOD0(9) = dOD0(8) - dDitchWidth * dDitchSlope
 
-            dOS0(10) = dOS0(9) + oPoint7 * dDitchWidth2
+            dOS0(10) = dOS0(9) + dSideMult * dDitchWidth2
             dOD0(10) = dOD0(9) + dDitchWidth2 * dDitchSlope2
 
             'Limit the ditch slope rises in layout mode
@@ -798,12 +798,12 @@ Public Class BCDitch
                 ' width. For example, IDW 10 with IDS 0.05 would drop 0.5, so the width becomes
                 ' 0.25/0.05 = 5. Targets never apply in mode 1, so this branch covers it.
                 If Math.Abs(dDitchWidth * dDitchSlope) > (1 / 4) Then
-                    dOS0(9) = dOS0(8) + oPoint7 * If(dDitchWidth > 0, (1 / 4) / Math.Abs(dDitchSlope), -(1 / 4) / Math.Abs(dDitchSlope))
+                    dOS0(9) = dOS0(8) + dSideMult * If(dDitchWidth > 0, (1 / 4) / Math.Abs(dDitchSlope), -(1 / 4) / Math.Abs(dDitchSlope))
                     dOD0(9) = dOD0(8) - If(dDitchSlope > 0, (1 / 4), -(1 / 4))
                 End If
 
                 If Math.Abs(dDitchWidth2 * dDitchSlope2) > (1 / 2) Then
-                    dOS0(10) = dOS0(9) + oPoint7 * If(dDitchWidth2 > 0, (1 / 2) / Math.Abs(dDitchSlope2), -(1 / 2) / Math.Abs(dDitchSlope2))
+                    dOS0(10) = dOS0(9) + dSideMult * If(dDitchWidth2 > 0, (1 / 2) / Math.Abs(dDitchSlope2), -(1 / 2) / Math.Abs(dDitchSlope2))
                     dOD0(10) = dOD0(9) + If(dDitchSlope2 > 0, (1 / 2), -(1 / 2))
                 End If
             End If
@@ -825,7 +825,7 @@ Public Class BCDitch
         'Extend from PT2 to match PT1 elevation or build zig-zag
         dZigZagY = dBackSlope
         If dOD0(7) < dOD0(10) Then dZigZagY = dDitchSlope2
-        dOS0(11) = dOS0(10) + oPoint7 * ((dOD0(7) - dOD0(10)) / dZigZagY)
+        dOS0(11) = dOS0(10) + dSideMult * ((dOD0(7) - dOD0(10)) / dZigZagY)
         dOD0(11) = dOD0(7)
 
         bTrimBasePoints = False
@@ -854,32 +854,32 @@ Public Class BCDitch
             ' drops 1.5. The close point uses the same rule with a limit of 5, a rise of 0.75 and
             ' a run of 0.15.
             If dBackSlope > 1 Then
-                dOS0(12) = dOS0(iSuccessorPt) + oPoint7 * 1.5 / dBackSlope
+                dOS0(12) = dOS0(iSuccessorPt) + dSideMult * 1.5 / dBackSlope
                 dOD0(12) = dOD0(iSuccessorPt) + 1.5
             ElseIf dBackSlope < -1 Then
-                dOS0(12) = dOS0(iSuccessorPt) - oPoint7 * 1.5 / dBackSlope
+                dOS0(12) = dOS0(iSuccessorPt) - dSideMult * 1.5 / dBackSlope
                 dOD0(12) = dOD0(iSuccessorPt) - 1.5
             Else
-                dOS0(12) = dOS0(iSuccessorPt) + oPoint7 * 1.5
+                dOS0(12) = dOS0(iSuccessorPt) + dSideMult * 1.5
                 dOD0(12) = dOD0(iSuccessorPt) + 1.5 * dBackSlope
             End If
 
             If dCloseSlope > 5 Then
-                dOS13 = dOS0(12) + oPoint7 * 0.75 / dCloseSlope
+                dOS13 = dOS0(12) + dSideMult * 0.75 / dCloseSlope
                 dOD13 = dOD0(12) + 0.75
             ElseIf dCloseSlope < -5 Then
-                dOS13 = dOS0(12) - oPoint7 * 0.75 / dCloseSlope
+                dOS13 = dOS0(12) - dSideMult * 0.75 / dCloseSlope
                 dOD13 = dOD0(12) - 0.75
             Else
-                dOS13 = dOS0(12) + oPoint7 * 0.15
+                dOS13 = dOS0(12) + dSideMult * 0.15
                 dOD13 = dOD0(12) + 0.15 * dCloseSlope
             End If
 
         Else
             ' These fixed runs are replaced below when the surface searches find a point.
-            dOS0(12) = dOS0(iSuccessorPt) + oPoint7 * 1.5
+            dOS0(12) = dOS0(iSuccessorPt) + dSideMult * 1.5
             dOD0(12) = dOD0(iSuccessorPt) + 1.5 * dBackSlope
-            dOS13 = dOS0(12) + oPoint7 * 0.15
+            dOS13 = dOS0(12) + dSideMult * 0.15
             dOD13 = dOD0(12) + 0.15 * dCloseSlope
         End If
 
@@ -1005,7 +1005,7 @@ RecalculateOffset5and6:
                             End If
 
                             'Extend from PT2 to match PT1 elevation or build zig-zag
-                            dOS0(11) = dOS0(10) + oPoint7 * ((dOD0(7) - dOD0(10)) / dZigZagY)
+                            dOS0(11) = dOS0(10) + dSideMult * ((dOD0(7) - dOD0(10)) / dZigZagY)
                             dOD0(11) = dOD0(7)
                             bTrimBasePoints = False
                             bIntersectingPoints = False
@@ -1019,7 +1019,7 @@ RecalculateOffset5and6:
                             End If
 
                             'Build extensions from any new Ditch point, not intersecting the close extension for now
-                            dOS0(12) = dOS0(10) + oPoint7 * 3.0
+                            dOS0(12) = dOS0(10) + dSideMult * 3.0
                             dOD0(12) = dOD0(10) + 3.0 * dBackSlope
 
                         End If
@@ -1060,10 +1060,10 @@ RecalculateOffset5and6:
                             iDsgnPtToFix = 2
 
                             'Build extensions from any new Ditch point, not intersecting the close extension for now
-                            dOS0(12) = dOS0(10) + oPoint7 * 3.0
+                            dOS0(12) = dOS0(10) + dSideMult * 3.0
                             dOD0(12) = dOD0(10) + 3.0 * dBackSlope
 
-                            dOS0(11) = dOS0(10) + oPoint7 * 3.0
+                            dOS0(11) = dOS0(10) + dSideMult * 3.0
                             dOD0(11) = dOD0(10) + 3.0 * dBackSlope
 
                         End If
@@ -1105,10 +1105,10 @@ RecalculateOffset5and6:
                             iDsgnPtToFix = 1
 
                             'Build extensions from any new Ditch point, not intersecting the close extension for now
-                            dOS0(12) = dOS0(10) + oPoint7 * 3.0
+                            dOS0(12) = dOS0(10) + dSideMult * 3.0
                             dOD0(12) = dOD0(10) + 3.0 * dBackSlope
 
-                            dOS0(11) = dOS0(10) + oPoint7 * 3.0
+                            dOS0(11) = dOS0(10) + dSideMult * 3.0
                             dOD0(11) = dOD0(10) + 3.0 * dBackSlope
 
                         End If

@@ -146,7 +146,7 @@ Public Class BCRockDitch
         Dim LinkCode As Boolean
 
         Dim returnPoint As PointInMem
-        Dim tElevation As Double
+        Dim DTargetOffset As Double
         Dim alignmentId As ObjectId
         Dim alignTemp As Autodesk.Civil.DatabaseServices.Alignment
 
@@ -157,7 +157,7 @@ Public Class BCRockDitch
         Dim DDepth As Double
         Dim DFSlope As Double
         Dim DBSlope As Double
-        Dim WIDSl As Double
+        Dim DODW As Double
         Dim Dto As Double
         Dim DesSlp As Double
         Dim SGradeSlp As Double
@@ -168,7 +168,7 @@ Public Class BCRockDitch
 
         Dim OffTarIn As Double
         Dim DitUse As Long
-        Dim WODsl As Double
+        Dim DIDW As Double
         Dim DBMode As Long
         Dim Btoe As String
         Dim UseRock As Long
@@ -176,9 +176,9 @@ Public Class BCRockDitch
         Dim IfRockC2 As Double
         Dim Rck1C As Double
         Dim RockSl As Double
-        Dim iFyDitck2 As Double
-        Dim iFyDitck1 As Double
-        Dim BSSl As Double
+        Dim DCatch1 As Double
+        Dim DCatch2 As Double
+        Dim DCatch3 As Double
         Dim SG1SupE As Long
         Dim PointLabelToggles As String
         Dim VerNo As String
@@ -236,10 +236,10 @@ Public Class BCRockDitch
         DFSlope = GetParameter(PDc, "ForeSlope", ForeSlopeDefault)
         DDepth = GetParameter(PDc, "DitchDepth", DitchDepthDefault)
         DitUse = GetParameter(Plc, "DitchType", DitchTypeDefault)
-        ' IDW is read into WODsl and ODW into WIDSl. WODsl is the normal flat-bottom width and
-        ' WIDSl the wider one used for high rock cuts; both are saved back under their own keys.
-        WODsl = GetParameter(PDc, "IDW", IDWDefault)
-        WIDSl = GetParameter(PDc, "ODW", ODWDefault)
+        ' DIDW is the normal flat-bottom width and DODW the wider one used for high rock cuts;
+        ' both are saved back under their own keys.
+        DIDW = GetParameter(PDc, "IDW", IDWDefault)
+        DODW = GetParameter(PDc, "ODW", ODWDefault)
         Dto = GetParameter(PDc, "IDS", IDSDefault)
         DBMode = GetParameter(Plc, "BMode", DaylightDefault)
         DBSlope = GetParameter(PDc, "BKS", BackSlopeDefault)
@@ -250,12 +250,11 @@ Public Class BCRockDitch
         IfRockC1 = GetParameter(PDc, "RockHeight1", Height1Default)
         IfRockC2 = GetParameter(PDc, "RockHeight2", Height2Default)
         RockSl = GetParameter(PDc, "RockCheckSlope", RockCheckSlopeDefault)
-        ' CW1 goes to iFyDitck2 for a low rock cut, CW2 to iFyDitck1 for the middle band, and CW3
-        ' to BSSl for cuts above RockHeight2. Keep these pairs in step with the save block at the
-        ' end.
-        iFyDitck2 = GetParameter(PDc, "CW1", Catch1Default)
-        iFyDitck1 = GetParameter(PDc, "CW2", Catch2Default)
-        BSSl = GetParameter(PDc, "CW3", Catch3Default)
+        ' CW1 is the catch width for a low rock cut, CW2 for the middle band, and CW3 for cuts
+        ' above RockHeight2. Keep these in step with the save block at the end.
+        DCatch1 = GetParameter(PDc, "CW1", Catch1Default)
+        DCatch2 = GetParameter(PDc, "CW2", Catch2Default)
+        DCatch3 = GetParameter(PDc, "CW3", Catch3Default)
         DesSlp = GetParameter(PDc, "DefaultSlope", DefaultSlopeDefault)
         Gran1D = GetParameter(PDc, "Gran1Depth", Gran1DepthDefault)
         Gran2D = GetParameter(PDc, "Gran2Depth", Gran2DepthDefault)
@@ -289,13 +288,13 @@ Public Class BCRockDitch
             Utilities.RecordError(corridorState, CorridorError.InvalidParamValue, "DitchDepth", SASName)
             DDepth = 0.3
         End If
-        If (WODsl < 0.0) Then
+        If (DIDW < 0.0) Then
             Utilities.RecordError(corridorState, CorridorError.InvalidParamValue, "IDW", SASName)
-            WODsl = IDWDefault
+            DIDW = IDWDefault
         End If
-        If (WIDSl < 0.0) Then
+        If (DODW < 0.0) Then
             Utilities.RecordError(corridorState, CorridorError.InvalidParamValue, "ODW", SASName)
-            WIDSl = ODWDefault
+            DODW = ODWDefault
         End If
 
         ' The left side (Side 1) draws toward negative offsets; every horizontal step is
@@ -348,10 +347,10 @@ Public Class BCRockDitch
                         Exit Sub
                     End If
 
-                    ' tElevation holds a signed horizontal offset from the origin, not an
-                    ' elevation. The sign follows the side: an origin at 5.0 and a target at 12.0
-                    ' on the right give 7.0, while a left-side target 7.0 further out gives -7.0.
-                    tElevation = Math.Abs(OffTarIn - returnPoint.Offset) * WInDir
+                    ' DTargetOffset is a signed horizontal offset from the origin. The sign follows the side: an
+                    ' origin at 5.0 and a target at 12.0 on the right give 7.0, while a left-side target 7.0
+                    ' further out gives -7.0.
+                    DTargetOffset = Math.Abs(OffTarIn - returnPoint.Offset) * WInDir
 
                     pointTargetExists = True
                 Else
@@ -445,9 +444,9 @@ Public Class BCRockDitch
         Dim pty As PointInMem
         Dim alid As ObjectId
         Dim pt0 As IPoint
-        Dim bIsTrue As Boolean
-        Dim bError As Boolean
-        Dim bIntBError As Boolean
+        Dim bRockFound3 As Boolean
+        Dim bRockFound1 As Boolean
+        Dim bRockFound2 As Boolean
 
         ' Short toggle strings are padded with "N" to 12 characters so the Substring calls below
         ' cannot throw. Missing positions mean the label is off.
@@ -487,8 +486,8 @@ Public Class BCRockDitch
                     Xint(9) = Xint(8)
                     Yint(9) = Yint(8)
                 Else
-                    Xint(9) = Xint(8) + (WInDir * WODsl)
-                    Yint(9) = Yint(8) - (WODsl * Dto)
+                    Xint(9) = Xint(8) + (WInDir * DIDW)
+                    Yint(9) = Yint(8) - (DIDW * Dto)
                 End If
             Else
                 Xint(8) = Xint(7)
@@ -498,8 +497,8 @@ Public Class BCRockDitch
                     Xint(9) = Xint(8)
                     Yint(9) = Yint(8)
                 ElseIf DitUse = 2 Then
-                    Xint(9) = Xint(8) + (WInDir * WODsl)
-                    Yint(9) = Yint(8) - (WODsl * Dto)
+                    Xint(9) = Xint(8) + (WInDir * DIDW)
+                    Yint(9) = Yint(8) - (DIDW * Dto)
                 End If
             End If
         End If
@@ -508,20 +507,20 @@ Public Class BCRockDitch
             ' With an offset target only, a V ditch bottom sits on the foreslope at the target
             ' offset. A flat bottom keeps DDepth for the inside point and stretches its bottom out
             ' to the target.
-            If (tElevation * WInDir) > (Xint(7) * WInDir) Then
+            If (DTargetOffset * WInDir) > (Xint(7) * WInDir) Then
 
                 If DitUse.Equals(1) Then
-                    Xint(8) = tElevation
-                    Yint(8) = Yint(7) - ((tElevation - Xint(7)) * DFSlope * WInDir)
+                    Xint(8) = DTargetOffset
+                    Yint(8) = Yint(7) - ((DTargetOffset - Xint(7)) * DFSlope * WInDir)
                     Xint(9) = Xint(8)
                     Yint(9) = Yint(8)
                 Else
                     If DitUse.Equals(2) Then
                         Xint(8) = Xint(7) + WInDir * DDepth / DFSlope
                         Yint(8) = Yint(7) - DDepth
-                        If (tElevation * WInDir) > (Xint(8) * WInDir) Then
-                            Xint(9) = tElevation
-                            Yint(9) = Yint(8) - ((tElevation - Xint(8)) * Dto * WInDir)
+                        If (DTargetOffset * WInDir) > (Xint(8) * WInDir) Then
+                            Xint(9) = DTargetOffset
+                            Yint(9) = Yint(8) - ((DTargetOffset - Xint(8)) * Dto * WInDir)
                         Else
                             Utilities.RecordInfo(corridorState, CorridorError.None, "Ditch width is zero, due to offset target being at or inside the first ditch point", SASName)
                             Xint(9) = Xint(8)
@@ -547,7 +546,7 @@ Public Class BCRockDitch
             ' either is at, above or inside it. A flat bottom takes the elevation for the inside
             ' point and the offset for the outside point.
             If DitUse = 1 Then
-                Xint(8) = tElevation
+                Xint(8) = DTargetOffset
                 Yint(8) = ditchElevationTarget
                 If (Xint(8) * WInDir) <= (Xint(7) * WInDir) Or Yint(8) > Yint(7) Then
                     Utilities.RecordInfo(corridorState, CorridorError.None, "Offset and/or elevation targets are at, above, or inside the PSS point, ditch depth is set at zero", SASName)
@@ -566,9 +565,9 @@ Public Class BCRockDitch
                     Yint(8) = Yint(7)
                 End If
 
-                If (tElevation * WInDir) > (Xint(8) * WInDir) Then
-                    Xint(9) = tElevation
-                    Yint(9) = Yint(8) - ((tElevation - Xint(8)) * Dto * WInDir)
+                If (DTargetOffset * WInDir) > (Xint(8) * WInDir) Then
+                    Xint(9) = DTargetOffset
+                    Yint(9) = Yint(8) - ((DTargetOffset - Xint(8)) * Dto * WInDir)
                 Else
                     Utilities.RecordInfo(corridorState, CorridorError.None, "Ditch width is zero, due to offset target being at or inside the first ditch point", SASName)
                     Xint(9) = Xint(8)
@@ -582,16 +581,16 @@ Public Class BCRockDitch
                 ' Math.Max keeps the catch width no narrower than DvD1IND1, so the ditch is at
                 ' least DDepth deep. For example, CW1 3.0 and WdthITC 2.0 give a run of 1.0 and,
                 ' at ForeSlope 0.5, a drop of 0.5.
-                Xint(8) = Xint(7) + (WInDir * (Math.Max(iFyDitck2, DvD1IND1) - WdthITC))
-                Yint(8) = Yint(7) - ((Math.Max(iFyDitck2, DvD1IND1) - WdthITC) * DFSlope)
+                Xint(8) = Xint(7) + (WInDir * (Math.Max(DCatch1, DvD1IND1) - WdthITC))
+                Yint(8) = Yint(7) - ((Math.Max(DCatch1, DvD1IND1) - WdthITC) * DFSlope)
                 Xint(9) = Xint(8)
                 Yint(9) = Yint(8)
             Else
                 If DitUse = 2 Then
                     Xint(8) = Xint(7) + WInDir * DDepth / DFSlope
                     Yint(8) = Yint(7) - DDepth
-                    Xint(9) = Xint(8) + (WInDir * WODsl)
-                    Yint(9) = Yint(8) - (WODsl * Dto)
+                    Xint(9) = Xint(8) + (WInDir * DIDW)
+                    Yint(9) = Yint(8) - (DIDW * Dto)
                 End If
             End If
         End If
@@ -623,9 +622,9 @@ Public Class BCRockDitch
         bBad = True
         LinkTop2 = True
 
-        bError = False
-        bIntBError = False
-        bIsTrue = False
+        bRockFound1 = False
+        bRockFound2 = False
+        bRockFound3 = False
 
         'GET SURFACE INTERSECTIONS
         'Rock line checks
@@ -675,9 +674,9 @@ Public Class BCRockDitch
                     pt0 = corridorState.IntersectSurface(alid, alignmentId, pty, If(Sde.Equals(1), False, True), RockSl)
                     ' The first hit replaces the +1.0 start value; after that only a higher
                     ' surface wins, so each point is measured to the highest of the four surfaces.
-                    If pt0 IsNot Nothing AndAlso (bError = False Or bError And (pt0.Elevation > RckSrf1)) Then
+                    If pt0 IsNot Nothing AndAlso (bRockFound1 = False Or bRockFound1 And (pt0.Elevation > RckSrf1)) Then
                         RckSrf1 = pt0.Elevation
-                        bError = True
+                        bRockFound1 = True
                     End If
                 Catch
                 End Try
@@ -688,9 +687,9 @@ Public Class BCRockDitch
                     pty.Offset = returnPoint.Offset + Xint(8)
                     pty.Elevation = returnPoint.Elevation + Yint(8)
                     pt0 = corridorState.IntersectSurface(alid, alignmentId, pty, If(Sde.Equals(1), False, True), RockSl)
-                    If pt0 IsNot Nothing AndAlso (bIntBError = False Or bIntBError And (pt0.Elevation > RckSrf2)) Then
+                    If pt0 IsNot Nothing AndAlso (bRockFound2 = False Or bRockFound2 And (pt0.Elevation > RckSrf2)) Then
                         RckSrf2 = pt0.Elevation
-                        bIntBError = True
+                        bRockFound2 = True
                     End If
                 Catch
                 End Try
@@ -698,7 +697,7 @@ Public Class BCRockDitch
                 ' A V ditch has one bottom point, so the outside result is the inside one.
                 If DitUse = 1 Then
                     RckSrf3 = RckSrf2
-                    bIsTrue = bIntBError
+                    bRockFound3 = bRockFound2
                 Else
                     'Ditch bottom outside point surface intersection
                     Try
@@ -706,9 +705,9 @@ Public Class BCRockDitch
                         pty.Offset = returnPoint.Offset + Xint(9)
                         pty.Elevation = returnPoint.Elevation + Yint(9)
                         pt0 = corridorState.IntersectSurface(alid, alignmentId, pty, If(Sde.Equals(1), False, True), RockSl)
-                        If pt0 IsNot Nothing AndAlso (bIsTrue = False Or bIsTrue And (pt0.Elevation > RckSrf3)) Then
+                        If pt0 IsNot Nothing AndAlso (bRockFound3 = False Or bRockFound3 And (pt0.Elevation > RckSrf3)) Then
                             RckSrf3 = pt0.Elevation
-                            bIsTrue = True
+                            bRockFound3 = True
                         End If
                     Catch
                     End Try
@@ -731,15 +730,15 @@ Public Class BCRockDitch
         If DitUse = 1 Then
             If pointTargetExists.Equals(False) And elevationTargetExists.Equals(False) Then
                 If DvD2IND2 > IfRockC2 Then
-                    Xint(8) = Xint(7) + (WInDir * ((Math.Max(BSSl, DvD1IND1)) - WdthITC))
-                    Yint(8) = Yint(7) - ((Math.Max(BSSl, DvD1IND1) - WdthITC) * DFSlope)
+                    Xint(8) = Xint(7) + (WInDir * ((Math.Max(DCatch3, DvD1IND1)) - WdthITC))
+                    Yint(8) = Yint(7) - ((Math.Max(DCatch3, DvD1IND1) - WdthITC) * DFSlope)
                 Else
                     If DvD2IND2 > IfRockC1 Then
-                        Xint(8) = Xint(7) + (WInDir * (Math.Max(iFyDitck1, DvD1IND1) - WdthITC))
-                        Yint(8) = Yint(7) - ((Math.Max(iFyDitck1, DvD1IND1) - WdthITC) * DFSlope)
+                        Xint(8) = Xint(7) + (WInDir * (Math.Max(DCatch2, DvD1IND1) - WdthITC))
+                        Yint(8) = Yint(7) - ((Math.Max(DCatch2, DvD1IND1) - WdthITC) * DFSlope)
                     Else
-                        Xint(8) = Xint(7) + (WInDir * (Math.Max(iFyDitck2, DvD1IND1) - WdthITC))
-                        Yint(8) = Yint(7) - ((Math.Max(iFyDitck2, DvD1IND1) - WdthITC) * DFSlope)
+                        Xint(8) = Xint(7) + (WInDir * (Math.Max(DCatch1, DvD1IND1) - WdthITC))
+                        Yint(8) = Yint(7) - ((Math.Max(DCatch1, DvD1IND1) - WdthITC) * DFSlope)
                     End If
                 End If
                 Xint(9) = Xint(8)
@@ -751,11 +750,11 @@ Public Class BCRockDitch
                 ' with RockHeightCheck off. A cut above RockHeight1 needs RockHeightCheck = 1. An
                 ' offset target keeps the width already set.
                 If DvD2IND2 > IfRockC1 And UseRock = 1 Or DvD2IND2 > 10 Then
-                    Xint(9) = Xint(8) + (WInDir * WIDSl)
-                    Yint(9) = Yint(8) - (WIDSl * Dto)
+                    Xint(9) = Xint(8) + (WInDir * DODW)
+                    Yint(9) = Yint(8) - (DODW * Dto)
                 Else
-                    Xint(9) = Xint(8) + (WInDir * WODsl)
-                    Yint(9) = Yint(8) - (WODsl * Dto)
+                    Xint(9) = Xint(8) + (WInDir * DIDW)
+                    Yint(9) = Yint(8) - (DIDW * Dto)
                 End If
             End If
         End If
@@ -926,8 +925,8 @@ Public Class BCRockDitch
 
         ' When the USERS1 system variable contains "TOP", the links are passed to
         ' MakeTopDatumLinksUnique.
-        Dim VerNoGl As String = Application.GetSystemVariable("USERS1")
-        If VerNoGl.ToUpper.Contains("TOP") Then BCCommon.MakeTopDatumLinksUnique(LnksC)
+        Dim sUsers1 As String = Application.GetSystemVariable("USERS1")
+        If sUsers1.ToUpper.Contains("TOP") Then BCCommon.MakeTopDatumLinksUnique(LnksC)
 
         'Save Parameters
         Plc.Add("Side", Sde)
@@ -938,16 +937,16 @@ Public Class BCRockDitch
         ' input when targets or rock checks set the ditch.
         PDc.Add("DitchDepth", Yint(7) - Yint(8))
         Plc.Add("DitchType", DitUse)
-        PDc.Add("IDW", WODsl)
-        PDc.Add("ODW", WIDSl)
+        PDc.Add("IDW", DIDW)
+        PDc.Add("ODW", DODW)
         PDc.Add("IDS", Dto)
         Plc.Add("RockHeightCheck", UseRock)
         PDc.Add("RockHeight1", IfRockC1)
         PDc.Add("RockHeight2", IfRockC2)
         PDc.Add("RockCheckSlope", RockSl)
-        PDc.Add("CW1", iFyDitck2)
-        PDc.Add("CW2", iFyDitck1)
-        PDc.Add("CW3", BSSl)
+        PDc.Add("CW1", DCatch1)
+        PDc.Add("CW2", DCatch2)
+        PDc.Add("CW3", DCatch3)
         PDc.Add("DefaultSlope", DesSlp)
         PDc.Add("Gran1Depth", Gran1D)
         PDc.Add("Gran2Depth", Gran2D)

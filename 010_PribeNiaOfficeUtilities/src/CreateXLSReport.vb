@@ -42,7 +42,7 @@ Public Class CreateXLSReport
 
 #Region "Form, Timer, and All Tabs"
 
-    Private Sub CreateXSsurfaces_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub CreateXLSReport_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         IAMCLOSING = True
     End Sub
 
@@ -54,7 +54,7 @@ Public Class CreateXLSReport
         lblStatus.Refresh()
     End Sub
 
-    Private Sub CreateXSsurfaces_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub CreateXLSReport_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         ' The XML is read from a fixed name in the temp folder. The template and help file are
         ' expected beside the executing assembly.
@@ -132,14 +132,14 @@ Public Class CreateXLSReport
         Dim ProjectStuff As System.Xml.XmlNodeList
         Dim MaterialStuff As System.Xml.XmlNodeList
         Dim SingleStation As System.Xml.XmlNode
-        Dim Cut As String
-        Dim Fill As String
+        Dim Volume As String
+        Dim CumVolume As String
         Dim NumSta As Integer
         Dim ThisSta As String
         Dim Material As String
         Dim counter As Integer
         Dim counter2 As Integer
-        Dim Volume As String
+        Dim Area As String
         Dim root As System.Xml.XmlNode = nodes.DocumentElement
 
         ProjectStuff = root.SelectNodes("//AeccEarthworkXML/Project")
@@ -192,12 +192,11 @@ Public Class CreateXLSReport
                 MaterialStuff = ProjectStuff.Item(x).SelectNodes("MaterialCrossSects/MaterialCrossSect")
                 For Each SingleStation In MaterialStuff
                     Material = SingleStation.Attributes.GetNamedItem("name").Value
-                    Volume = SingleStation.Attributes.GetNamedItem("area").Value
-                    Cut = SingleStation.Attributes.GetNamedItem("volume").Value
-                    Fill = SingleStation.Attributes.GetNamedItem("cumVolume").Value
-                    ' The entry is tab-separated as station, material, area, volume, cumVolume,
-                    ' whatever the local variable names say.
-                    StationData(counter2) = ThisSta & vbTab & Material & vbTab & Volume & vbTab & Cut & vbTab & Fill
+                    Area = SingleStation.Attributes.GetNamedItem("area").Value
+                    Volume = SingleStation.Attributes.GetNamedItem("volume").Value
+                    CumVolume = SingleStation.Attributes.GetNamedItem("cumVolume").Value
+                    ' The entry is tab-separated as station, material, area, volume, cumVolume.
+                    StationData(counter2) = ThisSta & vbTab & Material & vbTab & Area & vbTab & Volume & vbTab & CumVolume
                     counter2 += 1
                 Next
                 counter += 1
@@ -284,7 +283,7 @@ Public Class CreateXLSReport
         Dim MaterialArea As Object(,)
 
         Dim counter As Integer
-        Dim QuantitySurfaceName As String
+        Dim sStationEntry As String
 
         Dim TotalPerMaterial As Dictionary(Of String, Double)
         Dim NewValue As String
@@ -295,7 +294,7 @@ Public Class CreateXLSReport
         Dim objWorkBook As Microsoft.Office.Interop.Excel._Workbook
         Dim rng As Microsoft.Office.Interop.Excel.Range
         Dim sItemValues() As String
-        Dim sLastMaterialName As String
+        Dim sLastStation As String
 
         Dim errUF As Exception
         Dim err As Exception
@@ -379,21 +378,21 @@ Public Class CreateXLSReport
         ' back in one assignment rather than cell by cell.
         MaterialArea = rng.Value                        'Get this sheet
 
-        sLastMaterialName = ""
+        sLastStation = ""
         TotalPerMaterial = New Dictionary(Of String, Double)
 
         NumRows = UBound(Stations)
         For counter = 0 To NumRows
-            QuantitySurfaceName = Stations(counter)
+            sStationEntry = Stations(counter)
             'Get all data and feed into sheet and array
-            If InStr(QuantitySurfaceName, vbTab) > 0 Then
-                sItemValues = Split(QuantitySurfaceName, vbTab)
+            If InStr(sStationEntry, vbTab) > 0 Then
+                sItemValues = Split(sStationEntry, vbTab)
                 ' Column A shows the station only on the first row of its material block. Repeated
                 ' station values are blanked.
-                If sLastMaterialName = sItemValues(0) Then
+                If sLastStation = sItemValues(0) Then
                     sItemValues(0) = ""
                 Else
-                    sLastMaterialName = sItemValues(0)
+                    sLastStation = sItemValues(0)
                 End If
                 If TotalPerMaterial.ContainsKey(sItemValues(1)) Then
                     ' Column E is this running sum of the file's volume values, not the file's

@@ -235,17 +235,16 @@ Public Class FigureLabel
             If Not FigureLabelTILEMODE = acApp.GetSystemVariable("TILEMODE") Then Exit Sub
 
             If acApp.GetSystemVariable("CVPORT") = Vd.Viewport.AcadWindowId Then
-                Dim WdToEyeTransform As Matrix3d = Vd.Viewport.EyeToWorldTransform
+                Dim eyeToWorld As Matrix3d = Vd.Viewport.EyeToWorldTransform
                 ''This is the coordinates of the viewport, if there is no UCS active
                 ''it is the same as world coordinates
-                Dim cd As CoordinateSystem3d = WdToEyeTransform.CoordinateSystem3d
-                Dim paza As Vector3d = cd.Zaxis
+                Dim cd As CoordinateSystem3d = eyeToWorld.CoordinateSystem3d
                 Dim pcv_x_axis_on_xy As Vector3d
                 ' When the view looks straight along world Z, Z × Zaxis would be zero, so the Y
                 ' axis is used instead. 1/2^6 = 0.015625 is the tolerance on the X and Y parts.
                 ' The angle from this vector to the view X axis, about the view Z axis, is the
                 ' view's twist.
-                If Math.Abs(paza.X) < 1 / 2 ^ 6 And Math.Abs(cd.Zaxis.Y) < 1 / 2 ^ 6 Then  ' these should = 0
+                If Math.Abs(cd.Zaxis.X) < 1 / 2 ^ 6 And Math.Abs(cd.Zaxis.Y) < 1 / 2 ^ 6 Then  ' these should = 0
                     pcv_x_axis_on_xy = Vector3d.YAxis.CrossProduct(cd.Zaxis)
                 Else
                     pcv_x_axis_on_xy = Vector3d.ZAxis.CrossProduct(cd.Zaxis)
@@ -403,8 +402,8 @@ Public Class FigureLabel
             Dim sDistance As String, sDistance3D As String, sMessage As String, sDelta As String, sRadius As String, sSlope As String, sMTextMessage As String
 
             Dim vx As New Vector2d
-            Dim WdToEyeTransform As Matrix3d = vd.Viewport.EyeToWorldTransform
-            Dim cd As CoordinateSystem3d = WdToEyeTransform.CoordinateSystem3d
+            Dim eyeToWorld As Matrix3d = vd.Viewport.EyeToWorldTransform
+            Dim cd As CoordinateSystem3d = eyeToWorld.CoordinateSystem3d
 
             Dim pcv_x_axis_on_xy As Vector3d
             If Math.Abs(cd.Zaxis.X) < 1 / 2 ^ 6 And Math.Abs(cd.Zaxis.Y) < 1 / 2 ^ 6 Then  ' these should = 0
@@ -604,8 +603,8 @@ Public Class FigureLabel
             p0 = pts.Item(0)
             Dim sDistance As String, sDistance3D As String, sDelta As String, sRadius As String, sSlope As String, sMessage As String
 
-            Dim WdToEyeTransform As Matrix3d = vd.Viewport.EyeToWorldTransform
-            Dim cd As CoordinateSystem3d = WdToEyeTransform.CoordinateSystem3d
+            Dim eyeToWorld As Matrix3d = vd.Viewport.EyeToWorldTransform
+            Dim cd As CoordinateSystem3d = eyeToWorld.CoordinateSystem3d
             Dim pcv_x_axis_on_xy As Vector3d
             If Math.Abs(cd.Zaxis.X) < 1 / 2 ^ 6 And Math.Abs(cd.Zaxis.Y) < 1 / 2 ^ 6 Then  ' these should = 0
                 pcv_x_axis_on_xy = Vector3d.YAxis.CrossProduct(cd.Zaxis)

@@ -158,9 +158,9 @@ Public Class Main
         SSPrompt = ed.SelectImplied()
         If SSPrompt.Status = PromptStatus.OK Then
             SSet = SSPrompt.Value
-            Dim recentssaggregate = If(SSet.Count = 1, "", "s")
+            Dim pluralSuffix = If(SSet.Count = 1, "", "s")
 
-            If (MsgBox(SSet.Count.ToString("0") & " figure" & recentssaggregate & " are currently selected. Figure properties will be updated from the drawing back to the survey database." & vbLf & vbLf & "Please note that the correct survey database must be open for writing or a warning dialog will be displayed for each survey figure." & vbLf & vbLf & "Click OK to continue and another dialog will display when the operation is complete.", MsgBoxStyle.OkCancel + MsgBoxStyle.Information, "Confirm") = MsgBoxResult.Cancel) Then
+            If (MsgBox(SSet.Count.ToString("0") & " figure" & pluralSuffix & " are currently selected. Figure properties will be updated from the drawing back to the survey database." & vbLf & vbLf & "Please note that the correct survey database must be open for writing or a warning dialog will be displayed for each survey figure." & vbLf & vbLf & "Click OK to continue and another dialog will display when the operation is complete.", MsgBoxStyle.OkCancel + MsgBoxStyle.Information, "Confirm") = MsgBoxResult.Cancel) Then
                 Exit Sub
             End If
         Else

@@ -98,12 +98,12 @@ Public Class ListSLGroups
     End Sub
 
 
-    Private Sub CreateXSsurfaces_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub ListSLGroups_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         IAMCLOSING = True
         cc.UnLoadCOMObjects(False)
     End Sub
 
-    Private Sub CreateXSsurfaces_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub ListSLGroups_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         If cc.LoadCOMObjects = False Then
             Me.Close()

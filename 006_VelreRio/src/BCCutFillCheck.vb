@@ -72,23 +72,23 @@ Public Class BCCutFillCheck
 
         With corridorState.ParamsDouble
             'layout and slope Family
-            .Add("LayoutWidth", 6.0)
-            .Add("LayoutGrade", 1.0)
+            .Add("LayoutWidth", LayoutWidthDefault)
+            .Add("LayoutGrade", LayoutGradeDefault)
             .Add("Gran12S", Gran12SlopeDefault)
             .Add("Gran3S", Gran3SlopeDefault)
             .Add("ForeSlope", ForeSlopeDefault)
             'dithces
             .Add("DitchDepth", DitchDepthDefault)
-            .Add("IDW", 1.0)
-            .Add("ODW", 1.0)
+            .Add("IDW", IDWDefault)
+            .Add("ODW", ODWDefault)
             .Add("IDS", IDSDefault)
             .Add("ODS", ODSDefault)
             'foreslopes & subslopes
             .Add("DefaultSlope", DefaultSlopeDefault)
             'surface gravels
-            .Add("Gran1Depth", 0.15)
-            .Add("Gran2Depth", 0.15)
-            .Add("Gran3Depth", 0.3)
+            .Add("Gran1Depth", Gran1DepthDefault)
+            .Add("Gran2Depth", Gran2DepthDefault)
+            .Add("Gran3Depth", Gran3DepthDefault)
             'slopes
             .Add("SubgradeDefaultSlope", SubgradeDefaultSlopeDefault)
 

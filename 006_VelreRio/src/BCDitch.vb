@@ -438,7 +438,7 @@ Public Class BCDitch
         ' is kept and its extra characters are not read here.
         If sPointLabelToggles.Length < 14 Then sPointLabelToggles = sPointLabelToggles & StrDup(14 - sPointLabelToggles.Length, "N"c)
 
-        Call BCCommon.SideSlopeCalc(dOS0, dOD0, dGran1Depth, dGran2Depth, dGran3Depth, 0.0, dSideMult, dOS1, dGran12S, dGran3S, dOD7, CBool(nSD.Equals(1)))
+        Call BCCommon.SideSlopeCalc(dOS0, dOD0, dGran1Depth, dGran2Depth, dGran3Depth, 0.0, dSideMult, dOS1, dGran12S, dGran3S, dOD7, nSD.Equals(1))
         Call BCCommon.SideSlopeDraw(Points2, Links2, Shapes2, Points, Links, Shapes, dOS0, dOD0, dGran1Depth, dGran2Depth, dGran3Depth, False, 0.0, sPointLabelToggles)
 
         'Check for gravel-free subgrade
@@ -990,7 +990,7 @@ RecalculateOffset5and6:
 
                     Try
                         'Calculate Point 10 on the outside ditch slope
-                        IntersectionPoint = corridorState.IntersectSurface(ExistingSurfaceID, SubgradeAlignmentID, tmSearchPoint, Not CBool(nSW = 1), dDitchSlope2)
+                        IntersectionPoint = corridorState.IntersectSurface(ExistingSurfaceID, SubgradeAlignmentID, tmSearchPoint, Not (nSW = 1), dDitchSlope2)
 
                         If Not IntersectionPoint Is Nothing Then
 
@@ -1043,7 +1043,7 @@ RecalculateOffset5and6:
 
                     Try
                         'Calculate Point 9 on the inside ditch slope
-                        IntersectionPoint = corridorState.IntersectSurface(ExistingSurfaceID, SubgradeAlignmentID, tmSearchPoint, Not CBool(nSW = 1), -dDitchSlope)
+                        IntersectionPoint = corridorState.IntersectSurface(ExistingSurfaceID, SubgradeAlignmentID, tmSearchPoint, Not (nSW = 1), -dDitchSlope)
 
                         If Not IntersectionPoint Is Nothing Then
 
@@ -1085,7 +1085,7 @@ RecalculateOffset5and6:
 
                     Try
                         'Calculate Point 8 on the foreslope
-                        IntersectionPoint = corridorState.IntersectSurface(ExistingSurfaceID, SubgradeAlignmentID, tmSearchPoint, Not CBool(nSW = 1), -dGran3S)
+                        IntersectionPoint = corridorState.IntersectSurface(ExistingSurfaceID, SubgradeAlignmentID, tmSearchPoint, Not (nSW = 1), -dGran3S)
 
                         If Not IntersectionPoint Is Nothing Then
 
@@ -1129,7 +1129,7 @@ FindBackSlopeSurfaceIntersection:
                 Try
                     'Calculate the back slope point on the existing surface
                     Try
-                        IntersectionPoint = corridorState.IntersectSurface(ExistingSurfaceID, SubgradeAlignmentID, tmSearchPoint, Not CBool(nSW = 1), dBackSlope)
+                        IntersectionPoint = corridorState.IntersectSurface(ExistingSurfaceID, SubgradeAlignmentID, tmSearchPoint, Not (nSW = 1), dBackSlope)
                     Catch
                         IntersectionPoint = Nothing
                     End Try
@@ -1140,7 +1140,7 @@ FindBackSlopeSurfaceIntersection:
                         If CloseSurfaceID.Equals(ObjectId.Null) Then
                             IntersectionPoint2 = Nothing
                         Else
-                            IntersectionPoint2 = corridorState.IntersectSurface(CloseSurfaceID, SubgradeAlignmentID, tmSearchPoint, Not CBool(nSW = 1), dBackSlope)
+                            IntersectionPoint2 = corridorState.IntersectSurface(CloseSurfaceID, SubgradeAlignmentID, tmSearchPoint, Not (nSW = 1), dBackSlope)
                         End If
                     Catch
                         IntersectionPoint2 = Nothing
@@ -1179,7 +1179,7 @@ FindBackSlopeSurfaceIntersection:
                                 ' This near-vertical downward search from the existing-surface hit
                                 ' finds a close surface lying below it. In that case the close hit
                                 ' is used if there is one.
-                                IntersectionPoint3 = corridorState.IntersectSurface(CloseSurfaceID, SubgradeAlignmentID, IntersectionPoint, Not CBool(nSW = 1), -100000000.0) 'Force the Backslope point to be above the Close surface
+                                IntersectionPoint3 = corridorState.IntersectSurface(CloseSurfaceID, SubgradeAlignmentID, IntersectionPoint, Not (nSW = 1), -100000000.0) 'Force the Backslope point to be above the Close surface
                             Catch
                                 IntersectionPoint3 = Nothing
                             End Try
@@ -1224,7 +1224,7 @@ FindBackSlopeSurfaceIntersection:
                     tmSearchPoint.Elevation = dOD0(If(iDsgnPtToFix = 3, 10, If(iDsgnPtToFix = 2, 9, If(iDsgnPtToFix = 1, 8, 12)))) + tmPoint.Elevation
 
                     'Calculate the close point on the close surface
-                    IntersectionPoint = corridorState.IntersectSurface(CloseSurfaceID, SubgradeAlignmentID, tmSearchPoint, Not CBool(nSW = 1), dCloseSlope)
+                    IntersectionPoint = corridorState.IntersectSurface(CloseSurfaceID, SubgradeAlignmentID, tmSearchPoint, Not (nSW = 1), dCloseSlope)
 
                     If Not IntersectionPoint Is Nothing Then
                         ' A hit within 0.0001 of the start is ignored so no zero-length close link

@@ -500,7 +500,7 @@ Public Class BCILCB
                         If ilcb(0).Corners.ContainsKey(iTriggerPoint) Then
                             ' The key must be the same entry-index text used in the first pass.
                             ' Otherwise a second point would be created at the same spot.
-                            If pic.Contains(CStr(iOffsetPoint.ToString("0"))) Then
+                            If pic.Contains(iOffsetPoint.ToString("0")) Then
                                 oPoint2 = pic(iOffsetPoint.ToString("0"))
                             Else
                                 oPoint2 = oCorridorPoints.Add(ilcb(0).Offsets(iOffsetPoint) + dOffsetFact, ilcb(0).Elevations(iOffsetPoint) + dElevationFact, sPointCodeID)
@@ -530,8 +530,8 @@ Public Class BCILCB
                             oPointBottom2.IsHidden = True
                             iOffsetPoint = iOffsetPoint + 3
                         Else
-                            If pic.Contains(CStr(iOffsetPoint.ToString("0"))) Then
-                                oPointsShape(1) = pic(CStr(iOffsetPoint.ToString("0")))
+                            If pic.Contains(iOffsetPoint.ToString("0")) Then
+                                oPointsShape(1) = pic(iOffsetPoint.ToString("0"))
                             Else
                                 oPointsShape(1) = oCorridorPoints.Add(ilcb(0).Offsets(iOffsetPoint) + dOffsetFact, ilcb(0).Elevations(iOffsetPoint) + dElevationFact, sPointCodeID)
                             End If

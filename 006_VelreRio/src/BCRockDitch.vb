@@ -50,25 +50,25 @@ Public Class BCRockDitch
 
         Dim p As ParamLongCollection = corridorState.ParamsLong
 
-        pl = p.Add("Rock Surface", CInt(1))
+        pl = p.Add("Rock Surface", ParamLogicalNameType.Surface)
         pl.DisplayName = "Rock Surface"
 
-        pl = p.Add("Rock Surface A1", CInt(1))
+        pl = p.Add("Rock Surface A1", ParamLogicalNameType.Surface)
         pl.DisplayName = "Rock Surface A1"
 
-        pl = p.Add("Rock Surface A2", CInt(1))
+        pl = p.Add("Rock Surface A2", ParamLogicalNameType.Surface)
         pl.DisplayName = "Rock Surface A2"
 
-        pl = p.Add("Rock Surface A3", CInt(1))
+        pl = p.Add("Rock Surface A3", ParamLogicalNameType.Surface)
         pl.DisplayName = "Rock Surface A3"
 
-        pl = p.Add("Subgrade Alignment", CInt(4))
+        pl = p.Add("Subgrade Alignment", ParamLogicalNameType.OffsetTarget)
         pl.DisplayName = "Subgrade Alignment"
 
-        pl = p.Add("Ditch Offset", CInt(4))
+        pl = p.Add("Ditch Offset", ParamLogicalNameType.OffsetTarget)
         pl.DisplayName = "Ditch Offset"
 
-        pl = p.Add("Ditch Elevation", CInt(5))
+        pl = p.Add("Ditch Elevation", ParamLogicalNameType.ElevationTarget)
         pl.DisplayName = "Ditch Elevation"
 
     End Sub
@@ -111,7 +111,7 @@ Public Class BCRockDitch
         pL.Add("SlopeDirection", SlopeDirectionDefault)
         pS.Add("PointLabelToggles", PointLabelTogglesDefault)
         pD.Add("SubgradeDefaultSlope", SubgradeDefaultSlopeDefault)
-        pL.Add("SubgradeSuperelevation", 3)
+        pL.Add("SubgradeSuperelevation", SubgradeSuperelevationDefault)
         pL.Add("SubgradeUseSuperelevation", SubgradeUseSuperelevationDefault)
     End Sub
 
@@ -274,19 +274,19 @@ Public Class BCRockDitch
         ' drawing can go on.
         If (Gran1D < 0.0) Then
             Utilities.RecordError(corridorState, CorridorError.InvalidParamValue, "Gran1Depth", SASName)
-            Gran1D = 0.15
+            Gran1D = Gran1DepthDefault
         End If
         If (Gran2D < 0.0) Then
             Utilities.RecordError(corridorState, CorridorError.InvalidParamValue, "Gran2Depth", SASName)
-            Gran2D = 0.15
+            Gran2D = Gran2DepthDefault
         End If
         If (Gran3D < 0.0) Then
             Utilities.RecordError(corridorState, CorridorError.InvalidParamValue, "Gran3Depth", SASName)
-            Gran3D = 0.3
+            Gran3D = Gran3DepthDefault
         End If
         If (DDepth < 0.0) Then
             Utilities.RecordError(corridorState, CorridorError.InvalidParamValue, "DitchDepth", SASName)
-            DDepth = 0.3
+            DDepth = DitchDepthDefault
         End If
         If (DIDW < 0.0) Then
             Utilities.RecordError(corridorState, CorridorError.InvalidParamValue, "IDW", SASName)

@@ -32,10 +32,10 @@ Public Class BCShoulder
     Private Const NumShPoints As Integer = 18
     Private Const NumShLinks As Integer = 27
     ''' <summary>
-    ''' Sized with the literal 18, which must stay equal to NumShPoints; index 0 is unused.
+    ''' Sized with NumShPoints; index 0 is unused.
     ''' NumShPoints also names point 18, the Gran3 stagger point.
     ''' </summary>
-    Private oCorridorAddedPoints(18) As Point
+    Private oCorridorAddedPoints(NumShPoints) As Point
     ''' <summary>
     ''' Indexed by link number 1–27; NumShLinks is also the number of the last link.
     ''' </summary>
@@ -43,7 +43,7 @@ Public Class BCShoulder
     Private TopSurface As BCCommon.bcSurfaceType
     Private BotSurface As BCCommon.bcSurfaceType
     Private LinksAdded(NumShLinks) As Boolean
-    Private SAPoints(18) As SAPointType
+    Private SAPoints(NumShPoints) As SAPointType
     Private sVersion As String
     Private Const SASName As String = "BCShoulder"
     Private Const SideDefault As Integer = 0

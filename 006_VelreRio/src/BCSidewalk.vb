@@ -15,7 +15,7 @@ Public Class BCSidewalk : Inherits SATemplate
     Private oCorridorPoints As PointCollection
     Private oCorridorLinks As LinkCollection
     Private oCorridorShapes As ShapeCollection
-    Private oCorridorAddedPoints(48) As Point
+    Private oCorridorAddedPoints(NumPoints) As Point
     ''' <summary>
     ''' Slots 1 to 70 are used; slot 0 stays empty, and AddCodesToLinks starts at 1.
     ''' </summary>
@@ -25,7 +25,7 @@ Public Class BCSidewalk : Inherits SATemplate
     ''' Maps each point number to the visible point that stands for it after coincident points are
     ''' merged.
     ''' </summary>
-    Private ReplacementPoints(48) As Integer
+    Private ReplacementPoints(NumPoints) As Integer
 
     Private Const SASName As String = "BCSidewalk"
 

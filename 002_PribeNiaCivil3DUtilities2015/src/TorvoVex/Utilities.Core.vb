@@ -121,8 +121,7 @@ Public Class UtilitiesFree
             Dim AcHdl As Handle = New Handle(conv)
             ' False means no id is created for an unknown handle. On any failure the function
             ' falls through and returns ObjectId.Null.
-            Dim Adboid As ObjectId = acCurDb.GetObjectId(False, AcHdl, 0)
-            Return Adboid
+            Return acCurDb.GetObjectId(False, AcHdl, 0)
         Catch ex As System.Exception
             acCurEd.WriteMessage("Error Converting Handle:" + Hndl + vbLf + "Lateral or Mainline was deleted. Removed from update list")
         End Try

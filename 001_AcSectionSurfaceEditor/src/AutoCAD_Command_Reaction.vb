@@ -13,6 +13,7 @@ Public Module CommandLaunchSectionSurfaceEditor
                 Autodesk.AutoCAD.ApplicationServices.Application.ShowModelessDialog(sse.EditForm)
             End If
         Catch ex As Exception
+            System.Windows.Forms.MessageBox.Show(ex.Message, Editor.Name, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
         End Try
     End Sub
 End Module
@@ -74,6 +75,7 @@ Public Module CommandMakeSectionSurfaces
                 End If
             Next
         Catch ex As Exception
+            System.Windows.Forms.MessageBox.Show(ex.Message, Editor.Name, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
         End Try
     End Sub
 End Module

@@ -117,13 +117,13 @@ Public Class ControlBatchExtendAcrossSections
             Me.EnableEditOptionControls()
             Me.EnableApplyOptionControls()
             Me.EnableExtendOptionControls()
-            ' This replaces the Extend state set by EnableEditOptionControls, so here only the
-            ' name comparison decides it. ValidateChildren repeats the selection checks when the
-            ' button is clicked.
+            ' This replaces the Extend state set by EnableEditOptionControls, so here the name
+            ' comparison and the edit-side checkboxes decide it. ValidateChildren repeats the
+            ' selection checks when the button is clicked.
             If Me.ComboBoxTargetSurface.Text = Me.ComboBoxDestinationSurface.Text Then
                 Me.ButtonBatch.Enabled = False
             Else
-                Me.ButtonBatch.Enabled = True
+                Me.ButtonBatch.Enabled = (Me.CheckBoxEditLeft.Checked OrElse Me.CheckBoxEditRight.Checked)
             End If
         End If
     End Sub

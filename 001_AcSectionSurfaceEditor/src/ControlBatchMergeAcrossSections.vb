@@ -188,8 +188,9 @@ Public Class ControlBatchMergeAcrossSections
     Private Sub ButtonSourceSurface_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButtonSourceSurface.Click
         m_parent.SelectSurfaceName(True, MyClass.ComboBoxSourceSurface)
         ' If the pick changes the selection, SelectedIndexChanged has already run EnableChildren.
-        ' This comparison then sets the final button state from source against destination only.
-        If MyClass.ComboBoxSourceSurface.Text = MyClass.ComboBoxDestinationSurface.Text Then
+        ' This comparison then sets the final button state from source and target against
+        ' destination.
+        If MyClass.ComboBoxSourceSurface.Text = MyClass.ComboBoxDestinationSurface.Text OrElse MyClass.ComboBoxTargetSurface.Text = MyClass.ComboBoxDestinationSurface.Text Then
             MyClass.ButtonBatch.Enabled = False
         Else
             MyClass.ButtonBatch.Enabled = True
@@ -200,7 +201,7 @@ Public Class ControlBatchMergeAcrossSections
     End Sub
     Private Sub ButtonDestinationSurface_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButtonDestinationSurface.Click
         m_parent.SelectSurfaceName(True, MyClass.ComboBoxDestinationSurface)
-        If MyClass.ComboBoxSourceSurface.Text = MyClass.ComboBoxDestinationSurface.Text Then
+        If MyClass.ComboBoxSourceSurface.Text = MyClass.ComboBoxDestinationSurface.Text OrElse MyClass.ComboBoxTargetSurface.Text = MyClass.ComboBoxDestinationSurface.Text Then
             MyClass.ButtonBatch.Enabled = False
         Else
             MyClass.ButtonBatch.Enabled = True

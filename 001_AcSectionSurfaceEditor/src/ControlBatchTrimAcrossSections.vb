@@ -62,12 +62,12 @@ Public Class ControlBatchTrimAcrossSections
             EnableEditOptionControls()
             EnableApplyOptionControls()
 
-            ' This runs after EnableEditOptionControls, so this text comparison alone sets
-            ' ButtonBatch.Enabled.
+            ' This runs after EnableEditOptionControls, so this text comparison and the edit
+            ' options set ButtonBatch.Enabled.
             If Me.ComboBoxTargetSurface.Text = Me.ComboBoxDestinationSurface.Text Then
                 ButtonBatch.Enabled = False
             Else
-                ButtonBatch.Enabled = True
+                ButtonBatch.Enabled = (CheckBoxEditLeft.Checked OrElse CheckBoxEditRight.Checked)
             End If
 
         End If

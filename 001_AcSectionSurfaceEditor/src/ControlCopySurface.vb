@@ -116,7 +116,7 @@ Public Class ControlCopySurface
         m_txtHO_Right.Text = Math.Round(m_dHO_Right, m_iDistPrec).ToString
 
         m_txtLeftFeature.Text = ""
-        m_txtLeftFeature.Text = ""
+        m_txtRightFeature.Text = ""
 
         m_cbHO_Options_Left.SelectedIndex = 0
         m_cbHO_Options_Right.SelectedIndex = 0
@@ -436,7 +436,7 @@ Public Class ControlCopySurface
             m_dStaOffsets_Left = GetFigureStaOffsets(m_svFig_L)
             m_dStaOffsets_Right = GetFigureStaOffsets(m_svFig_R)
 
-            If ValidateChildren() Then
+            If m_bValidOffsets AndAlso ValidateChildren() Then
                 Dim sourceSurfaceName As String = ComboBoxSourceSurface.Text
                 Dim invalidChars As String = "<>/\"":;=|,*?`"
                 Dim editOptions As New EditOption
@@ -621,6 +621,7 @@ jump:
         If pr.Status = PromptStatus.OK Then
             m_dHO_Right = pr.Value
             m_txtHO_Right.Text = Math.Round(m_dHO_Right, m_iDistPrec).ToString
+            ValidateOffsets()
             EnableHorizOffsetOptions()
         End If
     End Sub
@@ -674,8 +675,6 @@ jump:
                 Using dl
                     dbMain = doc.Database
 
-                    Using dbMain
-
                         tr = dbMain.TransactionManager.StartTransaction
 
                         Using tr
@@ -688,7 +687,6 @@ jump:
 
 
                         End Using
-                    End Using
                 End Using
 
                 ' The new figure is checked against the station range at once, and Copy is updated
@@ -726,8 +724,6 @@ jump:
                 Using dl
                     dbMain = doc.Database
 
-                    Using dbMain
-
                         tr = dbMain.TransactionManager.StartTransaction
 
                         Using tr
@@ -739,7 +735,6 @@ jump:
                             m_txtRightFeature.Text = m_svFig_R.Name
 
                         End Using
-                    End Using
                 End Using
 
                 ValidateOffsets()
@@ -854,7 +849,6 @@ jump:
             Using dl
 
                 dbMain = doc.Database
-                Using dbMain
                     tr = dbMain.TransactionManager.StartTransaction
                     Using tr
                         bt = tr.GetObject(dbMain.BlockTableId, OpenMode.ForRead)
@@ -864,9 +858,8 @@ jump:
                         ' stay below the right distance at each sample line it crosses.
                         If Not m_svFig_L Is Nothing And Not m_bIsLeftOffsetByDist And m_bIsRightOffsetByDist Then
                             pPoly_L = convertFigureToPolyline(m_svFig_L)
-                            ' Only sample lines strictly inside the range are checked here. With
-                            ' one or two stations in the range this loop does not run.
-                            For iSl As Integer = (m_iStartIndex + 1) To (m_iEndIndex - 1)
+                            ' Every sample line in the range is checked here, ends included.
+                            For iSl As Integer = m_iStartIndex To m_iEndIndex
                                 sl = m_sampleLines(iSl)
                                 pc_L = New Point3dCollection
                                 dOff_L = 0
@@ -1055,7 +1048,6 @@ jump:
                             End If
                         End If
                     End Using
-                End Using
             End Using
             ' Copy is turned back on only after every check has passed.
             If m_bValidOffsets Then
@@ -1063,7 +1055,11 @@ jump:
             End If
 
         Catch ex As System.Exception
-            tr.Dispose() : dbMain.Dispose() : dl.Dispose()
+            m_bValidOffsets = False : ButtonCopy.Enabled = False
+            Try
+                tr.Dispose() : dl.Dispose()
+            Catch
+            End Try
             MessageBox.Show(ex.ToString)
         End Try
 
@@ -1122,8 +1118,8 @@ jump:
         Dim pt2 As Point2d
 
 
-        pline = New Polyline
-        plineSl = New Polyline3d
+        pline = Nothing
+        plineSl = Nothing
         dbCol = New DBObjectCollection
         dbColLwPoly = New DBObjectCollection
         lwPoly = Nothing
@@ -1139,8 +1135,8 @@ jump:
 
         For index As Integer = 0 To dbCol.Count - 1
             tempDbo = dbCol(index)
-            lineSl = New Line
-            arcSl = New Arc
+            lineSl = Nothing
+            arcSl = Nothing
             ptF = New Point2d
             pt2 = New Point2d
             tempEnt = CType(tempDbo, Autodesk.AutoCAD.DatabaseServices.Entity)
@@ -1179,9 +1175,15 @@ jump:
             Else
                 Dim ent As Autodesk.AutoCAD.DatabaseServices.Entity = lwPolyTemp
                 lwPoly.JoinEntity(ent)
+                lwPolyTemp.Dispose()
             End If
         Next
 
+        For Each explodedObj As DBObject In dbCol
+            explodedObj.Dispose()
+        Next
+
+        If lwPoly Is Nothing Then Return Nothing
         pline = CType(lwPoly, Polyline)
         ' Elevation 0 puts the figure in the same plane as the lines from convertSampleLineToLine.
         pline.Elevation = 0
@@ -1222,6 +1224,7 @@ jump:
                 dStaOffsets.Add(m_align.GetStationStringWithEquations(sl.Station), dOffset)
             Next
         Catch ex As System.Exception
+            m_bValidOffsets = False
             MessageBox.Show(ex.ToString)
         End Try
 

@@ -166,6 +166,7 @@ Public Class ControlEditInSection
 
         Dim tm As TransactionManager = Main.DocumentTransactionManager
         Dim tr As Transaction = tm.StartTransaction()
+        Try
 
         Dim destinationSurfaceName As String = ComboBoxDestinationSurface.Text
         Dim destinationSurface As AeccTinSurface = m_parent.Editor.Surfaces.Item(destinationSurfaceName)
@@ -247,7 +248,9 @@ Public Class ControlEditInSection
             Next 'for each entity in breakline.BreaklineEntities
         Next 'for each breakline in the dictionary of breaklines
         tr.Commit()
-        tr.Dispose()
+        Finally
+            tr.Dispose()
+        End Try
 
         Return dictionaryStationDataDictionaries
     End Function

@@ -260,6 +260,7 @@ Public Class Editor
                         ' Set before the visibility test, so later events are ignored even when
                         ' the form was already hidden.
                         m_documentClosedEventHandled = True
+                        RemoveHandler DocumentManager.DocumentActivationChanged, AddressOf HandleDocumentActivationChangedEvent
                         If m_editForm.Visible Then
                             m_editForm.ForceToClose()
                         End If

@@ -25,7 +25,7 @@ Partial Public Class FormEditSectionSurfaces
         Extend
         Copy
         Merge
-        CopySurface
+        CopySurface = Copy
     End Enum
 
     Private m_editor As Editor = Nothing
@@ -1022,6 +1022,9 @@ Partial Public Class FormEditSectionSurfaces
         ' The first point of the first station fixes the surface name that every point in the file
         ' must match. Stations must lie within the alignment's start and end stations, inclusive.
         ' Checking stops at the first problem, so only one message is shown.
+        If m_editor.ImportData.Keys.Count = 0 Then
+            Return res
+        End If
         Dim firstStationInFile As Double = m_editor.ImportData.Keys.First()
         Dim firstSurfaceNameInFile As String = m_editor.ImportData.Item(firstStationInFile).StationDataPoints.Item(0).SurfaceName
 
@@ -1091,7 +1094,7 @@ Partial Public Class FormEditSectionSurfaces
         Try
             Main.SetSectionViewDisplayOrder()
             LoadComboBoxAlignment(ComboBoxAlignment)
-            Dim startIndex As Integer = ComboBoxStation.SelectionStart
+            Dim startIndex As Integer = 0
             Dim selectedIndex As Integer = ComboBoxStation.SelectedIndex
             LoadComboBoxStation(ComboBoxStation, startIndex, selectedIndex)
 
@@ -1224,6 +1227,7 @@ Partial Public Class FormEditSectionSurfaces
         iMilliseconds = CInt(1000 * Math.Round(dSeconds, 1))
         hEvent = New AutoResetEvent(False)
         hEvent.WaitOne(iMilliseconds, False)
+        hEvent.Dispose()
     End Sub
 
     ''' <summary>

@@ -247,12 +247,11 @@ Partial Public Class FormNewSurface
     Private Sub m_cbSurfaceStyles_DrawItem(ByVal sender As Object, ByVal e As DrawItemEventArgs) Handles m_cbSurfaceStyles.DrawItem
         If e.Index <> -1 Then
             If (e.State And DrawItemState.Selected) = DrawItemState.Selected Then
-                ' The fill starts 18 pixels in so the icon column at the left is not painted over.
-                ' The text starts at 17.
-                e.Graphics.FillRectangle(SystemBrushes.Highlight, New RectangleF(e.Bounds.X + 18, e.Bounds.Y, e.Bounds.Width, e.Bounds.Height))
+                ' The text starts at 17, clear of the icon column at the left.
+                e.Graphics.FillRectangle(SystemBrushes.Highlight, e.Bounds)
                 e.Graphics.DrawString(m_cbSurfaceStyles.Items(e.Index).ToString(), m_cbSurfaceStyles.Font, SystemBrushes.HighlightText, New RectangleF(e.Bounds.X + 17, e.Bounds.Y, e.Bounds.Width, e.Bounds.Height))
             Else
-                e.Graphics.FillRectangle(SystemBrushes.Window, New RectangleF(e.Bounds.X + 18, e.Bounds.Y, e.Bounds.Width, e.Bounds.Height))
+                e.Graphics.FillRectangle(SystemBrushes.Window, e.Bounds)
                 e.Graphics.DrawString(m_cbSurfaceStyles.Items(e.Index).ToString(), m_cbSurfaceStyles.Font, SystemBrushes.WindowText, New RectangleF(e.Bounds.X + 17, e.Bounds.Y, e.Bounds.Width, e.Bounds.Height))
             End If
 
@@ -311,15 +310,16 @@ Partial Public Class FormNewSurface
     End Sub
 
     Private Sub m_btnOK_Click(sender As Object, e As EventArgs) Handles m_btnOK.Click
-        Dim duplicateSurfaceExists As Boolean = False
+        Dim duplicateSurfaceExists As Boolean = True
 
         Me.m_sectionBasedSurfaceName = Me.m_txtSurfaceName.Text
 
         For Each oSurface As AeccSurface In m_allSurfaces
             Dim formattedSurfaceName As String = Nothing
-            ' The comparison below uses the name as typed. The message shows the formatted form.
+            ' The comparison below uses the formatted form and the name as typed. The message shows
+            ' the formatted form.
             formattedSurfaceName = UtilitySectionSurface.FormatSectionBasedSurfaceName(Me.m_sectionBasedSurfaceName)
-            If oSurface.Name = Me.m_sectionBasedSurfaceName Then
+            If oSurface.Name = formattedSurfaceName OrElse oSurface.Name = Me.m_sectionBasedSurfaceName Then
                 Dim sMessage As String = Nothing
                 Dim sCaption As String = Nothing
 

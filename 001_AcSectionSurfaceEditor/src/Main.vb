@@ -119,7 +119,6 @@ Public Module Main
             acadDocLock = acadDoc.LockDocument()
             Using acadDocLock
                 acadDB = acadDoc.Database
-                Using acadDB
                     acadTransaction = acadDB.TransactionManager.StartTransaction()
                     Using acadTransaction
                         acadBlockTable = acadTransaction.GetObject(acadDB.BlockTableId, DB.OpenMode.ForWrite)
@@ -127,7 +126,7 @@ Public Module Main
 
                         For Each acDbObject As DB.ObjectId In ModelSpace
                             '-----------------------------------------------------------------------------
-                            objReg = acDbObject.GetObject(DB.OpenMode.ForWrite)
+                            objReg = acDbObject.GetObject(DB.OpenMode.ForRead)
                             ' Get ID of the object
                             Dim blkDefId As DB.ObjectId = objReg.ObjectId
                             ' Get the object class name
@@ -156,7 +155,6 @@ Public Module Main
                         ' the transaction is never committed.
                         acadTransaction.Commit()
                     End Using
-                End Using
             End Using
         Catch ex As Exception
 

@@ -132,6 +132,7 @@ Public Class ManagerFiles
         ' Opening the writer overwrites any existing file. Lines use the same five-field
         ' layout that GetImportData reads.
         Dim fileWriter As New StreamWriter(fileName)
+        Try
         Dim ssdvData = GetExportDataEx(surfaceName)
 
         For Each key In ssdvData.Keys
@@ -158,7 +159,9 @@ Public Class ManagerFiles
             Next
         Next
 
+        Finally
         fileWriter.Close()
+        End Try
     End Sub
 
 
@@ -181,6 +184,7 @@ Public Class ManagerFiles
         '
         Dim data As New List(Of StationData)
         Dim stationData As StationData
+        Try
 
         For Each breakline As AECLAND.AeccSurfaceBreakline In sortedBreaklinesByStation.Values
             Dim lstEntities As Object() = breakline.BreaklineEntities
@@ -238,7 +242,9 @@ Public Class ManagerFiles
         Next
 
         t.Commit()
+        Finally
         t.Dispose()
+        End Try
 
         Return data
     End Function
@@ -252,6 +258,7 @@ Public Class ManagerFiles
         ' --- TRANSACTION ---
         '
         Dim t As Transaction = Main.DocumentTransactionManager.StartTransaction()
+        Try
 
 
         Dim surface As AECLAND.AeccTinSurface = m_editor.Surfaces(surfaceName)
@@ -302,17 +309,23 @@ Public Class ManagerFiles
                             Dim sdp As New StationDataPoint(0, offset, elevation, surface.Name, 0)
                             Dim station = Math.Round(stationFromOrigin, 3)
 
-                            stationData.Station = station
-
                             ' The first vertex at a new station registers this StationData
                             ' under that key. Later vertices with the same rounded station are
-                            ' appended to the registered entry.
-                            If data.ContainsKey(stationData.Station) Then
-                                Dim sdtAdd As StationData = data.Item(stationData.Station)
+                            ' appended to the registered entry. A vertex at a further new
+                            ' station gets its own entry.
+                            If data.ContainsKey(station) Then
+                                Dim sdtAdd As StationData = data.Item(station)
                                 sdtAdd.StationDataPoints.Add(sdp)
-                            Else
+                            ElseIf stationData.StationDataPoints.Count = 0 Then
+                                stationData.Station = station
                                 stationData.StationDataPoints.Add(sdp)
                                 data.Add(stationData.Station, stationData)
+                            Else
+                                Dim sdtNew As New StationData With {
+                                    .Station = station
+                                }
+                                sdtNew.StationDataPoints.Add(sdp)
+                                data.Add(station, sdtNew)
                             End If
                         End If
                     Next
@@ -323,7 +336,9 @@ Public Class ManagerFiles
         Next
 
         t.Commit()
+        Finally
         t.Dispose()
+        End Try
 
         Return data
     End Function

@@ -604,21 +604,19 @@ Public Class ManagerPolyline
             For i As Integer = 0 To pointList.Count - 1
                 x1 = Math.Round(pointList(i).X, 2)
                 y1 = Math.Round(pointList(i).Y, 2)
-                vertices.Add(pointList(i))
-
-                If i < pointList.Count - 2 Then
-                    x2 = Math.Round(pointList(i + 1).X, 2)
-                    y2 = Math.Round(pointList(i + 1).Y, 2)
+                If i = 0 Then
+                    vertices.Add(pointList(i))
+                Else
+                    x2 = Math.Round(pointList(i - 1).X, 2)
+                    y2 = Math.Round(pointList(i - 1).Y, 2)
 
                     ' Vertices count as equal when both coordinates match after rounding to two
                     ' decimals, so 10.004 and 10.001 are treated as the same point. The point kept
                     ' is the original, unrounded one.
                     If x1 = x2 And y1 = y2 Then
                     Else
-                        vertices.Add(pointList(i + 1))
+                        vertices.Add(pointList(i))
                     End If
-
-                    i = i + 1
 
                 End If
 

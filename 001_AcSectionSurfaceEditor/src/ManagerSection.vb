@@ -102,9 +102,10 @@ Public Class ManagerSection
                 ' key.
                 Dim sArray() As String = poly.Layer.Split("|".ToCharArray())
                 ' Get the Pline from the dictionary
-                Dim ObjectPoly As acDb.Polyline = m_Polylines(sArray(0) & "|" & SSI)
+                Dim ObjectPoly As acDb.Polyline = Nothing
+                m_Polylines.TryGetValue(sArray(0) & "|" & SSI, ObjectPoly)
                 'if the poly in the dictionary is not the poly that is being edited, replace it
-                If Not poly.UnmanagedObject = ObjectPoly.UnmanagedObject Then
+                If ObjectPoly IsNot Nothing AndAlso Not poly.UnmanagedObject = ObjectPoly.UnmanagedObject Then
 
                     ' The event came from a different wrapper for the same layer and station,
                     ' so the dictionary is pointed at the object that actually raised it.
@@ -113,14 +114,15 @@ Public Class ManagerSection
                     m_Polylines.Add(sArray(0) & "|" & SSI, poly)
 
                     'update any of the availablelayerObjects with the latest pline
-                    For Each layerObject As acDb.Polyline In m_seiCol.GetSection(SSI).AvailablePlines
-                        'get the index of the layerobject in the list
-                        Dim plineListIndex As Integer = m_seiCol.GetSection(SSI).AvailablePlines.IndexOf(layerObject)
+                    For Each layerObject As acDb.Polyline In m_seiCol.GetSection(SSI).AvailablePlines.ToList()
+                        'get the dictionary key of the layerobject
+                        Dim layerKey As String = layerObject.Layer.Split("|".ToCharArray())(0) & "|" & SSI
                         'get the layerobject's pline
-                        Dim layerPline As acDb.Polyline = m_Polylines.ElementAt(plineListIndex).Value
+                        Dim layerPline As acDb.Polyline = Nothing
+                        m_Polylines.TryGetValue(layerKey, layerPline)
                         'if we did not find the polyline from the dictionary, then update the availableSectionPolylines list
                         'to reprent the freshly edited polyline
-                        If Not m_seiCol.GetSection(SSI).AvailablePlines.Contains(layerPline) Then
+                        If layerPline IsNot Nothing AndAlso Not m_seiCol.GetSection(SSI).AvailablePlines.Contains(layerPline) Then
                             ' The stale polyline is swapped for the edited one, and its layer
                             ' is recorded as modified.
                             m_seiCol.GetSection(SSI).AvailablePlines.Remove(layerObject)
@@ -324,6 +326,8 @@ Public Class ManagerSection
                         Dim btr_id As acDb.ObjectId = btr.AppendEntity(polyline2d)
                         tr.AddNewlyCreatedDBObject(polyline2d, True)
                         AddSectionPolyline(polyline2d)
+                    Else
+                        polyline2d.Dispose()
                     End If
                     ' Counts every polyline passed in, including the ones skipped above.
                     count += 1
@@ -379,6 +383,10 @@ Public Class ManagerSection
 
                             Dim parray() As String = poly.Layer.Split("|".ToCharArray())
 
+                            If poly.IsReadEnabled() Then
+                                RemoveHandler poly.Modified, AddressOf HandleSectionModifiedEvent
+                                RemoveHandler poly.ModifyUndone, AddressOf HandleSectionModifiedEvent
+                            End If
                             m_Polylines.Remove(m_Polylines.ElementAt(iIndex).Key)
 
                         End If

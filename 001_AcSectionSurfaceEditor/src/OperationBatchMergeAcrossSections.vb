@@ -54,7 +54,7 @@ Public Class OperationBatchMergeAcrossSections
     ''' <summary>
     ''' The merge option is stored only when the base initialization succeeds.
     ''' </summary>
-    Public Function Initialize(ByVal editOption As EditOption,
+    Public Overloads Function Initialize(ByVal editOption As EditOption,
                                ByVal applyOption As ApplyOption,
                                ByVal mergeOption As MergeOption) As Boolean
         If Initialize(editOption, applyOption) = False Then Return False
@@ -1103,7 +1103,9 @@ Public Class OperationBatchMergeAcrossSections
                 Else
                     polylineNotIntersect = True
                 End If
-            ElseIf intersectPointMismatched Then
+            End If
+
+            If intersectPointMismatched Then
                 Throw New Exception("Intersection points are mismatched")
             ElseIf polylineNotIntersect Then
                 Throw New Exception("Sufaces do not intersect each other")

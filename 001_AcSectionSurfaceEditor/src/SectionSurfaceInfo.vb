@@ -166,9 +166,9 @@ Public Class SectionSurfaceInfo
                 For i As Integer = 0 To (DirectCast(m_sampleLines, IAeccSampleLines)).Count - 1
                     Dim lineI As AeccSampleLine = (DirectCast(m_sampleLines, IAeccSampleLines)).Item(i)
                     Dim stationNameI As String = (DirectCast(m_alignment, IAeccAlignment)).GetStationStringWithEquations(DirectCast(lineI, IAeccSampleLine).Station)
-                    ' This is a substring test, not an equality test: the first sample line whose
-                    ' station string appears anywhere in stationName is returned.
-                    If stationName.Contains(stationNameI) Then
+                    ' stationName must start with the sample line's station string, so a name with
+                    ' the drawing unit appended matches and a longer station containing it does not.
+                    If stationName.StartsWith(stationNameI) Then
                         stationIndex = i
                         Exit For
                     End If

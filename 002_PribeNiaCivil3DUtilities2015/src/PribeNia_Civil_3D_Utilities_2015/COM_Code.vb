@@ -54,6 +54,7 @@ Namespace PribeNia_Civil_3D_Utilities_2015
             ' no projects the result is "".
             Dim SurveyDB As String = ","
 
+            Try
             Using trx As Transaction = ThisNetDoc.Database.TransactionManager.StartTransaction
                 oAeccSurveyDoc = oAeccSurveyApp.ActiveDocument
 
@@ -76,7 +77,9 @@ Namespace PribeNia_Civil_3D_Utilities_2015
                 ' changes. The same applies in every method below.
                 trx.Dispose()
             End Using
-            LockObject.Dispose()
+            Finally
+                LockObject.Dispose()
+            End Try
 
             ListSurveyDatabases = SurveyDB.Trim(CChar(","))
             System.Windows.Forms.Application.DoEvents()
@@ -93,6 +96,7 @@ Namespace PribeNia_Civil_3D_Utilities_2015
 
             ThisNetDoc = Core.Application.DocumentManager.MdiActiveDocument
             LockObject = ThisNetDoc.LockDocument
+            Try
 
             ' This is the Civil 3D survey project object
             Using trx As Transaction = ThisNetDoc.Database.TransactionManager.StartTransaction
@@ -132,7 +136,9 @@ Namespace PribeNia_Civil_3D_Utilities_2015
                 End If
                 trx.Dispose()
             End Using
-            LockObject.Dispose()
+            Finally
+                LockObject.Dispose()
+            End Try
             System.Windows.Forms.Application.DoEvents()
 
             ' Return the value
@@ -149,12 +155,12 @@ Namespace PribeNia_Civil_3D_Utilities_2015
 
             ThisNetDoc = Core.Application.DocumentManager.MdiActiveDocument
             LockObject = ThisNetDoc.LockDocument
+            Try
 
             ' This is the Civil 3D survey project object
             Using trx As Transaction = ThisNetDoc.Database.TransactionManager.StartTransaction
-                ' Any failure while reading survey points is swallowed. PointNums then holds only
-                ' the IDs gathered before the failure, and the drawing-point pass below still
-                ' runs.
+                ' Any failure while reading survey points is passed on to the caller, and the
+                ' drawing-point pass below does not run.
                 Try
                     ' This is the Civil 3D survey project object
                     oAeccSurveyDoc = oAeccSurveyApp.ActiveDocument
@@ -175,6 +181,7 @@ Namespace PribeNia_Civil_3D_Utilities_2015
                         Next
                     End If
                 Catch
+                    Throw
                 End Try
 
 
@@ -183,6 +190,15 @@ Namespace PribeNia_Civil_3D_Utilities_2015
                 Dim oAeccPoints As Autodesk.AECC.Interop.Land.AeccPoints = oAeccLandDoc.Points
                 Dim oAeccPoint As Autodesk.AECC.Interop.Land.AeccPoint
 
+                Dim oAeccPointClass As Autodesk.AECC.Interop.Land.AeccUserDefinedPropertyClassification
+                ' This Add runs once per call, before the point loop.
+                oAeccPointClass = oAeccSurveyDatabase.PointUserDefinedPropertyClassifications.Add("BC_SavedAttributes")
+
+                ' The field type is String, so the saved rotation is stored as text.
+                oAeccPointClass.UserDefinedProperties.Add("GALDALIA Rotation", "GALDALIA Saved Rotation",
+                                                       Autodesk.AECC.Interop.Land.AeccUDPPropertyFieldType.aeccUDPPropertyFieldTypeString,
+                                                       False, False, Nothing, False, False, Nothing, False, Nothing, Nothing)
+
                 ' Count is 1-based here but Item is zero-based, hence idx - 1. For example, with 3
                 ' points the items read are 0, 1 and 2.
                 For idx As Integer = 1 To oAeccPoints.Count
@@ -190,15 +206,6 @@ Namespace PribeNia_Civil_3D_Utilities_2015
 
                     ' Every point in the land document is collected, whatever OnlyInDWG holds.
                     DwgPointIDs.Add(oAeccPoint.ObjectID)
-
-                    Dim oAeccPointClass As Autodesk.AECC.Interop.Land.AeccUserDefinedPropertyClassification
-                    ' This Add runs once per drawing point, not once per call.
-                    oAeccPointClass = oAeccSurveyDatabase.PointUserDefinedPropertyClassifications.Add("BC_SavedAttributes")
-
-                    ' The field type is String, so the saved rotation is stored as text.
-                    oAeccPointClass.UserDefinedProperties.Add("GALDALIA Rotation", "GALDALIA Saved Rotation",
-                                                           Autodesk.AECC.Interop.Land.AeccUDPPropertyFieldType.aeccUDPPropertyFieldTypeString,
-                                                           False, False, Nothing, False, False, Nothing, False, Nothing, Nothing)
 
                     ' This algorithm works because of the location where the new class was added to the collection.
                     For idy = 0 To CInt(oAeccLandApp.ActiveDocument.Database.PointUserDefinedPropertyClassifications.Count - 1)
@@ -224,7 +231,9 @@ Namespace PribeNia_Civil_3D_Utilities_2015
                 trx.Dispose()
 
             End Using
-            LockObject.Dispose()
+            Finally
+                LockObject.Dispose()
+            End Try
             System.Windows.Forms.Application.DoEvents()
 
             ' Return the value
@@ -255,6 +264,7 @@ Namespace PribeNia_Civil_3D_Utilities_2015
 
             ThisNetDoc = Core.Application.DocumentManager.MdiActiveDocument
             LockObject = ThisNetDoc.LockDocument
+            Try
 
             ' This is the Civil 3D survey project object
             Using trx As Transaction = ThisNetDoc.Database.TransactionManager.StartTransaction
@@ -282,13 +292,16 @@ Namespace PribeNia_Civil_3D_Utilities_2015
                 End If
                 trx.Dispose()
             End Using
-            LockObject.Dispose()
+            Finally
+                LockObject.Dispose()
+            End Try
             System.Windows.Forms.Application.DoEvents()
         End Function
 
         Public Sub OpenSurveyDatabase(ByRef sSurveyDatabase As String)
             ThisNetDoc = Core.Application.DocumentManager.MdiActiveDocument
             LockObject = ThisNetDoc.LockDocument
+            Try
 
             Using trx As Transaction = ThisNetDoc.Database.TransactionManager.StartTransaction
 
@@ -317,7 +330,9 @@ Namespace PribeNia_Civil_3D_Utilities_2015
                 trx.Dispose()
 
             End Using
-            LockObject.Dispose()
+            Finally
+                LockObject.Dispose()
+            End Try
             System.Windows.Forms.Application.DoEvents()
         End Sub
 
@@ -325,6 +340,7 @@ Namespace PribeNia_Civil_3D_Utilities_2015
         Public Sub CloseSurveyDatabase(ByVal Save As Boolean)
             ThisNetDoc = Core.Application.DocumentManager.MdiActiveDocument
             LockObject = ThisNetDoc.LockDocument
+            Try
 
             Using trx As Transaction = ThisNetDoc.Database.TransactionManager.StartTransaction
 
@@ -343,7 +359,9 @@ Namespace PribeNia_Civil_3D_Utilities_2015
                 trx.Dispose()
 
             End Using
-            LockObject.Dispose()
+            Finally
+                LockObject.Dispose()
+            End Try
             System.Windows.Forms.Application.DoEvents()
         End Sub
 

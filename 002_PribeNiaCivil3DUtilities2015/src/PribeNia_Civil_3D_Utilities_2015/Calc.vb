@@ -382,7 +382,7 @@ Public NotInheritable Class Calc
 
         dPolygonArea = 0.5 * (nX1 * (nY2 - nY3) + nX2 * (nY3 - nY1) + nX3 * (nY1 - nY2))
 
-        Return (dPolygonArea < 0)
+        Return (dPolygonArea >= 0)
 
     End Function
 

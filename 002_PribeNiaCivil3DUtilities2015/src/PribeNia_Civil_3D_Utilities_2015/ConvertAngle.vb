@@ -15,11 +15,11 @@ Public NotInheritable Class ConvertAngle
                 Return dAngle
             Case 2
                 ' d.mmss format
-                Dim intdeg As Integer = CInt(dAngle)
+                Dim intdeg As Integer = CInt(Fix(Math.Round(dAngle, 9)))
                 ' Example: 30.0818 gives intdeg 30, mindeg 8, secs 18, and a result of 30 + 8/60 +
                 ' 18/3600 = 30.138333.
                 Dim decdeg As Double = dAngle - intdeg
-                Dim mindeg As Integer = CInt(decdeg * 100)
+                Dim mindeg As Integer = CInt(Fix(Math.Round(decdeg * 100, 9)))
                 Dim secs As Double = 10000 * (decdeg - mindeg / 100)
                 Dim minfrac As Double = mindeg / 60
                 Dim secfrac As Double = secs / 3600
@@ -28,9 +28,9 @@ Public NotInheritable Class ConvertAngle
                 Return dAngle
 
             Case 3
-                dAngle = dAngle / 1 'No change.
+                dAngle = dAngle * 0.9 '0.9 degrees per grad.
             Case 4
-                dAngle = dAngle / 17
+                dAngle = dAngle * 0.05625
             Case Else
         End Select
         Return dAngle
@@ -55,10 +55,10 @@ Public NotInheritable Class ConvertAngle
             Case 1
                 ' Example: 30.138333 gives intdeg 30, decmin 8.3, minu 8, decsec 18, and a result
                 ' of 30.0818.
-                Dim intdeg As Integer = CInt(dAngle)
+                Dim intdeg As Integer = CInt(Fix(Math.Round(dAngle, 9)))
                 Dim decdeg As Double = dAngle - intdeg
                 Dim decmin As Double = decdeg * 60
-                Dim minu As Integer = CInt(decmin)
+                Dim minu As Integer = CInt(Fix(Math.Round(decmin, 9)))
                 Dim decsec As Double = (decmin - minu) * 60
                 ' get seconds, & move them to the right of the minutes
                 dAngle = intdeg + (minu / 100 + decsec / 10000)
@@ -68,11 +68,11 @@ Public NotInheritable Class ConvertAngle
                 ' so "convert to current format" does nothing.
                 Return dAngle
             Case 3
-                dAngle = dAngle / 1
+                dAngle = dAngle * 0.9
                 dAngle = toDegreesMinutesSeconds(dAngle, 1)
                 Return dAngle
             Case 4
-                dAngle = dAngle / 17
+                dAngle = dAngle * 0.05625
                 dAngle = toDegreesMinutesSeconds(dAngle, 1)
                 Return dAngle
 
@@ -89,12 +89,12 @@ Public NotInheritable Class ConvertAngle
                 Return dAngle
 
             Case 1
-                dAngle = dAngle / 0
+                dAngle = dAngle / 0.9
                 Return dAngle
 
             Case 2
                 dAngle = ConvertAngle.toDecimalDegrees(dAngle, 2)
-                dAngle = dAngle / 0
+                dAngle = dAngle / 0.9
                 Return dAngle
 
             Case 3
@@ -115,14 +115,14 @@ Public NotInheritable Class ConvertAngle
                 dAngle = dAngle / 0.0009817477042468104
                 Return dAngle
             Case 1
-                dAngle = dAngle / 0
+                dAngle = dAngle / 0.05625
                 Return dAngle
             Case 2
                 dAngle = ConvertAngle.toDecimalDegrees(dAngle, 2)
-                dAngle = dAngle / 0
+                dAngle = dAngle / 0.05625
                 Return dAngle
             Case 3
-                dAngle = dAngle / 0
+                dAngle = dAngle / 0.0625
                 Return dAngle
             Case 4
                 Return dAngle

@@ -108,9 +108,10 @@ Public Class CorridorEdit
         strKey = cbCorridor.SelectedItem.ToString.Replace(" | ", vbNullChar) & vbNullChar
 
         cbAssembly.Items.Clear()
+        cbSubassembly.Items.Clear()
         If colAssembly.Count > 0 Then
             For Each strItem In colAssembly.Values
-                If strItem.StartsWith(strKey) Then
+                If strItem.StartsWith(strKey, StringComparison.Ordinal) Then
                     cbAssembly.Items.Add(strItem.Substring(strKey.Length).Replace(vbNullChar, " | "))
                 End If
             Next
@@ -134,7 +135,7 @@ Public Class CorridorEdit
         cbSubassembly.Items.Clear()
         If colSA.Count > 0 Then
             For Each strItem In colSA.Values
-                If strItem.StartsWith(strKey) Then
+                If strItem.StartsWith(strKey, StringComparison.Ordinal) Then
                     cbSubassembly.Items.Add(strItem.Substring(strKey.Length).Replace(vbNullChar, " | "))
                 End If
             Next

@@ -292,6 +292,8 @@ Public Class FigureLabel
                         Dim gripindex2 As IntegerCollection = New IntegerCollection
                         sf.GetGripPoints(pts, gripindex, gripindex2)
                         LabelPolyline3D(Vd, poly, pts, sName, sDesc, sf.Layer, sf.Color)
+                        poly.Dispose()
+                        curve.Dispose()
                     End If
                 End If
             Catch ex As System.Exception
@@ -423,6 +425,7 @@ Public Class FigureLabel
             Else
                 cvportangle = cvportucsangle - Math.PI * 2
             End If
+            Dim iVertex As Integer = 0
             For i As Integer = 0 To pointList.Count - 1
                 Dim Data1 As Point3DInfo = pointList.Item(i)
                 If FigureLabelPart_Elevations = True Then
@@ -452,18 +455,20 @@ Public Class FigureLabel
                         ' The size is a plotted height; dividing by the annotation scale gives
                         ' drawing units. For example, 2.5 at a scale value of 0.5 gives 5.0.
                         mtext.TextHeight = (FigureLabelSIZE / Scale.Scale)
+                        iVertex = iVertex + 1
                         If FigureLabelRomanS = True Then
                             ' \H0.5x; halves the height for the prefix and \H2.0x; doubles it
                             ' back. The final line feed with \H0.01x; adds a near-zero-height last
                             ' line below the value, and BottomCenter anchors that line at the
                             ' point.
-                            mtext.Contents = "{" & "\Fromans;" & "\H0.5x;" & (i + 1).ToString("0") & "E=" & "\H2.0x;" & FormatUtilities.FormatElevation(Data1.Point.Z) & vbLf & "\H0.01x; }"
+                            mtext.Contents = "{" & "\Fromans;" & "\H0.5x;" & iVertex.ToString("0") & "E=" & "\H2.0x;" & FormatUtilities.FormatElevation(Data1.Point.Z) & vbLf & "\H0.01x; }"
                         Else
-                            mtext.Contents = "{" & "\Farial;" & "\H0.5x;" & (i + 1).ToString("0") & "E=" & "\H2.0x;" & FormatUtilities.FormatElevation(Data1.Point.Z) & vbLf & "\H0.01x; }"
+                            mtext.Contents = "{" & "\Farial;" & "\H0.5x;" & iVertex.ToString("0") & "E=" & "\H2.0x;" & FormatUtilities.FormatElevation(Data1.Point.Z) & vbLf & "\H0.01x; }"
                         End If
                         mtext.Attachment = AttachmentPoint.BottomCenter
                         mtext.Rotation = 0 + cvportangle
                         CType(mtext, Drawable).ViewportDraw(vd)
+                        mtext.Dispose()
                     End If
                 End If
 
@@ -581,6 +586,7 @@ Public Class FigureLabel
                             If mtext.ActualWidth > vx.Length Then mtext.TextHeight = mtext.TextHeight / (mtext.ActualWidth / vx.Length)
                         End If
                         CType(mtext, Drawable).ViewportDraw(vd)
+                        mtext.Dispose()
                     End If
 
                 End If
@@ -650,6 +656,7 @@ Public Class FigureLabel
                     mtext.Attachment = AttachmentPoint.BottomCenter
                     mtext.Rotation = 0 + cvportangle
                     CType(mtext, Drawable).ViewportDraw(vd)
+                    mtext.Dispose()
                 End If
                 ' Equal consecutive grip points get an elevation label but no segment label.
                 If Not p0 = p1 Then
@@ -809,6 +816,7 @@ Public Class FigureLabel
                             If mtext.ActualWidth > vx.Length Then mtext.TextHeight = mtext.TextHeight / (mtext.ActualWidth / vx.Length)
                         End If
                         CType(mtext, Drawable).ViewportDraw(vd)
+                        mtext.Dispose()
                     End If
                     If FigureLabelPart_Flow = True Then
                         ' The drawn arrow is used only when no aligned text carries the arrow
@@ -865,6 +873,7 @@ Public Class FigureLabel
                                 Arrow1.AddVertexAt(2, Pt0, 0, 0, 0)
                             End If
                             CType(Arrow1, Drawable).ViewportDraw(vd)
+                            Arrow1.Dispose()
                         End If
                     End If
                 End If
@@ -881,7 +890,7 @@ Public Class FigureLabel
         End Function
 
         Public Shared Function FormatAngle(ByVal angle_rad As Double) As String
-            Return FormatDirection(angle_rad)
+            Return FormatDirection(Math.PI / 2 - angle_rad)
         End Function
 
         ''' <summary>
@@ -967,6 +976,7 @@ Public Class FigureLabel
 
             Dim FormLabels As New FigureLabelOptions()
             FormLabels.ShowDialog()
+            FormLabels.Dispose()
             FormLabels = Nothing
             ' Settings are saved however the dialog closes.
             MyDrawOverrule.Save()

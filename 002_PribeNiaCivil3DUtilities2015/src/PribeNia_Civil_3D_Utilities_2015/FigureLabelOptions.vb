@@ -264,7 +264,7 @@ Public Class FigureLabelOptions
             txtSize.Text = "2.500" 'default
         End If
         'Put validated value into MyDrawOverrule
-        FigureLabel.MyDrawOverrule.FigureLabelSIZE = Val(txtSize.Text)
+        FigureLabel.MyDrawOverrule.FigureLabelSIZE = If(txtSize.Text = "2.500", 2.5, Double.Parse(txtSize.Text))
     End Sub
 
     Private Sub btnColor_Click(sender As Object, e As EventArgs) Handles btnColor.Click

@@ -25,7 +25,9 @@ Public Class Main
     Implements Autodesk.AutoCAD.Runtime.IExtensionApplication
 
     Public Sub Initialize() Implements IExtensionApplication.Initialize
-        Dim ed As Editor = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Editor
+        Dim doc As Document = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument
+        If doc Is Nothing Then Exit Sub
+        Dim ed As Editor = doc.Editor
         ed.WriteMessage("Initializing - " & My.Application.Info.AssemblyName)
     End Sub
 
@@ -293,10 +295,10 @@ Public Class Main
                 ' expected grade in example: {Grade In}*0.100*(180/PI)
                 exp2 = exp1.Substring(0, exp1.IndexOf("*") + 1)
                 exp3 = exp1.Substring(exp1.IndexOf("*") + 1)
-                exp3 = exp3.Substring(exp3.IndexOf(")"))
+                exp3 = exp3.Substring(exp3.IndexOfAny({")"c, "*"c}))
                 ' Rebuilds the expression from the text up to and including the first '*', then
-                ' the scale, then the text from the first ')' after that '*'. Whatever lay between
-                ' the '*' and that ')' is dropped. A ')' must follow the first '*', or IndexOf
+                ' the scale, then the text from the first ')' or '*' after that '*'. Whatever lay
+                ' between is dropped. A ')' or '*' must follow the first '*', or IndexOfAny
                 ' returns -1 and Substring throws.
                 exp1 = exp2 & CDbl(tv.Value).ToString("0.000").TrimEnd(TrimChars1).TrimEnd(TrimChars2) & exp3
 
@@ -310,7 +312,7 @@ Public Class Main
                 ' expected grade in example: {Grade Out}*0.100*(180/PI)
                 exp2 = exp1.Substring(0, exp1.IndexOf("*") + 1)
                 exp3 = exp1.Substring(exp1.IndexOf("*") + 1)
-                exp3 = exp3.Substring(exp3.IndexOf(")"))
+                exp3 = exp3.Substring(exp3.IndexOfAny({")"c, "*"c}))
                 exp1 = exp2 & CDbl(tv.Value).ToString("0.000").TrimEnd(TrimChars1).TrimEnd(TrimChars2) & exp3
 
                 ' If this setter fails, the Grade In expression above has already been changed and
@@ -352,6 +354,7 @@ Public Class Main
         ' InputBox returns an empty string on cancel, so nothing is changed.
         If answer.Length > 0 Then
 
+            If Not IsNumeric(answer) Then Exit Sub
             Dim newScale As Double = CDbl(answer)
             ' Compared after rounding to three decimals, so an entry such as 0.0004, which would
             ' be written as "0", also exits.
@@ -370,7 +373,7 @@ Public Class Main
             exp1 = doc.Styles.LabelStyles.ProfileLabelStyles.CurveLabelStyles.Expressions.Item("Grade In to Angle (10:1)").ExpressionString
             exp2 = exp1.Substring(0, exp1.IndexOf("*") + 1)
             exp3 = exp1.Substring(exp1.IndexOf("*") + 1)
-            exp3 = exp3.Substring(exp3.IndexOf(")"))
+            exp3 = exp3.Substring(exp3.IndexOfAny({")"c, "*"c}))
             exp1 = exp2 & exp4 & exp3
 
             Try
@@ -384,7 +387,7 @@ Public Class Main
             exp1 = doc.Styles.LabelStyles.ProfileLabelStyles.CurveLabelStyles.Expressions.Item("Grade Out to Angle (10:1)").ExpressionString
             exp2 = exp1.Substring(0, exp1.IndexOf("*") + 1)
             exp3 = exp1.Substring(exp1.IndexOf("*") + 1)
-            exp3 = exp3.Substring(exp3.IndexOf(")"))
+            exp3 = exp3.Substring(exp3.IndexOfAny({")"c, "*"c}))
             exp1 = exp2 & exp4 & exp3
 
             Try
@@ -985,6 +988,10 @@ Public Class Main
             ' The default namespace must be prefixed to every name, or elements in a namespaced
             ' LandXML file would not match.
             Dim xSurface As XElement = xDoc.Descendants(NS + "Surface").ElementAtOrDefault(0)
+            If xSurface Is Nothing Then
+                MsgBox("NEZ list of DataPoints not found, expecting TBC surface LandXML export.", MsgBoxStyle.Exclamation, "BCXMLTOCSV")
+                Exit Sub
+            End If
 
             Dim xBreaklineList = xSurface.Descendants(NS + "Breakline")
             Dim xPList = xSurface.Descendants(NS + "DataPoints")
@@ -1073,7 +1080,7 @@ Public Class Main
                 targetSaveAsFile.FilterIndex = 1
                 targetSaveAsFile.InitialDirectory = Path.GetDirectoryName(targetfilename)
                 targetSaveAsFile.RestoreDirectory = True
-                targetSaveAsFile.FileName = Path.GetFileName(targetfilename)
+                targetSaveAsFile.FileName = Path.GetFileName(ErrMsg)
                 If targetSaveAsFile.ShowDialog() = DialogResult.OK Then
                     ErrMsg = targetSaveAsFile.FileName
                 Else
@@ -1127,11 +1134,13 @@ Public Class Main
             Dim pr As PromptEntityResult = acDoc.Editor.GetEntity(options)
             ' The ratio is asked for even when no feature line was picked. It sets where along the
             ' segment the label is placed, with 0.5 as the default.
-            Dim myRatio As Double = CDbl(InputBox("Type in a ratio", "Ratio for GeneralSegmentLabel.Create", "0.5"))
+            Dim ratioText As String = InputBox("Type in a ratio", "Ratio for GeneralSegmentLabel.Create", "0.5")
+            If Not IsNumeric(ratioText) Then Exit Sub
+            Dim myRatio As Double = CDbl(ratioText)
             If pr.Status = PromptStatus.OK Then
 
                 Dim idLabel As ObjectId
-                ' Any failure creating or restyling the label is ignored, and the transaction is
+                ' Any failure creating or restyling the label is reported, and the transaction is
                 ' still committed.
                 Try
                     idLabel = GeneralSegmentLabel.Create(pr.ObjectId, myRatio, FeatureLineLabelStyleId, FeatureLineEndLabelStyleId)
@@ -1139,6 +1148,7 @@ Public Class Main
                     oLabel.StyleName = "PR Cut"
 
                 Catch ex As System.Exception
+                    ed.WriteMessage(vbLf & "Error creating label: " & ex.Message & vbLf)
                 End Try
             End If
             tr.Commit()

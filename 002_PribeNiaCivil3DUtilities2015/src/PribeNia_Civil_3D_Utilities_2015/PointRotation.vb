@@ -162,6 +162,7 @@ Public Class PointRotation
             End If
             e.DrawBackground()
             e.Graphics.DrawString(cbox.Items.Item(e.Index), myfont, brush, e.Bounds)
+            myfont.Dispose()
             e.DrawFocusRectangle()
         End Using
 
@@ -191,6 +192,7 @@ Public Class PointRotation
 
         If sDB <> sCurrentSDB Then
             sOriginalSDB = sDB
+            sCurrentSDB = sDB
             SetBusy()
             UpdateSurveyDatabaseList()
             ClearRadioButtons()
@@ -240,9 +242,13 @@ Public Class PointRotation
 
     Private Sub cmdSetSDB_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSetSDB.Click
 
+        If cbDBList.SelectedIndex < 0 Then
+            Exit Sub
+        End If
+
         SetBusy()
 
-        ' Requires a selected item. With an empty list SelectedIndex is -1 and Item throws.
+        ' Requires a selected item. With an empty list SelectedIndex is -1 and the handler returns above.
         sCurrentSDB = cbDBList.Items.Item(cbDBList.SelectedIndex).ToString
         cc.OpenSurveyDatabase(sCurrentSDB)
         Application.DoEvents()
@@ -359,8 +365,8 @@ Public Class PointRotation
             tr.Commit()
         Finally
             If Not tr Is Nothing Then tr.Dispose()
+            lock.Dispose()
         End Try
-        lock.Dispose()
 
         rbDrawingAll.Text = rbDrawingAll.Tag & " " & "(" & ssPoints.Count.ToString & ")"
         Application.DoEvents()
@@ -476,8 +482,8 @@ Public Class PointRotation
                 tr.Commit()
             Finally
                 If Not tr Is Nothing Then tr.Dispose()
+                lock.Dispose()
             End Try
-            lock.Dispose()
 
             Application.DoEvents()
             MsgBox("Updated " & iCount.ToString & " figure descriptions", vbInformation, "Complete")

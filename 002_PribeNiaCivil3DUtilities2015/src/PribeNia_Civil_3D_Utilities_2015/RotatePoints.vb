@@ -25,6 +25,7 @@ Public Class RotatePoints
     Dim txtHighlight As String = ""
     Dim cogoPointManualAdjust As CogoPoint
     Dim IAMCLOSING As Boolean = False
+    Dim alignmentId As ObjectId = ObjectId.Null
 
     ''' <summary>
     ''' Start is disabled only for Alignment mode with single picking and no alignment yet. Batch
@@ -132,8 +133,9 @@ Public Class RotatePoints
         If selectionResult.Status = PromptStatus.OK Then
             Using tr As Transaction = dwg.Database.TransactionManager.StartTransaction
                 ' The alignment is read in a transaction that is then disposed without Commit.
-                ' That is enough, since the object is only read.
-                pickAlignment = tr.GetObject(selectionResult.Value.Item(0).ObjectId, OpenMode.ForRead)
+                ' Its id is kept so later transactions open it again.
+                alignmentId = selectionResult.Value.Item(0).ObjectId
+                pickAlignment = tr.GetObject(alignmentId, OpenMode.ForRead)
                 lblAlignment.Text = "Alignment: " & pickAlignment.Name
                 HighlightLabelText(lblAlignment, pickAlignment.Name)
                 tr.Dispose()
@@ -274,12 +276,13 @@ Public Class RotatePoints
 
         Using docLock As DocumentLock = dwg.LockDocument()
             Using tr As Transaction = dwg.Database.TransactionManager.StartTransaction
+                If Not alignmentId.IsNull Then pickAlignment = tr.GetObject(alignmentId, OpenMode.ForRead)
                 Do
                     dwg.Window.Focus()
                     Dim ed As Editor = Core.Application.DocumentManager.MdiActiveDocument.Editor
                     ' The keyword prompt (E/R) is offered only after a point has been rotated,
                     ' because the keywords act on that point.
-                    If cogoPointManualAdjust Is Nothing Then
+                    If cogoPointManualAdjust Is Nothing AndAlso rbSingle.Checked Then
                         selectionResult = ed.GetSelection(selPromptOptsPickInteractive, filterList)
                     Else
                         selectionResult = ed.GetSelection(selPromptOptsPick1, filterList)
@@ -608,6 +611,7 @@ Public Class RotatePoints
         Dim errCount As Integer = 0
         Using docLock As DocumentLock = dwg.LockDocument()
             Using tr As Transaction = dwg.Database.TransactionManager.StartTransaction()
+                If Not alignmentId.IsNull Then pickAlignment = tr.GetObject(alignmentId, OpenMode.ForRead)
                 Dim ed As Editor = Core.Application.DocumentManager.MdiActiveDocument.Editor
                 While indexPoint < ssPoints.Count
                     Dim p1x As CogoPoint = tr.GetObject(ssPoints.Item(indexPoint).ObjectId, OpenMode.ForWrite)

@@ -110,7 +110,10 @@ Public Class SetFigureDesc
         System.Windows.Forms.Application.DoEvents()
 
         ' On cancel or an empty pick, ssFigures stays Nothing and Update refuses to run.
-        If res.Status <> PromptStatus.OK Then Exit Sub
+        If res.Status <> PromptStatus.OK Then
+            rbSelect.Text = rbSelect.Tag & " (0)"
+            Exit Sub
+        End If
 
         ssFigures = res.Value
 
@@ -220,7 +223,7 @@ Public Class SetFigureDesc
         If rbDrawingAll.Checked Or rbSelect.Checked Then
             ' The drawing is locked before figures are opened for write from the form. The lock is
             ' released after the commit.
-            Dim docT As DocumentLock = doc.LockDocument
+            Using docT As DocumentLock = doc.LockDocument
             Using TR As Transaction = doc.Database.TransactionManager.StartTransaction
                 If rbDrawingAll.Checked Or rbSelect.Checked Then
                     For Each itm As SelectedObject In ssFigures
@@ -233,7 +236,7 @@ Public Class SetFigureDesc
 
                 TR.Commit()
             End Using
-            docT.Dispose()
+            End Using
             ' Runs after the commit, so the updated figures stay selected for the follow-up
             ' command named in the message.
             doc.Editor.SetImpliedSelection(ssFigures)
@@ -270,7 +273,7 @@ Public Class SetFigureDesc
         Dim i As Integer = 0
 
         If rbDrawingAll.Checked Or rbSelect.Checked Then
-            Dim docT As DocumentLock = doc.LockDocument
+            Using docT As DocumentLock = doc.LockDocument
             Using TR As Transaction = doc.Database.TransactionManager.StartTransaction
                 If rbDrawingAll.Checked Or rbSelect.Checked Then
                     For Each itm As SelectedObject In ssFigures
@@ -287,7 +290,7 @@ Public Class SetFigureDesc
 
                 TR.Commit()
             End Using
-            docT.Dispose()
+            End Using
             System.Windows.Forms.Application.DoEvents()
             MsgBox("Updated " & i.ToString & " figure descriptions", MsgBoxStyle.Information, "Complete")
         End If

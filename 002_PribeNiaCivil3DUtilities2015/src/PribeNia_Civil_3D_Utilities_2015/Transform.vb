@@ -383,7 +383,7 @@ Public Class Transform
             End Using
         Catch
             tsCode(0) = "Unknown state, unable to read"
-            tsApplySeaLevel(0) = False
+            tsApplyTransform(0) = False
             tsError(0) = True
         End Try
         tsRead(0) = True
@@ -491,7 +491,7 @@ Public Class Transform
         ' restores nothing. Only slots that read cleanly are offered.
         If tsRead(1) And Not tsError(1) Then
             If tsRead(2) And Not tsError(2) Then
-                Dim thisButton = MsgBox("Settings are saved in two locations." & vbLf & vbLf & "Last saved:" & vbLf & vbLf & lblSaved.Text & vbLf & vbLf & vbLf & vbLf & "Settings read from file:" & vbLf & vbLf & lblInfo.Text, MsgBoxStyle.YesNoCancel, "GALDALIA Save Transformation Settings")
+                Dim thisButton = MsgBox("Settings are saved in two locations." & vbLf & vbLf & "Last saved:" & vbLf & vbLf & TransformSettingsString(tsCode(1), tsApplyTransform(1), tsApplySeaLevel(1), tsSeaLevelElevation(1), tsGridScaleFactorType(1), tsGridScaleFactor(1), tsLocalY(1), tsLocalX(1), tsReferenceY(1), tsReferenceX(1), tsRotationType(1), tsRotationLocalY(1), tsRotationLocalX(1), tsRotationReferenceY(1), tsRotationReferenceX(1), tsRotationNorth(1), tsRotationAzimuth(1)) & vbLf & vbLf & vbLf & vbLf & "Settings read from file:" & vbLf & vbLf & TransformSettingsString(tsCode(2), tsApplyTransform(2), tsApplySeaLevel(2), tsSeaLevelElevation(2), tsGridScaleFactorType(2), tsGridScaleFactor(2), tsLocalY(2), tsLocalX(2), tsReferenceY(2), tsReferenceX(2), tsRotationType(2), tsRotationLocalY(2), tsRotationLocalX(2), tsRotationReferenceY(2), tsRotationReferenceX(2), tsRotationNorth(2), tsRotationAzimuth(2)), MsgBoxStyle.YesNoCancel, "GALDALIA Save Transformation Settings")
                 If thisButton = MsgBoxResult.Yes Then
                     result = RestoreSettings(1)
                 ElseIf thisButton = MsgBoxResult.No Then
@@ -506,7 +506,7 @@ Public Class Transform
             End If
         Else
             If tsRead(2) And Not tsError(2) Then
-                Dim thisButton = MsgBox("Settings are saved in two locations." & vbLf & vbLf & "There is no Last saved data:" & vbLf & vbLf & vbLf & vbLf & "Settings read from file:" & vbLf & vbLf & lblInfo.Text, MsgBoxStyle.YesNoCancel, "GALDALIA Save Transformation Settings")
+                Dim thisButton = MsgBox("Settings are saved in two locations." & vbLf & vbLf & "There is no Last saved data:" & vbLf & vbLf & vbLf & vbLf & "Settings read from file:" & vbLf & vbLf & TransformSettingsString(tsCode(2), tsApplyTransform(2), tsApplySeaLevel(2), tsSeaLevelElevation(2), tsGridScaleFactorType(2), tsGridScaleFactor(2), tsLocalY(2), tsLocalX(2), tsReferenceY(2), tsReferenceX(2), tsRotationType(2), tsRotationLocalY(2), tsRotationLocalX(2), tsRotationReferenceY(2), tsRotationReferenceX(2), tsRotationNorth(2), tsRotationAzimuth(2)), MsgBoxStyle.YesNoCancel, "GALDALIA Save Transformation Settings")
                 If thisButton = MsgBoxResult.Yes Then
                     result = RestoreSettings(2)
 
@@ -643,9 +643,8 @@ Public Class Transform
                 FileName = System.IO.Path.ChangeExtension(FileName, ".grid.info.txt")
                 If MsgBoxResult.Yes = MsgBox("Would you like to save the settings to a text file for use with other drawings?" & vbLf & vbLf & FileName, MsgBoxStyle.Information Or MsgBoxStyle.YesNo, "Save to File") Then
                     Try
-                        Dim s As System.IO.StreamWriter
                         ' False means an existing file of the same name is overwritten.
-                        s = My.Computer.FileSystem.OpenTextFileWriter(FileName, False)
+                        Using s As System.IO.StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(FileName, False)
                         s.WriteLine("[Units and Zone]")
                         s.WriteLine("ZONE=" & tsCode(0))
                         s.WriteLine("")
@@ -669,6 +668,7 @@ Public Class Transform
                         s.WriteLine("ROT_GRID_TONORTH=" & tsRotationNorth(0).ToString)
                         s.WriteLine("ROT_GRID_AZIMUTH=" & tsRotationAzimuth(0).ToString)
                         s.Close()
+                        End Using
                         MsgBox("Transformation settings are saved as:" & vbLf & vbLf & FileName, MsgBoxStyle.Information, "GALDALIA Save Transformation Settings")
                         ShellExecute(FileName)
 

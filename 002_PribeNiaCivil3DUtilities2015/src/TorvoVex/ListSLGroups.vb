@@ -147,7 +147,7 @@ Public Class ListSLGroups
 
                         Dim sGroupNames As String = ""
                         For Each o As ObjectId In oAlignment.GetSampleLineGroupIds
-                            Dim SLGroup As SampleLineGroup = DirectCast(o.GetObject(OpenMode.ForWrite), SampleLineGroup)
+                            Dim SLGroup As SampleLineGroup = DirectCast(o.GetObject(OpenMode.ForRead), SampleLineGroup)
                             sGroupNames &= If(sGroupNames.Equals(""), "", "*") & SLGroup.Name
                             Dim SLIds As ObjectIdCollection = SLGroup.GetSampleLineIds
                             For Each i As ObjectId In SLIds
@@ -175,6 +175,11 @@ Public Class ListSLGroups
         ' groups and stations.
         If cbAlign.Items.Count > 0 AndAlso cbAlign.SelectedIndex = -1 Then
             cbAlign.SelectedIndex = 0
+        ElseIf cbAlign.Items.Count = 0 Then
+            cbGroups.Items.Clear()
+            lvStations.Items.Clear()
+            sTextTab = ""
+            sTextComma = ""
         End If
 
     End Sub
@@ -198,7 +203,7 @@ Public Class ListSLGroups
                         If oAlign.Name.Equals(cbAlign.Text) Then
 
                             For Each o As ObjectId In oAlign.GetSampleLineGroupIds
-                                Dim SLGroup As SampleLineGroup = DirectCast(o.GetObject(OpenMode.ForWrite), SampleLineGroup)
+                                Dim SLGroup As SampleLineGroup = DirectCast(o.GetObject(OpenMode.ForRead), SampleLineGroup)
                                 If SLGroup.Name.Equals(cbGroups.Text) Then
                                     Dim SLIds As ObjectIdCollection = SLGroup.GetSampleLineIds
                                     For Each i As ObjectId In SLIds

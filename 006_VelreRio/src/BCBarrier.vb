@@ -261,7 +261,7 @@ Public Class BCBarrier
 
         Dim ptPoints(1) As Point
         Dim ptPreviousPoint As Point = Nothing
-        Dim link(dcOffsets.GetUpperBound(0)) As Link
+        Dim link(dcOffsets.GetUpperBound(0) - 1) As Link
         Dim CodePosition As Integer, sID As String
         For i = 0 To dcOffsets.GetUpperBound(0)
             ' A point's code is the text after "P<n>=" up to the next comma, with n counted from

@@ -474,7 +474,7 @@ Public Class BCCurb
                     'Alignment Missing?  Leave the crossfall as dDefaultSlope.
                 End Try
             End If
-            If bCurbElevationGiven Then
+            If bCurbElevationGiven And dWidth > 0.0 Then
                 ' Crossfall is rise over paved width. A curb target 0.03 below the origin over a
                 ' width of 1.5 gives -0.02.
                 dShoulderCrossfall = dCurbElevationCalculated / dWidth
@@ -553,7 +553,7 @@ Public Class BCCurb
                         End If
                     ElseIf dPave2Depth > 0 Then
                         If dTotalGranDepth - dPave1Depth >= 0 Then
-                            dGran1Depth = dTotalGranDepth - dPave1Depth
+                            dPave2Depth = dTotalGranDepth - dPave1Depth
                         Else
                             RecordWarning(corridorState, CType(&H80040014, Autodesk.Civil.Runtime.CorridorError), "Depth above subgrade - inside elevation target should be adjusted", SASName)
                         End If
@@ -1470,10 +1470,10 @@ Public Class BCCurb
         'Double Collection: SAName Properties
         With oParamsDoubleCollection
             'Subassembly Properties
-            .Add("Width", Math.Abs(dOffsets(6) - dOffsets(5)))
+            .Add("Width", dWidth)
             .Add("BedWidth", dBedWidth)
             .Add("BedDepth", dBedDepth)
-            .Add("DefaultSlope", dShoulderCrossfall)
+            .Add("DefaultSlope", dDefaultSlope)
             .Add("Pave1Depth", dPave1Depth)
             .Add("Pave2Depth", dPave2Depth)
             .Add("Gran1Depth", dGran1Depth)
@@ -1499,7 +1499,7 @@ Public Class BCCurb
         'Double Collection: SAName Properties
         With oParamsDoubleCollection
             'Subassembly Properties
-            .Add("SubgradeDefaultSlope", dSubgradeDefaultSlope)
+            .Add("SubgradeDefaultSlope", CDbl(GetParameter(oParamsDoubleCollection, "SubgradeDefaultSlope", SubgradeDefaultSlopeDefault)))
         End With
 
         'Long Collection: SAName Properties

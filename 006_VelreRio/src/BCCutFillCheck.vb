@@ -858,11 +858,11 @@ Public Class BCCutFillCheck
 
             Try
                 ' Samples are taken at the alignment offset plus each relative offset, at
-                ' corridorState.CurrentStation rather than pointAttrib.Station.
+                ' pointAttrib.Station, the station of the origin on that alignment.
                 bOnSurface1 = Utilities.CalcElevationOnSurface(tm, oSurf, alnId,
-                                        corridorState.CurrentStation, (pointAttrib.Offset + dOffsetSides(7)), Shoulder1Search)
+                                        pointAttrib.Station, (pointAttrib.Offset + dOffsetSides(7)), Shoulder1Search)
                 bOnSurface2 = Utilities.CalcElevationOnSurface(tm, oSurf, alnId,
-                                        corridorState.CurrentStation, (pointAttrib.Offset + dOffsetSides(8)), Shoulder2Search)
+                                        pointAttrib.Station, (pointAttrib.Offset + dOffsetSides(8)), Shoulder2Search)
                 ' Ditch types 1 and 4 end at PD1, because points 9 and 10 were collapsed onto 8.
                 ' So points 3 and 4 reuse point 2's elevations instead of sampling again.
                 If lDitchType.Equals(1L) Or lDitchType.Equals(4L) Then
@@ -874,14 +874,14 @@ Public Class BCCutFillCheck
 
                 End If
                 bOnSurface3 = Utilities.CalcElevationOnSurface(tm, oSurf, alnId,
-                                        corridorState.CurrentStation, (pointAttrib.Offset + dOffsetSides(9)), Shoulder3Search)
+                                        pointAttrib.Station, (pointAttrib.Offset + dOffsetSides(9)), Shoulder3Search)
                 ' Types 2 and 5 end at PDC, so point 4 reuses point 3's elevations.
                 If lDitchType = 2 Or lDitchType = 5 Then
                     Shoulder4 = Shoulder3
                     Shoulder4Search = Shoulder3Search
                     GoTo WriteRemoteValues
                 End If
-                bOnSurface4 = Utilities.CalcElevationOnSurface(tm, oSurf, alnId, corridorState.CurrentStation,
+                bOnSurface4 = Utilities.CalcElevationOnSurface(tm, oSurf, alnId, pointAttrib.Station,
                                         (pointAttrib.Offset + dOffsetSides(10)), Shoulder4Search)
 
             Catch

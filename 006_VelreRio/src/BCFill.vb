@@ -706,6 +706,10 @@ Public Class BCFill
 					Exit Sub
 				End If
 			ElseIf nAddSPS = 0 And Daylight = 2 Then
+				If boolCz_SkipSPS Then
+					cpPnts(8) = cpPoints.Add(pOffs(8), pElevs(8), "")
+					cpPnts(8).IsHidden = True
+				End If
 				cpPnts(9) = cpPoints.Add(pOffs(8), pElevs(8), "")
 
 				cpPnts(9).IsHidden = True
@@ -817,7 +821,7 @@ Public Class BCFill
 		cpsLongs.Add("Side", Side)
 		cpsDoubles.Add("Gran12S", Gran12S)
 		cpsDoubles.Add("Gran3S", Gran3S)
-		cpsDoubles.Add("DefaultSlope", dLaneSlope)
+		cpsDoubles.Add("DefaultSlope", DefaultSlope)
 		cpsDoubles.Add("Gran1Depth", Gran1Depth)
 		cpsDoubles.Add("Gran2Depth", Gran2Depth)
 		cpsDoubles.Add("Gran3Depth", Gran3Depth)

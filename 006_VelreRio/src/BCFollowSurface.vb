@@ -473,10 +473,13 @@ Public Class BCFollowSurface
 
             'Get elevation of chainage point 1 (2+4 or 1+3)
             If lLinkToType = 1 Or lLinkToType = 2 Or bMP1Offset Or bMP1Found Then
-                If Utilities.CalcElevationOnSurface(tm, _
+                If bMP1Found And Not bMP1Offset Then
+                    ddX(1) = dOffset - oCorridorStationOffset.Offset
+                    ddY(1) = dzMPA - oCorridorStationOffset.Elevation
+                ElseIf Utilities.CalcElevationOnSurface(tm, _
                                                     oTargetSurfaceId, _
                                                     oAlignmentId, _
-                                                    corridorState.CurrentStation, _
+                                                    oCorridorStationOffset.Station, _
                                                     dOffset, _
                                                     dZOut) Then
                     ddX(1) = dOffset - oCorridorStationOffset.Offset
@@ -546,6 +549,9 @@ Public Class BCFollowSurface
                 If Math.Abs(dOffset - oCorridorStationOffset.Offset - ddX(1)) < 0.0001 Then
                     ddX(2) = ddX(1)
                     ddY(2) = ddY(1)
+                ElseIf bMP2Found And Not bMP2Offset Then
+                    ddX(2) = dOffset - oCorridorStationOffset.Offset
+                    ddY(2) = dzMPB - oCorridorStationOffset.Elevation
                 ElseIf (lAlongSurfaceType = 6 Or lAlongSurfaceType = 7) Then ' bench slope
                     ddX(2) = dOffset - oCorridorStationOffset.Offset
                     ' The bench rises by run times BenchSlope whatever the side. For example, a
@@ -556,7 +562,7 @@ Public Class BCFollowSurface
                     If Utilities.CalcElevationOnSurface(tm, _
                                                         oTargetSurfaceId, _
                                                         oAlignmentId, _
-                                                        corridorState.CurrentStation, _
+                                                        oCorridorStationOffset.Station, _
                                                         dOffset, _
                                                         dZOut) Then
                         ddX(2) = dOffset - oCorridorStationOffset.Offset
@@ -566,7 +572,7 @@ Public Class BCFollowSurface
                         If Utilities.CalcLastPointOnSurface(tm, _
                                                          oTargetSurfaceId, _
                                                          oAlignmentId, _
-                                                         corridorState.CurrentStation, _
+                                                         oCorridorStationOffset.Station, _
                                                          ddX(1) + oCorridorStationOffset.Offset, _
                                                          dOffset, _
                                                          dZOut, _
@@ -747,9 +753,9 @@ Public Class BCFollowSurface
             'They are OK because were already validated so can add without checking.
             oParamsLong.Add("Side", CInt(lSide))
             oParamsLong.Add("LinkToType", CInt(lLinkToType))
-            oParamsDouble.Add("WidthTo", ddX(1) - ddX(0))
+            oParamsDouble.Add("WidthTo", CDbl(GetParameter(oParamsDouble, "WidthTo", Width1Default)))
             oParamsLong.Add("AlongSurfaceType", CInt(lAlongSurfaceType))
-            oParamsDouble.Add("WidthAlong", ddX(2) - ddX(1))
+            oParamsDouble.Add("WidthAlong", CDbl(GetParameter(oParamsDouble, "WidthAlong", Width2Default)))
             oParamsString.Add("PointCodes", sPointCodes)
             oParamsString.Add("LinkCodes", sLinkCodes)
 

@@ -767,8 +767,8 @@ Public Class BCILCB
 
         ' The links array for each block is sized from this count. The point count equals the
         ' number of P-numbers, because one vertex of any kind advances the trigger counter by one.
-        outData(0).CountRealLinks = outData(0).Offsets.Count - outData(0).Corners.Count
-        outData(0).CountRealPoints = outData(0).CountRealLinks - outData(0).Corners.Count
+        outData(0).CountRealLinks = outData(0).Offsets.Count - outData(0).Corners.Count - 1
+        outData(0).CountRealPoints = outData(0).CountRealLinks - outData(0).Corners.Count + 1
         outData(0).CountOffsets = outData(0).Offsets.Count
 
         ' Set Target Offset
@@ -894,12 +894,14 @@ ExitGetILCBPoints:
                         End If
                     End If
                 Else
+                    Dim dLastStation As Double = Double.MinValue
                     For iPos = 1 To sTableVar.Values.Count
                         ' "+" is removed so that "1+250.5" reads as 1250.5.
                         sFeature = sTableVar.Keys(iPos - 1).Replace("+", "")
                         If IsNumeric(sFeature) Then
                             ' Copy For all Lines After station
-                            If corridorState.CurrentStation > CDbl(sFeature) Then
+                            If corridorState.CurrentStation > CDbl(sFeature) AndAlso CDbl(sFeature) >= dLastStation Then
+                                dLastStation = CDbl(sFeature)
                                 sCell = sTableVar.Values(iPos - 1)(iField - 1)
                                 If sCell.StartsWith("r") Then
                                     numRows = -1

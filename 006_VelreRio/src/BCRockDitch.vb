@@ -813,7 +813,7 @@ Public Class BCRockDitch
                     bFlatBack = If(((Yint(11) - Yint(RodO)) / DBSlope) > 2.5, True, False)
                     If (DBSlope = 0) Or bFlatBack Then
                         Yint(11) = Yint(RodO)
-                        Xint(11) = Xint(RodO) + 2.5
+                        Xint(11) = Xint(RodO) + WInDir * 2.5
                     Else
                         ' With no rock surface in layout mode, the backslope rises as far above
                         ' the shoulder as the ditch point lies below it. For example, a shoulder

@@ -2220,10 +2220,10 @@ Public Class BCShoulder
 
         ' ADD PARAMETERS
         oParamsLong.Add("Side", lSide)
-        oParamsDouble.Add("Width", Math.Abs(dStagOff(6) - dStagOff(5)))
+        oParamsDouble.Add("Width", dWidth)
         oParamsDouble.Add("GranShWidth", Math.Abs(dStagOff(6) - dStagOff(2)))
         oParamsDouble.Add("Pave2Width", Math.Abs(dStagOff(4) - dStagOff(3)))
-        oParamsDouble.Add("DefaultSlope", RtSlope)
+        oParamsDouble.Add("DefaultSlope", dDefaultSlope)
         oParamsDouble.Add("Pave1Depth", dPave1Depth)
         oParamsDouble.Add("Pave2Depth", dPave2Depth)
         oParamsDouble.Add("Gran1Depth", dGran1Depth)
@@ -2236,7 +2236,7 @@ Public Class BCShoulder
         oParamsString.Add("PointLabelToggles", sPointLabelToggles)
 
         'Subgrade elements
-        oParamsDouble.Add("SubgradeDefaultSlope", dDefaultSubgradeSlope)
+        oParamsDouble.Add("SubgradeDefaultSlope", dSubgrade)
         oParamsLong.Add("SubgradeSuperelevation", iSubgradeSuperelevation)
         oParamsLong.Add("SubgradeUseSuperelevation", iSubgradeUseSuperelevation)
 

@@ -132,6 +132,7 @@ Public Class BCSidewalk : Inherits SATemplate
         oParamsD.Add("SWWidth", SidewalkWidthDefault)
         oParamsD.Add("OBWidth", OutsideBoulevardWidthDefault)
         oParamsD.Add("OAGWidth", OutsideAddedGravelWidthDefault)
+        oParamsD.Add("GranWidth", GranWidthDefault)
         oParamsD.Add("IBDepth", InsideBoulevardDepthDefault)
         oParamsD.Add("IBGDepth", InsideBoulevardGravelDepthDefault)
         oParamsD.Add("SWDepth", SidewalkDepthDefault)
@@ -935,10 +936,10 @@ Public Class BCSidewalk : Inherits SATemplate
             Try
                 Dim oSurfaceID As AD.ObjectId = oParamsISrf.Value("Existing Surface")
                 Try
-                    bOnSurf45 = CalcElevationOnSurface(oTM, oSurfaceID, oAlignmentID, corridorState.CurrentStation, oPT.Offset + dOffsets(45), dSurf45)
-                    bOnSurf46 = CalcElevationOnSurface(oTM, oSurfaceID, oAlignmentID, corridorState.CurrentStation, oPT.Offset + dOffsets(46), dSurf46)
-                    bOnSurf47 = CalcElevationOnSurface(oTM, oSurfaceID, oAlignmentID, corridorState.CurrentStation, oPT.Offset + dOffsets(47), dSurf47)
-                    bOnSurf48 = CalcElevationOnSurface(oTM, oSurfaceID, oAlignmentID, corridorState.CurrentStation, oPT.Offset + dOffsets(NumPoints), dSurf48)
+                    bOnSurf45 = CalcElevationOnSurface(oTM, oSurfaceID, oAlignmentID, oPT.Station, oPT.Offset + dOffsets(45), dSurf45)
+                    bOnSurf46 = CalcElevationOnSurface(oTM, oSurfaceID, oAlignmentID, oPT.Station, oPT.Offset + dOffsets(46), dSurf46)
+                    bOnSurf47 = CalcElevationOnSurface(oTM, oSurfaceID, oAlignmentID, oPT.Station, oPT.Offset + dOffsets(47), dSurf47)
+                    bOnSurf48 = CalcElevationOnSurface(oTM, oSurfaceID, oAlignmentID, oPT.Station, oPT.Offset + dOffsets(NumPoints), dSurf48)
                 Catch ex As Exception
                     bOnSurf45 = False
                     bOnSurf46 = False

@@ -48,11 +48,11 @@ Public Class BCStripping
         oParamLong.DisplayName = "Follow Surface ST"
 
         'offsets based on slope from the SE point
-        For nValue As Integer = 1 To If(BCCommon.NumberOfStrippingOffsets >= 2, BCCommon.NumberOfStrippingOffsets, MaxNumber)
+        For nValue As Integer = 1 To MaxNumber
             oParamLong = oParams.Add("Offset " + nValue.ToString("0"), ParamLogicalNameType.OffsetTarget)
             oParamLong.DisplayName = "Offset " + nValue.ToString("0")
         Next
-        For nValue As Integer = 1 To If(BCCommon.NumberOfStrippingOffsets >= 2, BCCommon.NumberOfStrippingOffsets, MaxNumber)
+        For nValue As Integer = 1 To MaxNumber
             oParamLong = oParams.Add("Elevation " + nValue.ToString("0"), ParamLogicalNameType.ElevationTarget)
             oParamLong.DisplayName = "Elevation " + nValue.ToString("0")
         Next
@@ -161,8 +161,7 @@ Public Class BCStripping
         ' The count is clamped to 2..8 because every per-offset array is sized MaxNumber, and
         ' index 0 is kept for the outside point or the datum.
         NumberOffsets = Math.Max(Math.Min(NumberOffsets, MaxNumber), 2)
-        ' This count drives how many "Offset n" and "Elevation n" targets GetLogicalNamesImplement
-        ' registers on its next call.
+        ' This count is also kept in BCCommon.NumberOfStrippingOffsets.
         BCCommon.NumberOfStrippingOffsets = NumberOffsets
 
         For nValue As Integer = 1 To NumberOffsets
@@ -257,7 +256,7 @@ Public Class BCStripping
                     ' The ground is sampled only where an offset was resolved. An assigned target
                     ' that resolves on neither side stops the build.
                     If nValue = 0 OrElse targetSet(0) Then
-                        If Not Utilities.CalcElevationOnSurface(AcTransMgr, ID2, AlignmentId, corridorState.CurrentStation, ThisOffset(nValue), TargetElev(nValue)) Then
+                        If Not Utilities.CalcElevationOnSurface(AcTransMgr, ID2, AlignmentId, oCL.Station, ThisOffset(nValue), TargetElev(nValue)) Then
                             Utilities.RecordWarning(corridorState, CorridorError.ParameterNotFound, "Unable to calculate elevation of target surface at Offset " + nValue.ToString("0"), SASName)
                             Exit Sub
                         End If
@@ -267,7 +266,7 @@ Public Class BCStripping
                     End If
                 Catch  'nVal 0 is fine here, setting outside as we'll set nOffset(0) later
                     Dim elevation As Double
-                    If Utilities.CalcElevationOnSurface(AcTransMgr, ID2, AlignmentId, corridorState.CurrentStation, ThisOffset(nValue), elevation) Then
+                    If Utilities.CalcElevationOnSurface(AcTransMgr, ID2, AlignmentId, oCL.Station, ThisOffset(nValue), elevation) Then
                         TargetElev(nValue) = elevation
                     Else
                         Utilities.RecordWarning(corridorState, CorridorError.ParameterNotFound, "Unable to calculate elevation of target surface at Offset " + nValue.ToString("0"), SASName)

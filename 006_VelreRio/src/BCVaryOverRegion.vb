@@ -321,7 +321,7 @@ Public Class BCVaryOverRegion
 
             If rightLookup = -1 Then rightLookup = leftLookup
 
-            For valueIndex As Integer = 1 To interpolationCount
+            For valueIndex As Integer = 1 To Math.Min(Math.Min(interpolationCount, tableValues.Length - 1), Math.Min(SortedListStation.Values(leftLookup).Length, SortedListStation.Values(rightLookup).Length))
                 If leftLookup = rightLookup Then
                     tableValues(valueIndex) = CDbl(SortedListStation.Values(leftLookup)(valueIndex - 1))
                 Else

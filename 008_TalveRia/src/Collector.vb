@@ -74,6 +74,8 @@ Public Class Editor
 
         m_editForm = New FormEditSectionSurfaces
         m_editForm.Editor = Me
+        AddHandler m_editForm.FormClosed, AddressOf HandleEditFormClosedEvent
+        AddHandler m_editForm.Shown, AddressOf HandleEditFormShownEvent
         ' Any unit type not listed here leaves m_drawingUnit empty.
         Select Case m_aeccDoc.Settings.DrawingSettings.UnitZoneSettings.DrawingUnits
             Case Autodesk.AECC.Interop.Land.AeccDrawingUnitType.AeccDrawingUnitCentimeter
@@ -270,6 +272,16 @@ Public Class Editor
     Public Function FormatStationNameWithUnit(stationName As String) As String
         Return stationName + Me.DrawingUnit
     End Function
+
+    Private Sub HandleEditFormClosedEvent(ByVal sender As Object, ByVal e As FormClosedEventArgs)
+        RemoveHandler Main.DocumentManager.DocumentActivationChanged, AddressOf HandleDocumentActivationChangedEvent
+    End Sub
+
+    Private Sub HandleEditFormShownEvent(ByVal sender As Object, ByVal e As EventArgs)
+        ' Removing first keeps a single subscription when the form is shown again.
+        RemoveHandler Main.DocumentManager.DocumentActivationChanged, AddressOf HandleDocumentActivationChangedEvent
+        AddHandler Main.DocumentManager.DocumentActivationChanged, AddressOf HandleDocumentActivationChangedEvent
+    End Sub
 
     Private Sub HandleDocumentActivationChangedEvent(ByVal sender As Object, ByVal e As Autodesk.AutoCAD.ApplicationServices.DocumentActivationChangedEventArgs)
         ' Acts only for this editor's drawing while a CLOSE or QUIT command is running in it.

@@ -49,7 +49,7 @@ Public Module CommandLaunchSectionSurfaceEditor
                 System.Windows.Forms.Application.DoEvents()
             End While
         Catch ex As System.Exception
-            ' A failure ends the command with only the splash closed; an error from closing it is
+            ' A failure closes the splash and reports the error; an error from closing it is
             ' ignored.
             If Not sp.IsClosed Then
                 Try
@@ -57,6 +57,7 @@ Public Module CommandLaunchSectionSurfaceEditor
                 Catch
                 End Try
             End If
+            AcadApp.ShowAlertDialog(ex.Message)
         End Try
     End Sub
 End Module

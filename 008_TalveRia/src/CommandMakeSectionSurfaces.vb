@@ -31,7 +31,7 @@ Public Module CommandMakeSectionSurfaces
     <CommandMethod("BCCreateSectionSurfacesOld")> _
     Public Sub MakeSectionSurfaces()
         If Main.CanContinueWithOneAutoCADRunning.Equals(False) Then Exit Sub
-        ' Any exception below ends the command without a message.
+        ' Any exception below that is not caught inside ends the command with an error message.
         Try
             'Get the section surface editor to perform the operation on.
             Dim se As Editor = Main.GetSectionSurfaceEditor(CommandId.MakeSectionSurfaces)
@@ -81,7 +81,7 @@ Public Module CommandMakeSectionSurfaces
                 If bcsl.Name.ToLower.Contains("-section based") Then bcsl.Rebuild()
             Next
         Catch ex As System.Exception
-
+            Main.ShowMessageOKError("Creating section surfaces failed: " & ex.Message, Nothing)
         End Try
     End Sub
 End Module

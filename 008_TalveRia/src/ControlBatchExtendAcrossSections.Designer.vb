@@ -376,7 +376,7 @@ Partial Class ControlBatchExtendAcrossSections
        '
        Me.NumericUpDownMaxTrim.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
        Me.NumericUpDownMaxTrim.DecimalPlaces = 2
-       Me.NumericUpDownMaxTrim.Increment = New Decimal(New Integer() {100, 0, 0, 0})
+       Me.NumericUpDownMaxTrim.Increment = New Decimal(New Integer() {1, 0, 0, 0})
        Me.NumericUpDownMaxTrim.Location = New System.Drawing.Point(125, 24)
        Me.NumericUpDownMaxTrim.Maximum = New Decimal(New Integer() {99, 0, 0, 0})
        Me.NumericUpDownMaxTrim.Minimum = New Decimal(New Integer() {1, 0, 0, 0})

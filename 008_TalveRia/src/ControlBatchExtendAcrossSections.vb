@@ -132,11 +132,11 @@ Public Class ControlBatchExtendAcrossSections
         If (Not (m_parent Is Nothing)) Then
             EnableEditOptionControls()
             EnableExtendOptionControls()
-            ' These lines run after EnableEditOptionControls and replace the button states it set.
+            ' These lines run after EnableEditOptionControls and narrow the button states it set.
             ' The final state is decided here, so keep this order when changing either rule.
-            ButtonExtend.Enabled = m_parent.cbSourceSurface.Text <> m_parent.cbDestinationSurface.Text
-            ButtonTrim.Enabled = m_parent.cbSourceSurface.Text <> m_parent.cbDestinationSurface.Text
-            ButtonRepair.Enabled = True
+            ButtonExtend.Enabled = ButtonExtend.Enabled AndAlso m_parent.cbSourceSurface.Text <> m_parent.cbDestinationSurface.Text
+            ButtonTrim.Enabled = ButtonTrim.Enabled AndAlso m_parent.cbSourceSurface.Text <> m_parent.cbDestinationSurface.Text
+            ButtonRepair.Enabled = m_parent.cbSourceSurface.SelectedIndex >= 0
         End If
 
         ' Runs even before m_parent is set, on every refresh.
@@ -302,7 +302,8 @@ Public Class ControlBatchExtendAcrossSections
 
         If Me.ValidateChildren = True Then
 
-            m_parent.SetWaitDisplay(True, "trim", False)
+            m_parent.SetWaitDisplay(True, "extend", False)
+            Try
 
             ' Define edit option
             editOpt.Initialize()
@@ -378,9 +379,11 @@ Public Class ControlBatchExtendAcrossSections
                 ' Regen after the edit
                 m_parent.Editor.Document.SendCommand("_regen ")
             End If
-            ' Reached whether or not Initialize succeeds. An exception above skips it and leaves
-            ' the wait display on.
+            Finally
+            ' Reached whether or not Initialize succeeds, and also when an exception is thrown
+            ' above.
             m_parent.SetWaitDisplay(False, "", False)
+            End Try
 
         End If
 
@@ -398,6 +401,7 @@ Public Class ControlBatchExtendAcrossSections
         If Me.ValidateChildren = True Then
 
             m_parent.SetWaitDisplay(True, "trim", False)
+            Try
 
             ' Define edit option
             editOpt.Initialize()
@@ -436,7 +440,9 @@ Public Class ControlBatchExtendAcrossSections
                 ' Regen after the edit
                 m_parent.Editor.Document.SendCommand("_regen ")
             End If
+            Finally
             m_parent.SetWaitDisplay(False, "", False)
+            End Try
 
         End If
 
@@ -456,7 +462,7 @@ Public Class ControlBatchExtendAcrossSections
 
         Me.ActiveControl = PictureBoxDummy
 
-        If Me.ValidateChildren = True Then
+        If m_parent.ValidateChildren AndAlso MyBase.ValidateChildren() AndAlso m_parent.ValidateComboBox(m_parent.cbSourceSurface, "No surface selected, please select a surface to repair.") AndAlso m_parent.ValidateApplyOptionControls() Then
 
             vSourceSurfaceName = m_parent.cbSourceSurface.Text
             ' ComboBoxStation must have a selected item even when all stations are chosen.
@@ -475,6 +481,7 @@ Public Class ControlBatchExtendAcrossSections
             If vResponse.Equals(2) Then Exit Sub
 
             m_parent.SetWaitDisplay(True, "repair", False)
+            Try
 
             ' Define edit option
             editOpt.Initialize()
@@ -509,7 +516,9 @@ Public Class ControlBatchExtendAcrossSections
                 ' Regen after the edit
                 m_parent.Editor.Document.SendCommand("_regen ")
             End If
+            Finally
             m_parent.SetWaitDisplay(False, "", False)
+            End Try
 
         End If
 

@@ -47,13 +47,12 @@ Public Class ControlBatchMergeAcrossSections
         End If
 
         ' Disable merge if the surface selections conflict.
-        If (m_parent.cbSourceSurface.Text = m_parent.cbDestinationSurface.Text And m_parent.cbSourceSurface.Text = m_parent.cbSourceTwoSurface.Text) _
+        If m_parent.cbSourceSurface.Text = m_parent.cbDestinationSurface.Text _
             Or m_parent.cbSourceTwoSurface.Text = m_parent.cbDestinationSurface.Text Then
-            ' This is reached when source 2 and the destination share a name, or when all three
-            ' names match.
+            ' This is reached when source 1 or source 2 shares a name with the destination.
             Me.ButtonMerge.Enabled = False
         Else
-            Me.ButtonMerge.Enabled = True
+            EnableEditOptionControls()
         End If
 
         FixRadioButtons(Me)

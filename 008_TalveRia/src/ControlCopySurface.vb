@@ -46,6 +46,8 @@ Public Class ControlCopySurface
     Dim m_sampleLineGroup As AeccSampleLineGroup = Nothing
     Dim m_sampleLines As AeccSampleLines = Nothing
     Dim m_bValidOffsets As Boolean = False
+    Dim m_bDataOK As Boolean = True
+    Dim m_sDataError As String = ""
     ''' <summary>
     ''' OnBothOperands counts only points that lie on both the figure segments and the sample line
     ''' segment, so a figure that stops short of a sample line yields no point.
@@ -233,11 +235,12 @@ Public Class ControlCopySurface
 
     ''' <summary>
     ''' Reads every input control into the fields used by validation and by the operation. A
-    ''' conversion failure ends the outer Try at that point: later fields keep their previous values
-    ''' and no error is shown.
+    ''' conversion failure ends the outer Try at that point: later fields keep their previous values,
+    ''' the data is marked as not usable and the error is kept for Copy to show.
     ''' </summary>
     Private Sub UpdateData()
 
+        m_bDataOK = True
         Try
             m_sFig_L_Name = m_txtLeftFeature.Text
             m_sFig_R_Name = m_txtRightFeature.Text
@@ -328,6 +331,8 @@ Public Class ControlCopySurface
             End Try
 
         Catch ex As Exception
+            m_bDataOK = False
+            m_sDataError = ex.Message
         End Try
     End Sub
 
@@ -406,12 +411,15 @@ Public Class ControlCopySurface
         ' ValidateOffsets calls UpdateData, which sets the station indices that
         ' GetFigureStaOffsets relies on.
         ValidateOffsets()
+        If Not m_bDataOK Then
+            Main.ShowMessageOkError(m_sDataError, m_parent)
+        End If
         If m_bValidOffsets Then
             ' this subroutine first needs to set the horizontal offsets as stationing distance offsets; it will then perform the copy operation based on the entire surface sides (left/right unless using offset features)
             m_dStaOffsets_Left = GetFigureStaOffsets(m_svFig_L)
             ' With no figure picked on a side, its dictionary comes back empty.
             m_dStaOffsets_Right = GetFigureStaOffsets(m_svFig_R)
-            If ValidateChildren() Then
+            If m_bValidOffsets AndAlso ValidateChildren() Then
                 Dim selectedSourceSurface As String = m_parent.cbSourceSurface.Text
                 Dim optionEdit As EditOption = New EditOption
                 optionEdit.Initialize()
@@ -659,7 +667,6 @@ Public Class ControlCopySurface
                 ' inside the transaction.
                 Using (acDocLock)
                     acCurDb = acDoc.Database
-                    Using (acCurDb)
                         acTran = acCurDb.TransactionManager.StartTransaction()
                         Using (acTran)
                             acBlkTbl = CType(acTran.GetObject(acCurDb.BlockTableId, OpenMode.ForRead), BlockTable)
@@ -673,7 +680,6 @@ Public Class ControlCopySurface
                             m_svFig_L = CType(acEnt, Autodesk.Civil.DatabaseServices.SurveyFigure)
                             m_txtLeftFeature.Text = m_svFig_L.Name
                         End Using
-                    End Using
                 End Using
                 ' Validation runs only after the figure is stored, so the new figure is part of
                 ' the check.
@@ -708,7 +714,6 @@ Public Class ControlCopySurface
                 acDocLock = acDoc.LockDocument
                 Using (acDocLock)
                     acCurDb = acDoc.Database
-                    Using (acCurDb)
                         acTran = acCurDb.TransactionManager.StartTransaction()
                         Using (acTran)
                             acBlkTbl = CType(acTran.GetObject(acCurDb.BlockTableId, OpenMode.ForRead), BlockTable)
@@ -722,7 +727,6 @@ Public Class ControlCopySurface
                             m_svFig_R = CType(acEnt, Autodesk.Civil.DatabaseServices.SurveyFigure)
                             m_txtRightFeature.Text = m_svFig_R.Name
                         End Using
-                    End Using
                 End Using
                 ValidateOffsets()
                 EnableHorizOffsetOptions()
@@ -735,8 +739,8 @@ Public Class ControlCopySurface
     ''' <summary>
     ''' Checks that every picked figure crosses each sample line in the station range and lies on
     ''' the correct side of the opposite limit. It sets m_bValidOffsets and the Copy button state.
-    ''' m_bValidOffsets starts True, so with no figures picked, or with the horizontal option
-    ''' unchecked, the offsets count as valid.
+    ''' m_bValidOffsets starts True when UpdateData succeeded, so with no figures picked, or with the
+    ''' horizontal option unchecked, the offsets count as valid.
     ''' </summary>
     Sub ValidateOffsets()
         ' Reloads the sample line group from the current section info on every call.
@@ -757,7 +761,11 @@ Public Class ControlCopySurface
         Dim svLine As New Autodesk.AutoCAD.DatabaseServices.Line
         Dim ptColLeft As New Point3dCollection, ptColRight As New Point3dCollection
         Dim sl As AeccSampleLine = Nothing
-        m_bValidOffsets = True
+        m_bValidOffsets = m_bDataOK
+        If Not m_bValidOffsets Then
+            ButtonCopy.Enabled = False
+            Return
+        End If
 
         If m_svFig_L Is Nothing AndAlso m_svFig_R Is Nothing Then
             Return
@@ -785,7 +793,6 @@ Public Class ControlCopySurface
 
                 Using acDocLock
                     ado = doc.Database
-                    Using ado
                         acTran = ado.TransactionManager.StartTransaction()
                         Using acTran
                             acBlkTbl = CType(acTran.GetObject(ado.BlockTableId, OpenMode.ForRead), BlockTable)
@@ -795,7 +802,7 @@ Public Class ControlCopySurface
                             ' Left Figure - if user selects horizontal offset figures by feature, then we need to check these against each sample line. (this check avoids sample lines that don't intersect the features)
                             If m_svFig_L IsNot Nothing AndAlso Not m_bIsLeftOffsetByDist AndAlso m_bIsRightOffsetByDist Then
                                 svPolyL = convertFigureToPolyline(m_svFig_L)
-                                For x As Integer = m_iStartIndex + 1 To m_iEndIndex - 1 ' skip the beginning and end sample line (ensures that any split/copy only occurs through surface, not at boundary and any feature must be greater than station range)
+                                For x As Integer = m_iStartIndex To m_iEndIndex ' every sample line in the range, including the first and last, must cross the feature
                                     sl = m_sampleLines(x)
                                     ptColLeft = New Point3dCollection
                                     dPointLX = 0 : PointRightOff = 0
@@ -952,7 +959,6 @@ Public Class ControlCopySurface
 
                             End If
                         End Using
-                    End Using
 
                 End Using
 
@@ -963,9 +969,8 @@ Public Class ControlCopySurface
                 End If
 
             Catch ex As Exception
-                acTran.Dispose()
-                ado.Dispose()
-                acDocLock.Dispose()
+                If acTran IsNot Nothing Then acTran.Dispose()
+                If acDocLock IsNot Nothing Then acDocLock.Dispose()
                 Main.ShowMessageOkError(ex.Message, m_parent)
             End Try
 
@@ -1003,12 +1008,12 @@ Public Class ControlCopySurface
 
         ' Rebuilds the figure's base curve as one flat Polyline so it can be intersected in plan
         ' with the flattened sample lines.
-        Dim poly3D As Polyline3d = New Polyline3d
-        Dim polyBase As Polyline = New Polyline
+        Dim poly3D As Polyline3d = Nothing
+        Dim polyBase As Polyline = Nothing
         Dim acColObjs As New DBObjectCollection, acColDBObjs As New DBObjectCollection
         Dim acEnt As Entity = Nothing, entity1 As Entity = Nothing
         Dim acObj As DBObject = Nothing
-        Dim svPolyBase As Polyline = New Polyline
+        Dim svPolyBase As Polyline = Nothing
 
         ' The type tests match exact types only. Any other base curve type, including a subclass,
         ' explodes nothing and leaves the collection empty.
@@ -1032,8 +1037,8 @@ Public Class ControlCopySurface
             ' Get the database object and place it in a temporary variable
             acObj = acColObjs.Item(i)
 
-            Dim resultPoly As Autodesk.AutoCAD.DatabaseServices.Line = New Autodesk.AutoCAD.DatabaseServices.Line
-            Dim resultArc As Autodesk.AutoCAD.DatabaseServices.Arc = New Autodesk.AutoCAD.DatabaseServices.Arc
+            Dim resultPoly As Autodesk.AutoCAD.DatabaseServices.Line = Nothing
+            Dim resultArc As Autodesk.AutoCAD.DatabaseServices.Arc = Nothing
             Dim linePt1 As New Autodesk.AutoCAD.Geometry.Point2d, linePt2 As New Autodesk.AutoCAD.Geometry.Point2d
             acEnt = CType(acObj, Autodesk.AutoCAD.DatabaseServices.Entity)
             Dim svArcAdded As Autodesk.AutoCAD.DatabaseServices.Polyline = New Autodesk.AutoCAD.DatabaseServices.Polyline
@@ -1067,8 +1072,13 @@ Public Class ControlCopySurface
                 ' Every later piece is joined onto the first one, so the pieces must arrive end to
                 ' end as Explode returned them.
                 entity1.JoinEntity(svArcAdded)
+                svArcAdded.Dispose()
             End If
 
+        Next
+
+        For Each explodedObj As DBObject In acColObjs
+            explodedObj.Dispose()
         Next
 
         svPolyBase = CType(entity1, Polyline)
@@ -1109,6 +1119,7 @@ Public Class ControlCopySurface
                 Next
             Catch ex As Exception
                 Main.ShowMessageOkError(ex.Message, m_parent)
+                m_bValidOffsets = False
             End Try
         End If
         Return result

@@ -508,7 +508,7 @@ Public Class ControlEditInSection_TabularEditor
     ''' Right-click first makes the clicked cell current, so the context menu acts on that row.
     ''' </summary>
     Private Sub DataGridViewVertices_CellMouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellMouseEventArgs) Handles DataGridViewVertices.CellMouseDown
-        If (e.Button = System.Windows.Forms.MouseButtons.Right) Then
+        If (e.Button = System.Windows.Forms.MouseButtons.Right) AndAlso e.RowIndex >= 0 Then
             DataGridViewVertices.CurrentCell = DataGridViewVertices(e.ColumnIndex, e.RowIndex)
         End If
     End Sub
@@ -622,6 +622,9 @@ Public Class ControlEditInSection_TabularEditor
         Dim acadEntity As Autodesk.AutoCAD.Interop.Common.AcadEntity = Nothing
         Dim entity As Entity = Nothing
         Dim cancel As String = Me.Editor.EditForm.SelectSurfacePolylineOrBreakline(False, acadEntity, entity)
+        If entity Is Nothing Then
+            Return
+        End If
 
         Dim surfaceName As String = ""
         If Not UtilitySectionSurface.GetSectionBasedSurfaceName(entity.Layer, surfaceName) Then
@@ -652,8 +655,8 @@ Public Class ControlEditInSection_TabularEditor
     End Sub
 
     ''' <summary>
-    ''' Writes the picked point's X into the offset cell and its Y into the elevation cell. Each
-    ''' cell write raises CellValueChanged. The loop ends on cancel or an empty response, after one
+    ''' Writes the picked point's offset and elevation in the section view into the offset and
+    ''' elevation cells. Each cell write raises CellValueChanged. The loop ends on cancel or an empty response, after one
     ''' pick when Multiple is False, or after the last row.
     ''' </summary>
     Private Sub PickPoints(Multiple As Boolean)
@@ -675,11 +678,20 @@ Public Class ControlEditInSection_TabularEditor
             Dim rowIndex As Integer = DataGridViewVertices.SelectedCells(0).RowIndex
             Dim columnIndex As Integer = DataGridViewVertices.SelectedCells(0).ColumnIndex
 
+            Dim pickOffset As Double
+            Dim pickElevation As Double
+            ' The picked point is in the current UCS; the section view works in world coordinates.
+            Dim pickPoint As Point3d = ptres.Value.TransformBy(DocumentEditor.CurrentUserCoordinateSystem)
+            Using trans As Transaction = DocumentTransactionManager.StartTransaction()
+                _sectionviewEnt = DirectCast(trans.GetObject(_sectionviewId, OpenMode.ForRead), SectionView)
+                _sectionviewEnt.FindOffsetAndElevationAtXY(pickPoint.X, pickPoint.Y, pickOffset, pickElevation)
+            End Using
+
             With DataGridViewVertices.Rows(rowIndex).Cells(1)
-                .Value = ptres.Value.X
+                .Value = pickOffset
             End With
             With DataGridViewVertices.Rows(rowIndex).Cells(2)
-                .Value = ptres.Value.Y
+                .Value = pickElevation
             End With
             rowIndex = rowIndex + 1
             ' Example: with four rows, a pick on row index 3 makes rowIndex 4, which equals the

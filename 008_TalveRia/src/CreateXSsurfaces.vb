@@ -252,7 +252,7 @@ Public Class CreateXSsurfaces
                         Alignments_Names.Add(vDBOAlignment.Name)
                         Dim SLG_Names As String = ""
                         For Each SLG_ID As ObjectId In vDBOAlignment.GetSampleLineGroupIds
-                            Dim SLG As SampleLineGroup = SLG_ID.GetObject(OpenMode.ForWrite)
+                            Dim SLG As SampleLineGroup = SLG_ID.GetObject(OpenMode.ForRead)
                             SLG_Names &= If(SLG_Names.Equals(""), "", "*") + SLG.Name
                             For Each SSource As SectionSource In SLG.GetSectionSources
                                 If SSource.SourceType = CType(0, SectionSourceType) Then
@@ -697,7 +697,7 @@ Public Class CreateXSsurfaces
 #Region "Create surfaces"
 
     ''' <summary>
-    ''' Any exception ends the run with no message to the user.
+    ''' Any exception ends the run and its message is shown to the user.
     ''' </summary>
     Private Sub CreateSurfacesCOM()
         Try
@@ -753,6 +753,7 @@ Public Class CreateXSsurfaces
             Next
 
         Catch ex As Exception
+            Main.ShowMessageOkError(ex.Message, Nothing)
         End Try
 
     End Sub

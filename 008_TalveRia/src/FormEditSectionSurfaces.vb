@@ -364,6 +364,7 @@ Partial Public Class FormEditSectionSurfaces
         ' asks again.
         If e.Cancel Then
             m_editor.EditorClose = False
+            SetWaitDisplay(False, "")
             Timer.Enabled = True
             m_exitCheckDone = False
         Else
@@ -1288,6 +1289,7 @@ Partial Public Class FormEditSectionSurfaces
         Dim ai As AeccAlignment = m_editor.GetAlignment(ComboBoxAlignment.Text)
         ' The surface name of the first point of the first station is the reference that every
         ' other point must match.
+        If m_editor.ImportData.Keys.Count = 0 Then Return True
         Dim first As Double = System.Linq.Enumerable.First(Of Double)(m_editor.ImportData.Keys)
         Dim surfaceName As String = m_editor.ImportData(first).StationDataPoints(0).SurfaceName
 
@@ -1444,6 +1446,7 @@ Partial Public Class FormEditSectionSurfaces
         ' The event is never signalled, so this always blocks the calling thread for the full
         ' time.
         m_pause.WaitOne(m_milliseconds, False)
+        m_pause.Close()
 
 
     End Sub
@@ -1655,9 +1658,9 @@ Partial Public Class FormEditSectionSurfaces
         SetWaitDisplay(True, "create surface")
         ' Names are read before the dialog because UpdateSurfaceComboBoxes reloads the lists. The
         ' selection is restored by name afterwards.
-        Dim selsource As String = cbSourceSurface.SelectedItem.ToString
-        Dim selsource2 As String = cbSourceTwoSurface.SelectedItem.ToString
-        Dim newSurfaceName As String = cbDestinationSurface.SelectedItem.ToString
+        Dim selsource As String = Convert.ToString(cbSourceSurface.SelectedItem)
+        Dim selsource2 As String = Convert.ToString(cbSourceTwoSurface.SelectedItem)
+        Dim newSurfaceName As String = Convert.ToString(cbDestinationSurface.SelectedItem)
 
         m_formNewSurface.NewOnly = True
         m_formNewSurface.Text = "Create Surface"

@@ -69,10 +69,10 @@ Public Class FormImportNewSurface
         If e.Index <> -1 Then ' if this isn't the selection line
             If (e.State And DrawItemState.Selected) = DrawItemState.Selected Then
                 ' The item is selected so draw with the system colors for selected text
-                e.Graphics.FillRectangle(SystemBrushes.Highlight, New RectangleF(e.Bounds.X + 18, e.Bounds.Y, e.Bounds.Width, e.Bounds.Height))
+                e.Graphics.FillRectangle(SystemBrushes.Highlight, e.Bounds)
                 e.Graphics.DrawString(ComboBoxSurfaceStyles.Items(e.Index).ToString(), ComboBoxSurfaceStyles.Font, SystemBrushes.HighlightText, New RectangleF(e.Bounds.X + 17, e.Bounds.Y, e.Bounds.Width, e.Bounds.Height))
             Else
-                e.Graphics.FillRectangle(SystemBrushes.Window, New RectangleF(e.Bounds.X + 18, e.Bounds.Y, e.Bounds.Width, e.Bounds.Height))
+                e.Graphics.FillRectangle(SystemBrushes.Window, e.Bounds)
                 e.Graphics.DrawString(ComboBoxSurfaceStyles.Items(e.Index).ToString(), ComboBoxSurfaceStyles.Font, SystemBrushes.WindowText, New RectangleF(e.Bounds.X + 17, e.Bounds.Y, e.Bounds.Width, e.Bounds.Height))
             End If
             ' Drawn after the background fill so the fill does not cover it; the text starts 17

@@ -226,9 +226,9 @@ Public Module Main
             End If
 
         Catch ex As Exception
-            ' String.Contains is case-sensitive, so all three words must appear in this exact
-            ' lower case for the connection hint to be shown.
-            If ex.Message.Contains("cannot") AndAlso ex.Message.Contains("create") AndAlso ex.Message.Contains("activex") Then
+            ' The message is lower-cased first, so the three words match in any case and the
+            ' connection hint is shown.
+            If ex.Message.ToLowerInvariant().Contains("cannot") AndAlso ex.Message.ToLowerInvariant().Contains("create") AndAlso ex.Message.ToLowerInvariant().Contains("activex") Then
                 ShowMessageOkError("Cannot connect to Civil 3D, close all copies of Civil 3D and AutoCAD and start a single Civil 3D.")
             Else
                 ShowMessageOkError(ex.Message)
@@ -271,7 +271,6 @@ Public Module Main
 
             Using (docLock)
                 docData = doc.Database
-                Using (docData)
                     transaction = docData.TransactionManager.StartTransaction()
                     Using (transaction)
                         blockTable = CType(transaction.GetObject(docData.BlockTableId, OpenMode.ForWrite), BlockTable)
@@ -306,7 +305,6 @@ Public Module Main
                         transaction.Commit()
                     End Using
 
-                End Using
             End Using
         Catch ex As Exception
 

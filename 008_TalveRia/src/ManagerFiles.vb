@@ -2,6 +2,7 @@ Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.Interop.Common
 Imports Autodesk.AECC.Interop.Land
 Imports System.IO
+Imports System.Globalization
 Imports System.Windows.Forms
 
 ''' <summary>
@@ -45,11 +46,11 @@ Inherits ManagerBase
                 Dim strArray() As String = value.Split(",".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
                 If strArray.Length = 5 Then
                     surfaceName = strArray(0)
-                    ' Double.Parse and Integer.Parse use the current culture and are not caught.
+                    ' Double.Parse uses the invariant culture, Integer.Parse the current one. Neither is caught.
                     ' One bad number aborts the whole import.
-                    station = Double.Parse(strArray(1))
-                    offset = Double.Parse(strArray(2))
-                    elevation = Double.Parse(strArray(3))
+                    station = Double.Parse(strArray(1), CultureInfo.InvariantCulture)
+                    offset = Double.Parse(strArray(2), CultureInfo.InvariantCulture)
+                    elevation = Double.Parse(strArray(3), CultureInfo.InvariantCulture)
                     pointNumber = Integer.Parse(strArray(4))
 
                     Dim objOffsetData As New StationOffsetData(surfaceName, station, offset, elevation, pointNumber)
@@ -67,7 +68,7 @@ Inherits ManagerBase
                 Dim newRow As String = ""
                 ' Rows are rebuilt in the same five-field layout so the second pass can parse them
                 ' exactly like the file rows.
-                newRow = sortedOffsetListValue.SurfaceName & "," & sortedOffsetListValue.Station.ToString & "," & sortedOffsetListValue.Offset.ToString & "," & sortedOffsetListValue.Elevation.ToString & "," & sortedOffsetListValue.PointNumber.ToString
+                newRow = sortedOffsetListValue.SurfaceName & "," & sortedOffsetListValue.Station.ToString(CultureInfo.InvariantCulture) & "," & sortedOffsetListValue.Offset.ToString(CultureInfo.InvariantCulture) & "," & sortedOffsetListValue.Elevation.ToString(CultureInfo.InvariantCulture) & "," & sortedOffsetListValue.PointNumber.ToString
                 resortedRows.Add(newRow)
             Next
             rows = resortedRows.ToArray
@@ -80,9 +81,9 @@ Inherits ManagerBase
                 If strArray.Length = 5 Then
                     Dim stationDataValue As New StationData
                     surfaceName = strArray(0)
-                    station = Double.Parse(strArray(1))
-                    offset = Double.Parse(strArray(2))
-                    elevation = Double.Parse(strArray(3))
+                    station = Double.Parse(strArray(1), CultureInfo.InvariantCulture)
+                    offset = Double.Parse(strArray(2), CultureInfo.InvariantCulture)
+                    elevation = Double.Parse(strArray(3), CultureInfo.InvariantCulture)
                     pointNumber = Integer.Parse(strArray(4))
 
                     ' Imported points get surface code 0. The file's fifth field is kept as the point
@@ -116,6 +117,7 @@ Inherits ManagerBase
     Public Sub ExportSurfaceData(ByVal surfaceName As String, ByVal fileName As String)
         ' The file is overwritten, not appended to.
         Dim fileWriter As New StreamWriter(fileName)
+        Try
         Dim exportData As Dictionary(Of Double, StationData) = Me.GetExportDataEx(surfaceName)
         For Each stationValue As Double In exportData.Keys
             Dim stationData As StationData = exportData(stationValue)
@@ -126,15 +128,17 @@ Inherits ManagerBase
             For Each stationDataPoint As StationDataPoint In stationData.StationDataPoints
                 Dim row As New System.Text.StringBuilder
                 row.Append(surfaceName) : row.Append(",")
-                row.Append(stationValue.ToString) : row.Append(",")
-                row.Append(stationDataPoint.Offset.ToString) : row.Append(",")
-                row.Append(stationDataPoint.Elevation.ToString) : row.Append(",")
+                row.Append(stationValue.ToString(CultureInfo.InvariantCulture)) : row.Append(",")
+                row.Append(stationDataPoint.Offset.ToString(CultureInfo.InvariantCulture)) : row.Append(",")
+                row.Append(stationDataPoint.Elevation.ToString(CultureInfo.InvariantCulture)) : row.Append(",")
                 row.Append(pointNumber.ToString)
                 fileWriter.WriteLine(row.ToString)
                 pointNumber += 1
             Next
         Next
-        fileWriter.Close()
+        Finally
+            fileWriter.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -160,6 +164,7 @@ Inherits ManagerBase
         Dim surfaceIndex As Integer = 0
         Dim ts As Transaction = Main.DocumentTransactionManager.StartTransaction()
         Dim result As IList(Of StationData) = New List(Of StationData)
+        Try
         For Each breakline As AeccSurfaceBreakline In sortedBreaklines.Values
             For Each ent As AcadEntity In breakline.BreaklineEntities
                 ' Point numbering restarts for every breakline entity.
@@ -198,7 +203,10 @@ Inherits ManagerBase
             Next
         Next
         ' The transaction is only read from. Committing it just ends it.
-        ts.Commit() : ts.Dispose()
+        ts.Commit()
+        Finally
+            ts.Dispose()
+        End Try
         Return result
     End Function
 
@@ -210,6 +218,7 @@ Inherits ManagerBase
     Public Function GetExportDataEx(ByVal surfaceName As String) As Dictionary(Of Double, StationData)
         Dim result As New Dictionary(Of Double, StationData)
         Dim ts As Transaction = Main.DocumentTransactionManager.StartTransaction()
+        Try
         Dim surface As AeccTinSurface = m_editor.Surfaces(surfaceName)
         Dim sortedBreaklines As SortedDictionary(Of Double, AeccSurfaceBreakline) = m_editor.SurfaceBreaklineManager.GetSortedSurfaceBreaklines(surface)
 
@@ -242,8 +251,10 @@ Inherits ManagerBase
                                     Dim existingStationDataValue As StationData = result.Item(stationDataValue.Station)
                                     existingStationDataValue.StationDataPoints.Add(data)
                                 Else
-                                    stationDataValue.StationDataPoints.Add(data)
-                                    result.Add(stationDataValue.Station, stationDataValue)
+                                    Dim newStationDataValue As New StationData
+                                    newStationDataValue.Station = stationDataValueStation
+                                    newStationDataValue.StationDataPoints.Add(data)
+                                    result.Add(stationDataValueStation, newStationDataValue)
                                 End If
 
                                 pointNumber += 1
@@ -255,7 +266,10 @@ Inherits ManagerBase
                 End If
             Next
         Next
-        ts.Commit() : ts.Dispose()
+        ts.Commit()
+        Finally
+            ts.Dispose()
+        End Try
         Return result
     End Function
 End Class

@@ -240,6 +240,7 @@ Inherits ManagerBase
             Dim acadEnt As AcadEntity
             Dim ts As Transaction = Main.DocumentTransactionManager.StartTransaction()
             Dim layerName As String = String.Empty
+            Dim originalIds As New List(Of ObjectId)(objectIds)
             Try
                 ' Walking backward keeps RemoveAt(i) from shifting entries not yet visited.
                 For i As Integer = objectIds.Count - 1 To 0 Step -1
@@ -258,6 +259,8 @@ Inherits ManagerBase
                 ' On any failure the whole transaction is aborted, so no object stays erased, and
                 ' 0 is returned.
                 ts.Abort()
+                objectIds.Clear()
+                objectIds.AddRange(originalIds)
                 result = 0
             Finally
                 ts.Dispose()

@@ -552,14 +552,13 @@ Public Class ManagerPolyline
             For z = 0 To vertices.Count - 1
                 current_x = Math.Round(vertices(z).X, 2)
                 current_y = Math.Round(vertices(z).Y, 2)
-                pointsToDraw.Add(vertices(z))
-                If z < vertices.Count - 2 Then
+                If z = 0 Then pointsToDraw.Add(vertices(z))
+                If z < vertices.Count - 1 Then
                     next_x = Math.Round(vertices(z + 1).X, 2)
                     next_y = Math.Round(vertices(z + 1).Y, 2)
-                    If current_x <> next_x And current_y <> next_y Then
+                    If current_x <> next_x OrElse current_y <> next_y Then
                         pointsToDraw.Add(vertices(z + 1))
                     End If
-                    z += 2
                 End If
             Next
             For idx As Integer = 0 To pointsToDraw.Count - 1

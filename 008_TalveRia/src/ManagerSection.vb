@@ -108,22 +108,22 @@ Partial Public Class ManagerSection
             ' name used in the key.
             If (UtilitySectionSurface.IsSectionEditLayerName(polyline2d.Layer)) Then
                 Dim SSN As String = ""
-                Dim polyline2d_tmp As Polyline
+                Dim polyline2d_tmp As Polyline = Nothing
 
                 UtilitySectionSurface.GetSectionBasedSurfaceName(polyline2d.Layer, SSN)
 
                 ' Keys are "surface|station|index", for example "EG|120.00|3".
-                polyline2d_tmp = m_Polylines(SSN & "|" & CurrentSSI)
+                m_Polylines.TryGetValue(SSN & "|" & CurrentSSI, polyline2d_tmp)
                 ' Compares native pointers, so a different managed wrapper for the same object is
                 ' not treated as a replacement.
-                If Not polyline2d.UnmanagedObject = polyline2d_tmp.UnmanagedObject Then
+                If polyline2d_tmp IsNot Nothing AndAlso Not polyline2d.UnmanagedObject = polyline2d_tmp.UnmanagedObject Then
                     m_Polylines.Remove(SSN & "|" & CurrentSSI)
                     m_Polylines.Add(SSN & "|" & CurrentSSI, polyline2d)
 
-                    For Each lp As Polyline In m_seiCol.GetSection(CurrentSSI()).AvailablePlines()
+                    For Each lp As Polyline In m_seiCol.GetSection(CurrentSSI()).AvailablePlines().ToList()
                         Dim myIndex As Integer = m_seiCol.GetSection(CurrentSSI()).AvailablePlines().IndexOf(lp)
-                        Dim pl As Polyline = m_Polylines.ElementAt(myIndex).Value
-                        If Not m_seiCol.GetSection(CurrentSSI()).AvailablePlines().Contains(pl) Then
+                        Dim pl As Polyline = polyline2d_tmp
+                        If lp Is pl Then
                             m_seiCol.GetSection(CurrentSSI()).AvailablePlines().Remove(lp)
                             m_seiCol.GetSection(CurrentSSI()).AvailablePlines().Add(polyline2d)
                             If Not m_seiCol.GetSection(CurrentSSI()).ModifiedPlines().Contains(polyline2d.Layer) Then
@@ -323,6 +323,7 @@ Partial Public Class ManagerSection
         If (Not polyline2ds Is Nothing AndAlso polyline2ds.Count > 0) Then
             Using trans = Main.DocumentTransactionManager.StartTransaction()
                 polyLayer = String.Empty
+                Dim trackedNow As New List(Of Autodesk.AutoCAD.DatabaseServices.Polyline)
                 Try
                     Dim blockTable As BlockTable = trans.GetObject(Main.DocumentDatabase.BlockTableId, OpenMode.ForWrite, False)
                     Dim blockTableRecord As BlockTableRecord = trans.GetObject(blockTable(BlockTableRecord.ModelSpace), OpenMode.ForWrite, False)
@@ -366,6 +367,7 @@ Partial Public Class ManagerSection
                             ' A polyline whose surface name equals NewPolyLayer is treated as new
                             ' and marked modified.
                             AddSectionPolyline(polyline2d, (SSN = NewPolyLayer))
+                            trackedNow.Add(polyline2d)
                         End If
                         countAdded = countAdded + 1
                     Next
@@ -373,6 +375,9 @@ Partial Public Class ManagerSection
                     trans.Commit()
                 Catch ex As System.Exception
                     m_editor.EventMessageLogger.LogMessage(AeccEventMessageType.aeccEventMessageError, "ManagerSection.AddSectionPolylines", "Unable to add section polyline '" & polyLayer & "' - Reason: " & ex.Message)
+                    For Each trackedPolyline In trackedNow
+                        RemoveSectionPolyline(trackedPolyline)
+                    Next
                     trans.Abort()
                 End Try
             End Using
@@ -408,6 +413,15 @@ Partial Public Class ManagerSection
                     Dim SSIndex As Integer = 0
                     Dim polyline2d_tmp As Polyline
                     Dim SSExtensionInfo As New SectionSurfaceInfo
+                    ' Erases every tracked polyline first, so the edit lists and the tracking are
+                    ' only changed once all erases have succeeded.
+                    For j As Integer = m_Polylines.Count - 1 To 0 Step -1
+                        polyline2d_tmp = m_Polylines.ElementAt(j).Value
+                        If Not (polyline2d_tmp = Nothing) Then
+                            polyLayer = polyline2d_tmp.Layer
+                            trans.GetObject(polyline2d_tmp.ObjectId(), OpenMode.ForWrite).Erase()
+                        End If
+                    Next j
                     ' Edit collection keys are "station|index"; the part after the bar is the
                     ' station index.
                     For SECI As Integer = 0 To m_seiCol.ColDictionary.Count - 1
@@ -427,8 +441,6 @@ Partial Public Class ManagerSection
                     For j As Integer = m_Polylines.Count - 1 To 0 Step -1
                         polyline2d_tmp = m_Polylines.ElementAt(j).Value
                         If Not (polyline2d_tmp = Nothing) Then
-                            Dim objectId = polyline2d_tmp.ObjectId()
-                            Dim ssw_Obj As DBObject = trans.GetObject(objectId, OpenMode.ForWrite)
                             polyLayer = polyline2d_tmp.Layer
                             If (Not polyline2d_tmp Is Nothing) Then
                                 If (m_Polylines.ContainsValue(polyline2d_tmp)) Then
@@ -443,7 +455,6 @@ Partial Public Class ManagerSection
                                     End If
                                 End If
                             End If
-                            ssw_Obj.Erase()
                             countRemoved = countRemoved + 1
                         End If
                     Next j

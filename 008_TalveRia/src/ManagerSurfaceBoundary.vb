@@ -106,7 +106,11 @@ Public Class ManagerSurfaceBoundary
 			Dim transaction As Transaction = Main.DocumentTransactionManager.StartTransaction()
 
 			Try
-				Dim p3dCollectionLength As Integer = 2 * breaklines.Count
+				Dim temporaryBreaklineCount As Integer = 0
+				For Each breakline As AeccSurfaceBreakline In breaklines
+					If breakline.Description = "TEMPORARY_BREAKLINES_FOR_SINGLE_SECTION" Then temporaryBreaklineCount += 1
+				Next
+				Dim p3dCollectionLength As Integer = 2 * temporaryBreaklineCount
 				Dim p3dArray(p3dCollectionLength - 1) As Point3d
 				Dim p3dIndex As Integer = 0
 
@@ -215,8 +219,8 @@ Public Class ManagerSurfaceBoundary
 	End Function
 
 	''' <summary>
-	''' Removes the boundary only when the surface has exactly one. With zero, or with more than
-	''' one, nothing is removed and True is still returned.
+	''' Removes the boundary when the surface has exactly one. With more than one, removes those
+	''' named after the surface. With zero, nothing is removed and True is still returned.
 	''' </summary>
 	Public Function RemoveSurfaceBoundary(ByVal surface As AeccTinSurface) As Boolean
 		Dim boundaryRemoved As Boolean = False
@@ -224,6 +228,12 @@ Public Class ManagerSurfaceBoundary
 		Try
 			If surface.Boundaries.Count = 1 Then
 				surface.Boundaries.Remove(0, CType(3, Autodesk.AECC.Interop.Land.AeccDeleteDefinitionFromType))
+			ElseIf surface.Boundaries.Count > 1 Then
+				For i As Integer = surface.Boundaries.Count - 1 To 0 Step -1
+					If surface.Boundaries.Item(i).Name = surface.Name Then
+						surface.Boundaries.Remove(i, CType(3, Autodesk.AECC.Interop.Land.AeccDeleteDefinitionFromType))
+					End If
+				Next
 			End If
 			boundaryRemoved = True
 		Catch ex As Exception

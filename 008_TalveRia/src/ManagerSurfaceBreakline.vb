@@ -305,7 +305,7 @@ Public Class ManagerSurfaceBreakline
                     ' Moving the sample line end vertex
                     sampleLine.Vertices.Item(sampleLine.Vertices.Count - 1).Location = list_polyline3dcoordinates_endVertex.ToArray()
                 End If
-            ElseIf polyline3d_startoffset > sampleLine_endoffset Then
+            ElseIf polyline3d_startoffset > polyline3d_endoffset Then
                 ' Here the polyline runs the other way, so its end vertex is the one used for the
                 ' sample line's start.
                 If polyline3d_endoffset < sampleLine_startoffset Then
@@ -315,8 +315,8 @@ Public Class ManagerSurfaceBreakline
                     sampleLine.Vertices.Item(0).Location = list_polyline3dcoordinates_endVertex.ToArray()
                 End If
 
-                ' This repeats the ElseIf condition, so within this branch the sample line's end
-                ' vertex is always moved.
+                ' The sample line's end vertex is moved when the polyline's start reaches farther
+                ' than the sample line does.
                 If polyline3d_startoffset > sampleLine_endoffset Then
                     list_polyline3dcoordinates_startVertex(2) = list_sampleLinecoordinates_endVertex(2)
 
@@ -735,8 +735,8 @@ Public Class ManagerSurfaceBreakline
 
                     If surface.Breaklines.Count > 0 Then
                         For i As Integer = 0 To surface.Breaklines.Count - 1
-                            surfaceBreakline = surface.Breaklines(i)
-                            If surfaceBreakline.Description = sBreaklineDesc Then
+                            If surface.Breaklines(i).Description = sBreaklineDesc Then
+                                surfaceBreakline = surface.Breaklines(i)
                                 Exit For
                             End If
                         Next
@@ -746,9 +746,14 @@ Public Class ManagerSurfaceBreakline
                     '-- Do nothing
                 End Try
 
+                If surfaceBreakline Is Nothing Then Exit Try
+
                 ' GET BREAKLINES
                 breaklineEntities = surfaceBreakline.BreaklineEntities
                 For i As Integer = 0 To breaklineEntities.Count - 1
+                    newBreaklineSegments.Clear()
+                    newBreaklineSegmentsAsFixed.Clear()
+                    bIsAnyLineFixed = False
                     If (TypeOf (breaklineEntities(i)) Is Acad3DPolyline) Then polyline3d = breaklineEntities(i)
                     polyline3dCoordinates = polyline3d.Coordinates
 
@@ -845,7 +850,7 @@ Public Class ManagerSurfaceBreakline
                 '-- Removing the temporary breaklines if more than one breakline inside from the section
                 If surface.Breaklines.Count > 0 Then
 
-                    For i As Integer = 0 To surface.Breaklines.Count - 1
+                    For i As Integer = surface.Breaklines.Count - 1 To 0 Step -1
 
                         surfaceBreakline = surface.Breaklines.Item(i)
 

@@ -142,7 +142,12 @@ Public Class OperationAddToSection
                 sourceBreaklineIndex = m_editor.SurfaceBreaklineManager.GetSurfaceBreakline(m_sourceSurface, sourceBreaklineName, m_sourceBreakline)
                 ' A negative index or a missing breakline leaves the points as Nothing, so
                 ' nothing is added and Execute returns False.
-                If sourceBreaklineIndex >= 0 AndAlso Not m_sourceBreakline Is Nothing Then new3DPolylinePoints = DirectCast(m_sourceBreakline, Autodesk.AutoCAD.Interop.Common.IAcad3DPolyline).Coordinates
+                If sourceBreaklineIndex >= 0 AndAlso Not m_sourceBreakline Is Nothing Then
+                    new3DPolylinePoints = DirectCast(m_sourceBreakline, Autodesk.AutoCAD.Interop.Common.IAcad3DPolyline).Coordinates
+                Else
+                    m_result = "No breakline has been added as the source surface '" & m_sourceSurface.Name & "' has no breakline at station '" & GetStationNameWithUnit() & "'"
+                    m_editor.EventMessageLogger.LogMessage(AeccEventMessageType.aecMessageError, m_name, m_result)
+                End If
             End If
 
             If Not new3DPolylinePoints Is Nothing Then

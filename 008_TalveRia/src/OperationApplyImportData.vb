@@ -127,6 +127,7 @@ Public Class OperationApplyImportData
                         Exit For
                     End If
                 Next
+                If abResultSurface Is Nothing Then Continue For
 
 
                 oProgress.SetLimit(importDictionary.Count)
@@ -206,6 +207,7 @@ Public Class OperationApplyImportData
 
 
         Catch ex As System.Exception
+            MessageBox.Show(ex.Message, m_name, MessageBoxButtons.OK, MessageBoxIcon.Error)
 
         Finally
 
@@ -247,9 +249,9 @@ Public Class OperationApplyImportData
 
         'find the surface in the dictionary. Create it if it is not there
         For Each acadSurface As AeccSurface In m_editor.Surfaces
-            ' Compares the unformatted ImportSurfaceName, while a surface created below gets the
-            ' formatted name.
-            If acadSurface.Name = m_editor.ImportSurfaceName Then
+            ' Compares both the unformatted and the formatted ImportSurfaceName, since a surface
+            ' created below gets the formatted name.
+            If acadSurface.Name = m_editor.ImportSurfaceName OrElse acadSurface.Name = UtilitySectionSurface.FormatSectionBasedSurfaceName(m_editor.ImportSurfaceName) Then
                 foundSurface = True
                 Exit For
             End If
@@ -325,13 +327,14 @@ Public Class OperationApplyImportData
 
                     'look up the surface in the drawing
                     For Each tinSurface As AeccTinSurface In m_editor.Surfaces
-                        If tinSurface.Name = m_editor.ImportSurfaceName Then
+                        If tinSurface.Name = m_editor.ImportSurfaceName OrElse tinSurface.Name = UtilitySectionSurface.FormatSectionBasedSurfaceName(m_editor.ImportSurfaceName) Then
                             abSurface = tinSurface
                             Exit For
                         End If
                     Next
 
                 End If
+                If abSurface Is Nothing Then Exit Try
                 strStationName = UtilitySectionSurface.FormatStationName(station.Station)
                 'Create the breakline
                 Dim strBreaklineName As String = UtilitySectionSurface.FormatSectionBasedBreaklineName(strStationName, abSurface.Name)
@@ -368,6 +371,7 @@ Public Class OperationApplyImportData
 
             abSampleLinesGroup.CreateSectionsAtSampleLines()
         Catch ex As System.Exception
+            MessageBox.Show(ex.Message, m_name, MessageBoxButtons.OK, MessageBoxIcon.Error)
 
         Finally
 

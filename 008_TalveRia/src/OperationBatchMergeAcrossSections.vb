@@ -1204,6 +1204,18 @@ Public Class OperationBatchMergeAcrossSections
             End If
         End If
 
+        ' After an extend or join, the merged polyline is the source vertices followed by the
+        ' target vertices.
+        If mergedPolyline.NumberOfVertices = 0 Then
+            For i As Integer = 0 To (m_sourcePolyline.NumberOfVertices - 1) Step 1
+                mergedPolyline.AddVertexAt(mergedPolyline.NumberOfVertices, m_sourcePolyline.GetPoint2dAt(i), 0, 0, 0)
+            Next
+
+            For i As Integer = 0 To (m_targetPolyline.NumberOfVertices - 1) Step 1
+                mergedPolyline.AddVertexAt(mergedPolyline.NumberOfVertices, m_targetPolyline.GetPoint2dAt(i), 0, 0, 0)
+            Next
+        End If
+
         Return mergedPolyline
 
     End Function
@@ -1289,6 +1301,18 @@ Public Class OperationBatchMergeAcrossSections
                 extendEntity = UtilityGeometry.CreateLinearEntity(targetSegment.StartPoint, targetSegment.EndPoint, True, m_extendOption)
                 UtilityGeometry.JoinRight(m_sourcePolyline, m_targetPolyline, m_extendOption.Value, extendEntity, extendSource)
             End If
+        End If
+
+        ' After an extend or join, the merged polyline is the target vertices followed by the
+        ' source vertices.
+        If mergedPolyline.NumberOfVertices = 0 Then
+            For i As Integer = 0 To (m_targetPolyline.NumberOfVertices - 1) Step 1
+                mergedPolyline.AddVertexAt(mergedPolyline.NumberOfVertices, m_targetPolyline.GetPoint2dAt(i), 0, 0, 0)
+            Next
+
+            For i As Integer = 0 To (m_sourcePolyline.NumberOfVertices - 1) Step 1
+                mergedPolyline.AddVertexAt(mergedPolyline.NumberOfVertices, m_sourcePolyline.GetPoint2dAt(i), 0, 0, 0)
+            Next
         End If
 
         Return mergedPolyline

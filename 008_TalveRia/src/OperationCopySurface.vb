@@ -73,7 +73,7 @@ Public Class OperationCopySurface
             destinationSurface = m_editor.Surfaces.AddTinSurface(surfaceCreateData)
 
             If Not m_editOption.SurfaceStyle Is Nothing Then
-                sourceSurface.Style = m_editOption.SurfaceStyle
+                destinationSurface.Style = m_editOption.SurfaceStyle
             End If
             destinationSurface.DefinitionProperties.CopyDeletedDependentObjects = sourceSurface.DefinitionProperties.CopyDeletedDependentObjects
             destinationSurface.DefinitionProperties.ExcludeElevationsLessThan = sourceSurface.DefinitionProperties.ExcludeElevationsLessThan
@@ -113,10 +113,10 @@ Public Class OperationCopySurface
 
             For Each objSampleLine As aeccdb.AeccSampleLine In sampleLines
                 sampleLine = objSampleLine
-                ' Only the first two vertices of each sample line are used as the ends of its
+                ' Only the first and last vertices of each sample line are used as the ends of its
                 ' section line.
                 minimumXY = sampleLine.Vertices.Item(0).Location
-                maximumXY = sampleLine.Vertices.Item(1).Location
+                maximumXY = sampleLine.Vertices.Item(sampleLine.Vertices.Count - 1).Location
                 stationName = UtilitySectionSurface.FormatStationName(sampleLine.Station)
                 counter = 0
 

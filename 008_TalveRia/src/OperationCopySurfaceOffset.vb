@@ -83,6 +83,7 @@ Public Class OperationCopySurfaceOffset
     Private m_surface As AeccSurface
     Private m_align As AeccAlignment
     Private m_breaklineSource As Acad3DPolyline
+    Private m_checkSampleLine As AeccSampleLine = Nothing
 
     ''' <summary>
     ''' True means the side is bounded by a distance offset rather than a survey figure.
@@ -312,14 +313,14 @@ Public Class OperationCopySurfaceOffset
             dZ_FindElev_R = 0
 
             dSta = sl.Station
-            ' Only the first two vertices are read, so a sample line with more vertices is treated
-            ' as the segment between them.
+            ' Only the first and last vertices are read, so a sample line with more vertices is
+            ' treated as the segment between them.
             pt_Initials(0) = sl.Vertices.Item(0).Location(0)
             pt_Initials(1) = sl.Vertices.Item(0).Location(1)
-            pt_FindElev_R(0) = sl.Vertices.Item(1).Location(0)
-            pt_FindElev_R(1) = sl.Vertices.Item(1).Location(1)
+            pt_FindElev_R(0) = sl.Vertices.Item(sl.Vertices.Count - 1).Location(0)
+            pt_FindElev_R(1) = sl.Vertices.Item(sl.Vertices.Count - 1).Location(1)
             ' StationOffset writes the station into dSta on both calls. dSta therefore ends as the
-            ' station of vertex 1, and the inner points below are placed at that station.
+            ' station of the last vertex, and the inner points below are placed at that station.
             m_align.StationOffset(pt_Initials(0), pt_Initials(1), dSta, dZ_HO)
             m_align.StationOffset(pt_FindElev_R(0), pt_FindElev_R(1), dSta, dZ_FindElev_R)
 
@@ -521,11 +522,11 @@ Public Class OperationCopySurfaceOffset
     '***********************************************************************
     Protected Overrides Function IsExistingBreakline() As Boolean
         ' True only when the destination has a breakline whose description yields the station of
-        ' m_ssInfo.SampleLine and whose first entity is a 3D polyline. With no breaklines the
-        ' answer is False.
+        ' the sample line being checked (m_checkSampleLine when set, else m_ssInfo.SampleLine) and
+        ' whose first entity is a 3D polyline. With no breaklines the answer is False.
         Dim bIsSectionBreakline As Boolean = False
 
-        m_stationName = UtilitySectionSurface.FormatStationName(m_ssInfo.SampleLine.Station)
+        m_stationName = UtilitySectionSurface.FormatStationName(If(m_checkSampleLine Is Nothing, m_ssInfo.SampleLine.Station, m_checkSampleLine.Station))
         ' This parse runs outside the Try, so a station name that does not parse as a Double under
         ' the current culture throws to the caller.
         m_stationNumber = Double.Parse(m_stationName)
@@ -548,9 +549,8 @@ Public Class OperationCopySurfaceOffset
                         If UtilitySectionSurface.ExtractStationName(abline.Description, m_stationName) Then
                             Dim dStationNumber As Double = Double.Parse(m_stationName)
                             ' Keys are parsed numbers, so two breaklines that format to the same
-                            ' station collide. Add then throws ArgumentException, which the empty
-                            ' Catch swallows, leaving only the breaklines read before it.
-                            sdBreaklines.Add(dStationNumber, abline)
+                            ' station share one key; the later one is kept.
+                            sdBreaklines(dStationNumber) = abline
                         End If
                     Next
 
@@ -559,7 +559,7 @@ Public Class OperationCopySurfaceOffset
                 End If
 
             Catch ex As Exception
-
+                bIsSectionBreakline = False
             End Try
         End If
 
@@ -763,9 +763,9 @@ Public Class OperationCopySurfaceOffset
                 sNStationName = UtilitySectionSurface.FormatStationName(sampleLine.Station)
 
                 ' Branches are tested in order. Distance offsets are used when both by-distance
-                ' flags are set and either both or neither figure is assigned. A side goes by
+                ' flags are set, whichever figures are assigned. A side goes by
                 ' feature only when its figure is set and its by-distance flag is cleared.
-                If m_bHO AndAlso m_svFig_L Is Nothing AndAlso m_bIsLeftOffsetByDist AndAlso m_svFig_R Is Nothing And m_bIsRightOffsetByDist Then
+                If m_bHO AndAlso m_bIsLeftOffsetByDist AndAlso m_bIsRightOffsetByDist Then
                     dPointArrayAll = SetSectionPoints(sampleLine, m_bHO)
 
                 ElseIf m_bHO AndAlso Not m_svFig_L Is Nothing AndAlso m_bIsLeftOffsetByDist AndAlso Not m_svFig_R Is Nothing AndAlso m_bIsRightOffsetByDist Then
@@ -780,12 +780,12 @@ Public Class OperationCopySurfaceOffset
                 ElseIf m_bHO AndAlso Not m_svFig_L Is Nothing AndAlso Not m_bIsLeftOffsetByDist AndAlso Not m_svFig_R Is Nothing AndAlso Not m_bIsRightOffsetByDist Then
                     dPointArrayAll = SetSectionPointsByFeature(sampleLine, True, True)
 
-                ElseIf m_bHO AndAlso m_bVOCloseEnds Then
+                ElseIf m_bVOCloseEnds Then
                     dPointArrayAll = SetSectionPoints(sampleLine, m_bHO)
 
                 ElseIf Not m_bHO AndAlso Not m_bVOCloseEnds Then
                     ptInitialsArray = sampleLine.Vertices.Item(0).Location
-                    ptFindElev_R_Array = sampleLine.Vertices.Item(1).Location
+                    ptFindElev_R_Array = sampleLine.Vertices.Item(sampleLine.Vertices.Count - 1).Location
                     dPointArrayAll = m_editor.PolylineManager.Generate3dCoordinates(m_sourceSurface, ptInitialsArray, ptFindElev_R_Array, sampleLine.Name)
 
                     If m_dVO <> 0.0 Then
@@ -802,7 +802,12 @@ Public Class OperationCopySurfaceOffset
 
                 Dim bBreaklineExists As Boolean = False
 
-                bBreaklineExists = Me.IsExistingBreakline
+                m_checkSampleLine = sampleLine
+                Try
+                    bBreaklineExists = Me.IsExistingBreakline
+                Finally
+                    m_checkSampleLine = Nothing
+                End Try
                 If Not bBreaklineExists Then
                     polyline = m_editor.PolylineManager.Create3dPolyline(destinationSurfaceName, dPointArrayAll, "")
                     If Not polyline Is Nothing Then

@@ -17,6 +17,7 @@ Public Class OperationExportSurfaceData
         Dim StationDataDics = New Dictionary(Of Double, StationData)
 
         Dim tr As Autodesk.AutoCAD.DatabaseServices.Transaction = Main.DocumentTransactionManager.StartTransaction()
+        Try
         For Each surface As String In m_surfaces
             Dim tinSurface As Autodesk.AECC.Interop.Land.AeccTinSurface = m_editor.Surfaces.Item(surface)
 
@@ -54,13 +55,14 @@ Public Class OperationExportSurfaceData
                                     ' For example, 100.0004 and 99.9996 both become 100.000.
                                     ' Math.Round rounds midpoints to even.
                                     Dim corstation = System.Math.Round(startstationN, 3)
-                                    stationData.Station = corstation
                                     ' An existing station gets the point appended, so each station
                                     ' keeps the points from every surface.
-                                    If StationDataDics.ContainsKey(stationData.Station) Then
-                                        Dim rs1 As StationData = StationDataDics(stationData.Station)
+                                    If StationDataDics.ContainsKey(corstation) Then
+                                        Dim rs1 As StationData = StationDataDics(corstation)
                                         rs1.StationDataPoints.Add(point_Station)
                                     Else
+                                        stationData = New StationData
+                                        stationData.Station = corstation
                                         stationData.StationDataPoints.Add(point_Station)
                                         StationDataDics.Add(stationData.Station, stationData)
                                     End If
@@ -76,7 +78,9 @@ Public Class OperationExportSurfaceData
         Next
         ' Objects are only opened for read, so the commit writes no changes.
         tr.Commit()
-        tr.Dispose()
+        Finally
+            tr.Dispose()
+        End Try
 
     End Sub
 

@@ -193,7 +193,12 @@ Public Class ProgressDlg
     End Sub
 
     Private Sub m_btnSet_Click(sender As Object, e As EventArgs) Handles m_btnSet.Click
-        setDelay = CDbl(Me.m_txtDelay.Text)
+        Dim dDelay As Double
+        If Double.TryParse(Me.m_txtDelay.Text, dDelay) Then
+            setDelay = dDelay
+        Else
+            Me.m_txtDelay.Text = m_Delay.ToString("0.0")
+        End If
         System.Windows.Forms.Application.DoEvents()
     End Sub
 

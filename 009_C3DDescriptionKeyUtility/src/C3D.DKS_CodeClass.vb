@@ -297,6 +297,7 @@ Public Class CodeClass
         Dim err_msg As String
 
         Dim NumColsInClipboard As Integer = 0
+        Dim InitialisedSets As New List(Of String)
 
         'Check clipboard has text
         If Not Clipboard.ContainsText = True Then
@@ -449,7 +450,8 @@ Public Class CodeClass
                 End If
 
                 'If this is a new key set, then define and empty it to start with...
-                If InitKeySet(oPntDesKeySetColl, oPntDesKeySet, sKeySetName, sKeySetDesc, sKeySetName_Last, Overwrite) = True Then
+                If InitKeySet(oPntDesKeySetColl, oPntDesKeySet, sKeySetName, sKeySetDesc, sKeySetName_Last, Overwrite And Not InitialisedSets.Contains(sKeySetName)) = True Then
+                    If Not InitialisedSets.Contains(sKeySetName) Then InitialisedSets.Add(sKeySetName)
 
                     'Populate the PDKS with point description keys
                     If AddUpdateDescriptionKey(Trans, strCurRow, oPntDesKeySet, Overwrite, makeErrors, NewLayers) = True Then
@@ -1289,7 +1291,11 @@ EndSubSilent:
                                     KeySetOutput = ClipboardInput & KeySetOutput
                                 End If
 
-                                System.Windows.Forms.Clipboard.SetText(KeySetOutput, TextDataFormat.Text)
+                                If KeySetOutput.Length > 0 Then
+                                    System.Windows.Forms.Clipboard.SetText(KeySetOutput, TextDataFormat.Text)
+                                Else
+                                    System.Windows.Forms.Clipboard.Clear()
+                                End If
                             Catch
                                 MsgBox("Error setting clipboard output", MsgBoxStyle.Information, "Warning")
                             End Try
@@ -1841,7 +1847,9 @@ CheckErr:
                     If clpTxt.StartsWith(vbCrLf) Then
                         clpTxt = clpTxt.Substring(vbCrLf.Length)
                     End If
-                    System.Windows.Forms.Clipboard.SetText(clpTxt, System.Windows.Forms.TextDataFormat.Text)
+                    If clpTxt.Length > 0 Then
+                        System.Windows.Forms.Clipboard.SetText(clpTxt, System.Windows.Forms.TextDataFormat.Text)
+                    End If
 
                     ReadDatabase = clpTxt.Length > 0
 

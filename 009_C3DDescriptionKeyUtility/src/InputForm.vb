@@ -98,6 +98,7 @@ Public Class InputForm
         btnUpdateGroups.Enabled = Enable
         btnReplace1.Enabled = Enable
         btnReplace2.Enabled = Enable
+        If Enable Then SetMainWindow2()
         Application.DoEvents()
 
         lblList1.Enabled = Enable

@@ -8,8 +8,11 @@ Public Class MainClass
 
     Public Sub Initialize() Implements IExtensionApplication.Initialize
         Try
-            Dim ed As Editor = Core.Application.DocumentManager.MdiActiveDocument.Editor
-            ed.WriteMessage(vbLf & "C3D Description Key Utility plugin loaded.")
+            Dim doc As Document = Core.Application.DocumentManager.MdiActiveDocument
+            If doc IsNot Nothing Then
+                Dim ed As Editor = doc.Editor
+                ed.WriteMessage(vbLf & "C3D Description Key Utility plugin loaded.")
+            End If
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             ' Only AutoCAD runtime exceptions reach this message box. Other exception types
             ' propagate out of Initialize.

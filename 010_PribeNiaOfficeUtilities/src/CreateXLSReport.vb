@@ -318,12 +318,19 @@ Public Class CreateXLSReport
         End If
 
         objExcel = New Microsoft.Office.Interop.Excel.Application
-        objWorkBook = objExcel.Workbooks.Add(Path.Combine(strXLTXFolder, strXLTXName))
-        ' Screen updating stays off during the fill and is turned back on at the end.
-        objExcel.ScreenUpdating = False
+        Try
+            objWorkBook = objExcel.Workbooks.Add(Path.Combine(strXLTXFolder, strXLTXName))
+            ' Screen updating stays off during the fill and is turned back on at the end.
+            objExcel.ScreenUpdating = False
 
-        objSheetXr = objWorkBook.Worksheets(ReportSheetName)
-        objSheetInfo = objWorkBook.Worksheets(InfoSheetName)
+            objSheetXr = objWorkBook.Worksheets(ReportSheetName)
+            objSheetInfo = objWorkBook.Worksheets(InfoSheetName)
+        Catch
+            objExcel.DisplayAlerts = False
+            objExcel.Quit()
+            objExcel = Nothing
+            Throw
+        End Try
 
         objSheetXr.Range(DateCell).Value = Now
 
@@ -486,7 +493,7 @@ Public Class CreateXLSReport
         cmsXML.Show(lblXML, e.Location)
     End Sub
     Private Sub lblFile_MouseDown(sender As Object, e As MouseEventArgs) Handles lblFile.MouseDown
-        cmsXML.Show(lblDate, e.Location)
+        cmsXML.Show(lblFile, e.Location)
     End Sub
     Private Sub lblDate_MouseDown(sender As Object, e As MouseEventArgs) Handles lblDate.MouseDown
         cmsXML.Show(lblDate, e.Location)

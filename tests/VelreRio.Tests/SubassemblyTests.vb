@@ -178,4 +178,102 @@ Public Class SubassemblyTests
         Assert.Equal(20.0, Output(Design(engine, "BCVaryOverRegion", 100, 100), "oOutputB"), 9)
     End Sub
 
+    <Fact>
+    Public Sub CurbAtZeroWidthWithACurbElevationTargetKeepsTheDefaultCrossfall()
+        Dim engine = NewEngine()
+        engine.Input.Doubles("Width") = "0"
+        engine.Input.ElevationTargets("Curb Elevation") = "100.2"
+        Dim cs = Design(engine, "BCCurb", 50, 100)
+        ' No paved width to divide by: the curb sits on the origin and the gutter falls 0.025.
+        AssertPoint(cs, 0, 0, 0) : AssertPoint(cs, 1, 0.4, -0.025)
+        Assert.Equal(-0.02, Output(cs, "oGravelsCrossfall"), 6)
+    End Sub
+
+    <Fact>
+    Public Sub CurbSubgradeTargetDeepensPave2WhenItIsTheDeepestLayer()
+        Dim engine = NewEngine()
+        engine.Input.Doubles("Pave2Depth") = "0.05"
+        engine.Input.Doubles("Gran1Depth") = "0"
+        engine.Input.Doubles("Gran2Depth") = "0"
+        engine.Input.Doubles("Gran3Depth") = "0"
+        engine.Input.ElevationTargets("Subgrade Inside Elevation") = "99.5"
+        Dim cs = Design(engine, "BCCurb", 50, 100)
+        ' Pave1 0.1 and Pave2 0.4 reach the subgrade target 0.5 below the origin.
+        AssertPoint(cs, 9, 0, -0.5)
+    End Sub
+
+    <Fact>
+    Public Sub FillKeepsItsHiddenPointsWhenTheClearZoneDoesNotFit()
+        Dim engine = NewEngine()
+        engine.Input.Surfaces("Existing Surface") = "EG"
+        engine.Input.Longs("DMode") = "2"
+        engine.Input.Longs("CZExtend") = "1"
+        engine.Input.Doubles("CZWidth") = "0"
+        engine.Input.Doubles("CZStart") = "0"
+        Dim cs = Design(engine, "BCFill", 50, 101)
+        ' Points 8, 9 and 10 all sit hidden on the shoulder edge, as in the other branches.
+        Assert.Equal(10, cs.Points.Count)
+        Assert.True(cs.Points(7).IsHidden)
+    End Sub
+
+    <Fact>
+    Public Sub FollowSurfaceStartsAtTheMarkedPoint()
+        Dim engine = NewEngine()
+        engine.Input.Surfaces("Target Surface") = "EG"
+        engine.Input.Strings("MPNameA") = "MP"
+        engine.Input.MarkedPoints("MP") = "60,-3,101.7"
+        Dim cs = Design(engine, "BCFollowSurface", 50, 100.5)
+        AssertPoint(cs, 1, 3.0, 1.2)
+    End Sub
+
+    <Fact>
+    Public Sub IlcbTableTakesTheNearestStationBefore()
+        Dim engine = NewEngine()
+        ' Station keys 90 and 100 sort as text with 100 first; at 120 the row of 100 (2 rows, 3 columns) applies.
+        engine.Input.Strings("StationTable") = AddTable(engine, 2, {"Station", "A", "90", "1,1", "100", "2,3"})
+        Assert.Equal(1, Design(engine, "BCILCB", 95, 100).Shapes.Count)
+        Assert.Equal(6, Design(engine, "BCILCB", 120, 100).Shapes.Count)
+    End Sub
+
+    <Fact>
+    Public Sub RockDitchFlatBackslopeDaylightsOutwardOnTheLeft()
+        Dim engine = NewEngine()
+        engine.Input.Longs("Side") = "1"
+        engine.Input.Longs("BMode") = "1"
+        engine.Input.Doubles("BKS") = "0"
+        Dim cs = engine.DrawLayout(engine.Create("BCRockDitch"))
+        ' The daylight lies 2.5 beyond the ditch bottom at -3.
+        AssertPoint(cs, 10, -5.5, -1.5)
+    End Sub
+
+    <Fact>
+    Public Sub StrippingRegistersAllItsTargetsAfterADrawWithTwoOffsets()
+        Dim engine = NewEngine()
+        engine.Input.Longs("NumberOffsets") = "2"
+        engine.DrawLayout(engine.Create("BCStripping"))
+        Dim names = engine.LogicalNames(engine.Create("BCStripping")).ParamsLong.Select(Function(p) p.Name).ToList()
+        Assert.Contains("Offset 5", names)
+        Assert.Contains("Elevation 5", names)
+    End Sub
+
+    <Fact>
+    Public Sub VaryOverRegionReadsATableWiderThanSixValues()
+        Dim engine = NewEngine()
+        engine.Input.Strings("StationTable") = AddTable(engine, 8, {"Station", "A", "B", "C", "D", "E", "F", "G", "0+040", "1", "2", "3", "4", "5", "6", "7"})
+        Dim cs = Design(engine, "BCVaryOverRegion", 60, 100)
+        Assert.Equal(6.0, Output(cs, "oOutputF"), 9)
+    End Sub
+
+    ''' <summary>Adds a table of the given cells, row by row, to the engine's drawing and returns its handle.</summary>
+    Private Function AddTable(engine As CorridorRunner.CorridorEngine, columns As Integer, cells As String()) As String
+        Dim table As New Autodesk.AutoCAD.DatabaseServices.Table
+        table.SetSize(cells.Length \ columns, columns)
+        For i As Integer = 0 To cells.Length - 1
+            table.Cells(i \ columns, i Mod columns).TextString = cells(i)
+        Next
+        Dim modelSpace As Autodesk.AutoCAD.DatabaseServices.BlockTableRecord = engine.Drawing.CurrentSpaceId.GetObject(Autodesk.AutoCAD.DatabaseServices.OpenMode.ForWrite)
+        modelSpace.AppendEntity(table)
+        Return table.Handle.Value.ToString("X")
+    End Function
+
 End Class

@@ -937,8 +937,8 @@ Public Class BCDitch
                 ExistingSurfaceID = oSurfaces.Value("Existing Surface")
 
                 'Calculate the elevations on the existing surface at the ditch points
-                bSurfFound7 = Utilities.CalcElevationOnSurface(TransactionMan, ExistingSurfaceID, SubgradeAlignmentID, corridorState.CurrentStation, tmPoint.Offset + dOS0(7), dSurf7)
-                bSurfFound8 = Utilities.CalcElevationOnSurface(TransactionMan, ExistingSurfaceID, SubgradeAlignmentID, corridorState.CurrentStation, tmPoint.Offset + dOS0(8), dSurf8)
+                bSurfFound7 = Utilities.CalcElevationOnSurface(TransactionMan, ExistingSurfaceID, SubgradeAlignmentID, tmPoint.Station, tmPoint.Offset + dOS0(7), dSurf7)
+                bSurfFound8 = Utilities.CalcElevationOnSurface(TransactionMan, ExistingSurfaceID, SubgradeAlignmentID, tmPoint.Station, tmPoint.Offset + dOS0(8), dSurf8)
 
                 ' Types 1 and 4 have no separate points 9 and 10, so they reuse point 8's samples
                 ' and skip the remaining lookups.
@@ -950,7 +950,7 @@ Public Class BCDitch
                     GoTo RecalculateOffset5and6
                 End If
 
-                bSurfFound9 = Utilities.CalcElevationOnSurface(TransactionMan, ExistingSurfaceID, SubgradeAlignmentID, corridorState.CurrentStation, tmPoint.Offset + dOS0(9), dSurf9)
+                bSurfFound9 = Utilities.CalcElevationOnSurface(TransactionMan, ExistingSurfaceID, SubgradeAlignmentID, tmPoint.Station, tmPoint.Offset + dOS0(9), dSurf9)
 
                 If nDT = 2 Or nDT = 5 Then
                     dElev10 = dElev9
@@ -958,7 +958,7 @@ Public Class BCDitch
                     GoTo RecalculateOffset5and6
                 End If
 
-                bSurfFound10 = Utilities.CalcElevationOnSurface(TransactionMan, ExistingSurfaceID, SubgradeAlignmentID, corridorState.CurrentStation, tmPoint.Offset + dOS0(10), dSurf10)
+                bSurfFound10 = Utilities.CalcElevationOnSurface(TransactionMan, ExistingSurfaceID, SubgradeAlignmentID, tmPoint.Station, tmPoint.Offset + dOS0(10), dSurf10)
 ' The Finally sets the cut flags even when a surface lookup throws. A point whose sample was
 ' skipped by the GoTo above keeps the value copied from point 8 or 9.
 RecalculateOffset5and6:

@@ -456,26 +456,26 @@ Public Class BCOverlayMilling
             Try
                 oSurfaceID = oParamsSurface.Value("Target Surface")
 
-                If Utilities.CalcElevationOnSurface(tm, oSurfaceID, oAlignmentID, corridorState.CurrentStation, BottomLeftY, oElevOnSurface) Then
+                If Utilities.CalcElevationOnSurface(tm, oSurfaceID, oAlignmentID, origin.Station, BottomLeftY, oElevOnSurface) Then
                     HasInElevOnSurface = True
                 Else
                     Utilities.RecordWarning(corridorState, CType(&H80040001, CorridorError), "Unable to calculate elevation of target surface at inside offset", SASName)
                     Exit Sub
                 End If
-                If Utilities.CalcElevationOnSurface(tm, oSurfaceID, oAlignmentID, corridorState.CurrentStation, TopLeftY, oElevOnSurfaceAtOffset) Then
+                If Utilities.CalcElevationOnSurface(tm, oSurfaceID, oAlignmentID, origin.Station, TopLeftY, oElevOnSurfaceAtOffset) Then
                     HasOutElevOnSurface = True
                 Else
                     Utilities.RecordWarning(corridorState, CType(&H80040001, CorridorError), "Unable to calculate elevation of target surface at outside offset", SASName)
                     Exit Sub
                 End If
                 If UseDCSampleOutside Then
-                    If Utilities.CalcElevationOnSurface(tm, oSurfaceID, oAlignmentID, corridorState.CurrentStation, BottomRightY, oElevOnSurfaceSamplePTIn) Then
+                    If Utilities.CalcElevationOnSurface(tm, oSurfaceID, oAlignmentID, origin.Station, BottomRightY, oElevOnSurfaceSamplePTIn) Then
                         HasInDCSample = True
                     Else
                         Utilities.RecordWarning(corridorState, CType(&H80040001, CorridorError), "Unable to calculate elevation of target surface at inside sample point", SASName)
                         Exit Sub
                     End If
-                    If Utilities.CalcElevationOnSurface(tm, oSurfaceID, oAlignmentID, corridorState.CurrentStation, TopRightY, oElevOnSurfaceSamplePTOut) Then
+                    If Utilities.CalcElevationOnSurface(tm, oSurfaceID, oAlignmentID, origin.Station, TopRightY, oElevOnSurfaceSamplePTOut) Then
                         HasOutDCSample = True
                     Else
                         Utilities.RecordWarning(corridorState, CType(&H80040001, CorridorError), "Unable to calculate elevation of target surface at outside sample point", SASName)

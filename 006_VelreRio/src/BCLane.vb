@@ -1112,11 +1112,10 @@ Public Class BCLane
         'Update Parameters
         'Input Parameters are computed up the subassembly (this is the case if your subassembly is valid)
         oParamsLong.Add("Side", Side)
-        ' The resolved values are written back, so Width, DefaultSlope and SubgradeDefaultSlope
-        ' carry the direction sign and any target or superelevation results rather than the user
-        ' inputs.
+        ' Width is written back as drawn; DefaultSlope and SubgradeDefaultSlope are written back
+        ' as given, so the next draw does not apply the direction sign or superelevation again.
         oParamsDouble.Add("Width", Abs(Offset(2) - Offset(1)))
-        oParamsDouble.Add("DefaultSlope", Slope)
+        oParamsDouble.Add("DefaultSlope", DefaultSlope)
         oParamsDouble.Add("Pave1Depth", Pave1Depth)
         oParamsDouble.Add("Pave2Depth", Pave2Depth)
         oParamsDouble.Add("Gran1Depth", Gran1Depth)
@@ -1127,7 +1126,7 @@ Public Class BCLane
         oParamsLong.Add("SupportAOR", SupportAOR)
         oParamsLong.Add("InsidePointCode", InsidePointCode)
         oParamsLong.Add("OutsidePointCode", OutsidePointCode)
-        oParamsDouble.Add("SubgradeDefaultSlope", dSubgradeSlope)
+        oParamsDouble.Add("SubgradeDefaultSlope", SubgradeDefaultSlope)
         oParamsLong.Add("SubgradeSuperelevation", SubgradeSuperelevation)
         oParamsLong.Add("SubgradeUseSuperelevation", SubgradeUseSuperelevation)
 

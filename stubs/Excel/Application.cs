@@ -13,7 +13,7 @@ namespace Microsoft.Office.Interop.Excel
     {
         static int bookCounter;
         readonly Workbooks workbooks;
-        bool visible, screenUpdating = true;
+        bool visible, screenUpdating = true, quit;
         internal Range Clipboard;
 
         public Application() { workbooks = new Workbooks(this); }
@@ -41,10 +41,17 @@ namespace Microsoft.Office.Interop.Excel
             set { screenUpdating = value; if (value && visible) Show(); }
         }
 
+        /// <summary>Excel's prompts (such as "save changes?" on Quit); the stand-in asks nothing either way.</summary>
+        public bool DisplayAlerts { get; set; } = true;
+
+        /// <summary>Ends this instance: its workbooks are left unsaved and nothing more is written.</summary>
+        public void Quit() => quit = true;
+
         internal static int NextBookNumber() => ++bookCounter;
 
         void Show()
         {
+            if (quit) return;
             foreach (Workbook wb in workbooks) wb.WriteOut();
         }
 

@@ -101,6 +101,17 @@ Public Class DescriptionKeyUtilityTests
     End Sub
 
     <Fact>
+    Public Sub Replace_keeps_every_row_of_a_set_whose_rows_are_not_together()
+        Using s As New Session()
+            Session.SetClip("02 - Geotech|Geotech Points|" & Row24("AA*", "V-TOPO"), "04 - EX Signs and Site|Signs|" & Row24("SG*", "V-SITE-SIGN"),
+                            "02 - Geotech|Geotech Points|" & Row24("BB*", "V-TOPO"))
+            s.Click("btnReplace1")
+            Assert.Equal({"AA*", "BB*"}, s.Codes("02 - Geotech"))
+            Assert.Equal({"SG*"}, s.Codes("04 - EX Signs and Site"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Update_Point_Groups_sets_each_matching_groups_raw_description_query_from_the_set_codes()
         Using s As New Session()
             s.Click("btnUpdateGroups")
@@ -164,6 +175,30 @@ Public Class DescriptionKeyUtilityTests
         Dim sample = File.ReadAllText(Path.Combine(dir, "Sample.xml"))
         Assert.Contains("Name=""SHLD""", sample)
         Assert.DoesNotContain("Name=""EP""", sample)
+    End Sub
+
+    <Fact>
+    Public Sub Copying_an_empty_prefix_database_says_it_may_be_empty()
+        Using s As New Session()
+            Autodesk.AECC.Interop.UiSurvey.AeccSurveyDocument.For(Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument).FigurePrefixDatabases.Create("Empty")
+            s.Ctl(Of TabControl)("tabMain").SelectedIndex = 1
+            s.Click("btnRefresh2")
+            s.Ctl(Of ComboBox)("cbList2").SelectedIndex = s.Ctl(Of ComboBox)("cbList2").FindStringExact("Empty")
+            s.Click("btnCopy2")
+            Assert.Equal("No database entries were read, database may be empty.", s.LastMessage)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Initialize_without_an_active_drawing_does_not_throw()
+        Dim docs = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager
+        Dim active = docs.MdiActiveDocument
+        docs.MdiActiveDocument = Nothing
+        Try
+            Call New MainClass().Initialize()
+        Finally
+            docs.MdiActiveDocument = active
+        End Try
     End Sub
 
     <Fact>

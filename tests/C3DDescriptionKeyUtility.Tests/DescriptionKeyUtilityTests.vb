@@ -55,6 +55,22 @@ Public Class DescriptionKeyUtilityTests
     End Sub
 
     <Fact>
+    Public Sub Copying_all_sets_when_the_first_is_empty_copies_only_the_keys()
+        Using s As New Session()
+            Using tr = s.Db.TransactionManager.StartTransaction()
+                Autodesk.Civil.DatabaseServices.PointDescriptionKeySetCollection.GetPointDescriptionKeySets(s.Db).Add("00 - Blank")
+                tr.Commit()
+            End Using
+            s.Click("btnRefresh1")
+            Clipboard.SetText("user text", TextDataFormat.Text)
+            s.Ctl(Of CheckBox)("cbAll").Checked = True
+            s.Click("btnCopy1")
+            Assert.Equal(3, Session.ClipRows().Length)
+            Assert.DoesNotContain("Error setting clipboard output", s.Messages)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Panorama_layers_stand_in_for_unreadable_key_layers_until_cleared()
         Using s As New Session()
             Session.SetClip("CODE|STYLE|POINT LABEL STYLE|FORMAT|LAYER|SCALE|FIXED SCALE|DWG SCALE|XY|Z|MARKER|MARKER FIXED|LABEL|LABEL FIXED|CLOCKWISE",

@@ -65,6 +65,29 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub CorridorEdit_BaselinePrefixAndEmptyAssemblyList()
+        Dim db = Open().Database
+        Using tr = db.TransactionManager.StartTransaction()      ' Road gets BL10 (Wide) beside BL1; Ramp gets BL3 with Typical, listed under Road
+            Dim cl = Objects(Of Alignment)().First(Function(a) a.Name = "CL").ObjectId
+            Dim wide = CType(tr.GetObject(Assembly.Create(db, "Wide", New Point3d(40, -100, 0)), OpenMode.ForWrite), Assembly)
+            wide.AddSubassembly("Shoulder", SubassemblySideType.Left)
+            Dim road = Objects(Of Corridor)().First(Function(c) c.Name = "Road")
+            road.Baselines.Add("BL10", cl).BaselineRegions.Add("R1", wide.ObjectId, 0, 50)
+            Objects(Of Corridor)().First(Function(c) c.Name = "Ramp").Baselines.Add("BL3", cl).BaselineRegions.Add("R1", Objects(Of Assembly)().First(Function(a) a.Name = "Typical").ObjectId, 0, 50)
+            tr.Commit()
+        End Using
+        Run("BCCORRIDOREDIT")
+        Dim f = OpenForm(Of CorridorEdit)()
+        Dim corridors = Ctl(Of ComboBox)(f, "cbCorridor")
+        Assert.Equal("Road | BL1", CStr(corridors.SelectedItem))
+        Assert.Equal({"R1 | Typical"}, Ctl(Of ComboBox)(f, "cbAssembly").Items.Cast(Of String)())
+        corridors.SelectedItem = "Ramp | BL3"
+        Assert.Empty(Ctl(Of ComboBox)(f, "cbAssembly").Items)
+        Assert.Empty(Ctl(Of ComboBox)(f, "cbSubassembly").Items)
+        f.Close()
+    End Sub
+
+    <Fact>
     Public Sub SetFigureDesc_AllFiguresAndNothingPicked()
         Open()
         Run("BCSETFIGUREDESC")
@@ -244,6 +267,21 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub XmlToCsv_ExistingCsvProposesTheCsvNotTheSource()
+        Open()
+        Dim ns As XNamespace = "http://www.landxml.org/schema/LandXML-1.2"
+        Dim xml = Path.Combine(Folder, "again.xml")
+        Call New XDocument(New XElement(ns + "LandXML", New XElement(ns + "Surfaces", New XElement(ns + "Surface",
+            New XElement(ns + "Definition", New XElement(ns + "DataPoints", New XElement(ns + "PntList3D", "100 200 5 101 201 6"))))))).Save(xml)
+        IO.File.WriteAllText(Path.ChangeExtension(xml, ".data_points.nez.csv"), "old")
+        ' the save dialog opens on the proposed name; Save asks before overwriting that file
+        Dialogs.Answer("file:" & xml, "Save", "No", "Cancel")
+        Run("BCXMLTOCSV")
+        Assert.Contains(Dialogs.Seen, Function(t) t.Contains("again.data_points.nez.csv"" already exists"))
+        Assert.Equal("100 200 5 101 201 6", XDocument.Load(xml).Descendants(ns + "PntList3D").Single().Value)
+    End Sub
+
+    <Fact>
     Public Sub Cancel_ClearsThePickFirstSet()
         Dim doc = Open()
         doc.Editor.SetImpliedSelection({Point("P1").ObjectId})
@@ -293,6 +331,37 @@ Public Class JobTests
         Assert.Contains(drawn, Function(c) c.StartsWith("{\Fromans;90°00'00"""))     ' the 3D polyline's own label: no figure name
         Run("BCFigureLabel")
         Assert.Empty(Autodesk.AutoCAD.GraphicsInterface.Display.Regen().Drawn)
+    End Sub
+
+    <Fact>
+    Public Sub FigureLabel_ElevationNumbersAndArcDelta()
+        Dim db = Open().Database
+        Using tr = db.TransactionManager.StartTransaction()      ' a line, a quarter arc to the left, a line
+            Dim bt = CType(tr.GetObject(db.BlockTableId, OpenMode.ForRead), BlockTable)
+            Dim pl As New Polyline
+            pl.AddVertexAt(0, New Point2d(500, 0), 0, 0, 0) : pl.AddVertexAt(1, New Point2d(520, 0), Math.Tan(Math.PI / 8), 0, 0)
+            pl.AddVertexAt(2, New Point2d(530, 10), 0, 0, 0) : pl.AddVertexAt(3, New Point2d(530, 30), 0, 0, 0)
+            CType(tr.GetObject(bt(BlockTableRecord.ModelSpace), OpenMode.ForWrite), BlockTableRecord).AppendEntity(pl)
+            tr.Commit()
+        End Using
+        Run("BCFigureLabel")
+        If Not FigureLabel.MyDrawOverrule.FigureLabelON Then Run("BCFigureLabel")
+        Try
+            FigureLabel.MyDrawOverrule.FigureLabelON_2DPoly = True
+            FigureLabel.MyDrawOverrule.FigureLabelPart_Elevations = True
+            FigureLabel.MyDrawOverrule.FigureLabelPart_Delta = True
+            Dim drawn = Autodesk.AutoCAD.GraphicsInterface.Display.Regen().Drawn.OfType(Of MText)().Where(Function(m) m.Location.X >= 500).Select(Function(m) m.Contents).ToList()
+            Dim numbers = drawn.Where(Function(c) c.Contains("E=")).Select(Function(c) c.Substring(c.IndexOf("0.5x;") + 5, c.IndexOf("E=") - c.IndexOf("0.5x;") - 5))
+            Assert.Equal({"1", "2", "3", "4"}, numbers)
+            ' the quarter arc's delta, truncated to the second as the labels show it: 90°00'00" or 89°59'59"
+            Dim delta = drawn.Single(Function(c) c.Contains("Δ=")).Split({"Δ=\H2.0x;"}, StringSplitOptions.None)(1).Split("°"c, "'"c, """"c)
+            Assert.Equal(90.0, CDbl(delta(0)) + CDbl(delta(1)) / 60 + CDbl(delta(2)) / 3600, 0)
+        Finally
+            FigureLabel.MyDrawOverrule.FigureLabelON_2DPoly = False
+            FigureLabel.MyDrawOverrule.FigureLabelPart_Elevations = False
+            FigureLabel.MyDrawOverrule.FigureLabelPart_Delta = False
+            Run("BCFigureLabel")
+        End Try
     End Sub
 
     <Fact>

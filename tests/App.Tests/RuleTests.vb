@@ -15,6 +15,17 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Public Sub ConvertAngle_DmsGradsAndMils()
+        Assert.Equal(30 + 59 / 60 + 59 / 3600, ConvertAngle.toDecimalDegrees(30.5959, 2), 9)
+        Assert.Equal(30 + 8 / 60, ConvertAngle.toDecimalDegrees(30.08, 2), 9)
+        Assert.Equal(30.36, ConvertAngle.toDegreesMinutesSeconds(30.6, 1), 9)
+        Assert.Equal(30.08, ConvertAngle.toDegreesMinutesSeconds(30 + 8 / 60, 1), 9)
+        Assert.Equal({90.0, 180.0}, {ConvertAngle.toDecimalDegrees(100, 3), ConvertAngle.toDecimalDegrees(3200, 4)})
+        Assert.Equal(100.0, ConvertAngle.toGradians(90, 1), 9)
+        Assert.Equal({3200.0, 1600.0}, {ConvertAngle.toMils(180, 1), ConvertAngle.toMils(100, 3)})
+    End Sub
+
+    <Fact>
     Public Sub BothMode_AveragesIncomingAndOutgoingBearings_AutoTurnsTheEnds()
         Open()
         Run("BCROTATEPOINTS")

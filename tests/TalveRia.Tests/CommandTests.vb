@@ -136,6 +136,87 @@ Public Class CommandTests
         End Using
     End Sub
 
+    ''' <summary>The editor on section based copies P-EG and P-FG, with a tab chosen.</summary>
+    Private Shared Function OpenEditor(ByVal h As Host, ByVal tab As FormEditSectionSurfaces.OperationTabIndex) As FormEditSectionSurfaces
+        h.Run("BCCreateSectionSurfacesOld", h.HandleOf("Centerline"), "P-")
+        h.Run("BCLaunchSectionSurfaceEditor")
+        Dim f = Host.OpenForm(Of FormEditSectionSurfaces)()
+        f.TabControlOperations.SelectedIndex = tab
+        Host.Pump()
+        Return f
+    End Function
+
+    <Fact>
+    Public Sub Copy_with_an_unreadable_vertical_offset_says_so_and_copies_nothing()
+        Using h As New Host()
+            Dim f = OpenEditor(h, FormEditSectionSurfaces.OperationTabIndex.CopySurface)
+            Dim c = f.ControlCopySurface
+            ' A lone minus sign is left in the box while typing; a left offset typed after it enables Copy again.
+            c.m_txtVO.Text = "-"
+            c.m_txtHO_Left.Text = "1"
+            Assert.True(c.ButtonCopy.Enabled)
+            HostInput.Clear()
+            c.ButtonCopy.PerformClick()
+            Host.Pump()
+            Assert.Equal("Input string was not in a correct format.", h.Messages.Single())
+            ' A copy would have sent its regen.
+            Dim sent As String = Nothing
+            Assert.False(HostInput.TryRead(sent) AndAlso sent IsNot Nothing)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Repair_needs_no_edge_and_no_other_boundary_while_Trim_and_Extend_need_an_edge()
+        Using h As New Host()
+            Dim f = OpenEditor(h, FormEditSectionSurfaces.OperationTabIndex.Extend)
+            Dim c = f.ControlBatchExtendAcrossSections
+            c.CheckBoxEditLeft.Checked = False
+            c.CheckBoxEditRight.Checked = False
+            Assert.False(c.ButtonExtend.Enabled OrElse c.ButtonTrim.Enabled)
+            f.cbDestinationSurface.SelectedIndex = f.cbSourceSurface.SelectedIndex
+            Host.Pump()
+            Assert.True(c.ButtonRepair.Enabled)
+            c.ButtonRepair.PerformClick()
+            Host.Pump()
+            Assert.StartsWith("Please confirm repair to surface:" & vbLf & vbLf & f.cbSourceSurface.Text, h.Messages.Last())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Tabular_editor_pick_takes_a_drawing_point_with_the_section_view_UCS_off()
+        Using h As New Host()
+            Dim f = OpenEditor(h, FormEditSectionSurfaces.OperationTabIndex.Edit)
+            f.m_btnUCS.PerformClick()
+            Dim line = h.All(Of Polyline)().Single(Function(p) p.Layer = UtilitySectionSurface.Format2DPolylineLayerName(EGS) AndAlso p.GetPoint2dAt(0).X >= 0 AndAlso p.GetPoint2dAt(0).X <= 60)
+            HostInput.Enqueue(line.Handle.ToString())
+            f.ControlEditInSection.ButtonTabularEditor.PerformClick()
+            Host.Pump()
+            Dim t = Host.OpenForm(Of ControlEditInSection_TabularEditor)()
+            Dim g = t.DataGridViewVertices
+            g.CurrentCell = g.Rows(3).Cells(1)
+            ' The view at 50 has offset -30 and elevation 90 at its lower left corner 0,-200.
+            HostInput.Clear()
+            HostInput.Enqueue("45,-189")
+            t.ButtonPick.PerformClick()
+            Host.Pump()
+            Assert.Equal(15.0, CDbl(g.Rows(3).Cells(1).Value), 6)
+            Assert.Equal(101.0, CDbl(g.Rows(3).Cells(2).Value), 6)
+            Assert.Equal(New Autodesk.AutoCAD.Geometry.Point2d(45, -189), CType(line.ObjectId.GetObject(OpenMode.ForRead), Polyline).GetPoint2dAt(3))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Preview_delay_Set_with_an_empty_box_keeps_the_delay()
+        Using d As New ProgressDlg()
+            d.Show()
+            d.setDelay = 2.5
+            d.m_txtDelay.Text = ""
+            d.m_btnSet.PerformClick()
+            Assert.Equal("2.5", d.m_txtDelay.Text)
+            Assert.Equal(2.5, d.setDelay)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub Section_based_names_follow_the_suffix_and_station_format()
         Assert.Equal("EG-Section Based", UtilitySectionSurface.FormatSectionBasedSurfaceName("EG"))

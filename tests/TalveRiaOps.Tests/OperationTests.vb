@@ -278,8 +278,8 @@ Public Class OperationTests
             Session.Click(s.Part(Of ControlBatchMergeAcrossSections)("ControlBatchMergeAcrossSections"), "ButtonMerge")
             Assert.Equal("Invalid source surface, the source surface must be different from the target surface. Please select another source surface.", s.LastMessage)
             s.Form.cbSourceSurface.SelectedIndex = -1
-            Session.Click(s.Part(Of ControlBatchMergeAcrossSections)("ControlBatchMergeAcrossSections"), "ButtonMerge")
-            Assert.Equal("No source surface selected, please select a source surface.", s.LastMessage)
+            ' With no source surface selected, Merge is not offered.
+            Assert.False(s.Part(Of ControlBatchMergeAcrossSections)("ControlBatchMergeAcrossSections").ButtonMerge.Enabled)
             ' A cancelled pick leaves the box as it was.
             Session.Reply("*Cancel*")
             Session.Click(s.Form, "ButtonDestinationPick")

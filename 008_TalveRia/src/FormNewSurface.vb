@@ -266,16 +266,13 @@ Public Class FormNewSurface
     Private Sub m_cbSurfaceStyles_DrawItem(sender As Object, e As DrawItemEventArgs) Handles m_cbSurfaceStyles.DrawItem
         If e.Index <> -1 Then
             If ((e.State And DrawItemState.Selected) = DrawItemState.Selected) Then
-                ' Fill and text start at 17–18 px so the left strip stays free for the icon drawn
-                ' at Left + 1.
-                e.Graphics.FillRectangle(SystemBrushes.Highlight, New RectangleF(e.Bounds.X + 18, e.Bounds.Y,
-                                                                                 e.Bounds.Width, e.Bounds.Height))
+                ' The text starts at 17 px so the icon drawn at Left + 1 stays clear.
+                e.Graphics.FillRectangle(SystemBrushes.Highlight, e.Bounds)
                 e.Graphics.DrawString(m_cbSurfaceStyles.Items(e.Index).ToString, m_cbSurfaceStyles.Font,
                                       SystemBrushes.HighlightText, New RectangleF(e.Bounds.X + 17, e.Bounds.Y,
                                                                                  e.Bounds.Width, e.Bounds.Height))
             Else
-                e.Graphics.FillRectangle(SystemBrushes.Window, New RectangleF(e.Bounds.X + 18, e.Bounds.Y,
-                                                                                 e.Bounds.Width, e.Bounds.Height))
+                e.Graphics.FillRectangle(SystemBrushes.Window, e.Bounds)
                 e.Graphics.DrawString(m_cbSurfaceStyles.Items(e.Index).ToString, m_cbSurfaceStyles.Font,
                                       SystemBrushes.WindowText, New RectangleF(e.Bounds.X + 17, e.Bounds.Y,
                                                                                  e.Bounds.Width, e.Bounds.Height))

@@ -228,10 +228,10 @@ Public Class OperationMakeSectionSurfaces
 
         Dim vertexCount1 As Integer = 0
         For Each sampleLine In sampleLines
-            ' Only the first two vertices of each sample line are used, so every sample line needs
-            ' at least two.
+            ' Only the first and last vertices of each sample line are used, so every sample line
+            ' needs at least two.
             position1 = sampleLine.Vertices.Item(0).Location
-            position2 = sampleLine.Vertices.Item(1).Location
+            position2 = sampleLine.Vertices.Item(sampleLine.Vertices.Count - 1).Location
             stationText2 = FormatStationName(sampleLine.Station)
             ProgressMessage(True, "creating breaklines for " & m_align.GetStationStringWithEquations(sampleLine.Station))
             For index As Integer = 0 To sourceTinSurfaces2.Count - 1

@@ -495,4 +495,77 @@ Public Class OperationTests
             Assert.StartsWith("-20,101.4 ", s.Line(FG, 100))
         End Using
     End Sub
+    <Fact>
+    Public Sub Copy_with_closed_ends_and_no_horizontal_limits_closes_the_ends_at_the_sample_line_ends()
+        Using s As New Session()
+            s.Choose(FormEditSectionSurfaces.OperationTabIndex.CopySurface, EG, Nothing)
+            s.NewDestination("CZ")
+            Dim c = s.Part(Of ControlCopySurface)("ControlCopySurface")
+            c.m_txtVO.Text = "-0.5"
+            c.m_chkVOCloseEnds.Checked = True
+            Session.Click(c, "ButtonCopy")
+            Assert.Equal("-30,103.5 -30,103 -20,102.5 -10,102 0,101.5 10,101 20,100.5 30,100 30,100.5", s.Line("CZ-Section Based", 100))
+        End Using
+    End Sub
+    <Fact>
+    Public Sub Copy_again_from_a_later_station_replaces_the_breakline_of_each_station()
+        Using s As New Session()
+            s.Choose(FormEditSectionSurfaces.OperationTabIndex.CopySurface, FG, Nothing, 0)
+            s.NewDestination("CQ")
+            Dim c = s.Part(Of ControlCopySurface)("ControlCopySurface")
+            c.m_txtVO.Text = "-0.5"
+            Session.Click(c, "ButtonCopy")
+            s.Form.ComboBoxStation.SelectedIndex = 1
+            s.Form.cbStationOptions.SelectedIndex = 2
+            Session.Pump()
+            c.m_txtVO.Text = "-1"
+            Session.Click(c, "ButtonCopy")
+            Assert.Equal("-20,99.9 -15,100.05 -10,100.2 -5,100.35 0,100.5 5,100.35 10,100.2 15,100.05 20,99.9", s.Line("CQ-Section Based", 50))
+            Dim bl = CType(s.Ed.Surfaces.Item("CQ-Section Based"), Autodesk.AECC.Interop.Land.AeccTinSurface).Breaklines
+            Assert.Equal(3, bl.Cast(Of Autodesk.AECC.Interop.Land.AeccSurfaceBreakline)().Count())
+        End Using
+    End Sub
+    <Fact>
+    Public Sub Merge_of_overlapping_side_by_side_sources_within_the_gap_tolerance_writes_a_breakline_in_either_order()
+        Using s As New Session()
+            ' FG from -20 to -1 and EG from -3 to 30: they overlap without crossing.
+            s.Choose(FormEditSectionSurfaces.OperationTabIndex.CopySurface, FG, Nothing)
+            Dim cc = s.Part(Of ControlCopySurface)("ControlCopySurface")
+            s.NewDestination("LF")
+            cc.m_chkHO.Checked = True
+            cc.m_txtHO_Left.Text = "-20" : cc.m_txtHO_Right.Text = "-1"
+            Session.Click(cc, "ButtonCopy")
+            s.SetCombo(s.Form, "cbSourceSurface", EG)
+            s.NewDestination("RT")
+            cc.m_txtHO_Left.Text = "-3" : cc.m_txtHO_Right.Text = "30"
+            Session.Click(cc, "ButtonCopy")
+            For Each pair In {({"LF", "RT", "G1"}), ({"RT", "LF", "G2"})}
+                s.Choose(FormEditSectionSurfaces.OperationTabIndex.Merge, pair(0) & "-Section Based", Nothing)
+                s.SetCombo(s.Form, "cbSourceTwoSurface", pair(1) & "-Section Based")
+                Dim c = s.Part(Of ControlBatchMergeAcrossSections)("ControlBatchMergeAcrossSections")
+                c.RadioButtonHigh.Checked = True
+                s.NewDestination(pair(2))
+                c.CheckBoxGapTolerance.Checked = True : c.NumericUpDownGapTolerance.Value = 3
+                Session.Click(c, "ButtonMerge")
+                Assert.StartsWith("-20,101.4 -10,101.7 -1,101.97 ", s.Line(pair(2) & "-Section Based", 100))
+                Assert.EndsWith(" 20,101 30,100.5", s.Line(pair(2) & "-Section Based", 100))
+            Next
+        End Using
+    End Sub
+    <Fact>
+    Public Sub Export_then_import_keeps_fractional_offsets_and_elevations_under_a_comma_decimal_culture()
+        Using s As New Session()
+            Dim csv = IO.Path.Combine(IO.Path.GetTempPath(), "EX-" & Guid.NewGuid().ToString("N") & ".txt")
+            Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+            Try
+                s.Ed.FileManager.ExportSurfaceData(FG, csv)
+                Dim data = s.Ed.FileManager.GetImportData(csv)
+                Assert.Equal({101.4, 101.7, 102.0, 101.7, 101.4}, data(100).StationDataPoints.Select(Function(p) Math.Round(p.Elevation, 6)).ToArray())
+            Finally
+                Threading.Thread.CurrentThread.CurrentCulture = culture
+                File.Delete(csv)
+            End Try
+        End Using
+    End Sub
 End Class

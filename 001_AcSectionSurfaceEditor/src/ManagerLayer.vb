@@ -97,6 +97,7 @@ Public Class ManagerLayer
                Dim t As Transaction = Main.DocumentTransactionManager.StartTransaction()
 
                Dim entityName As String = String.Empty
+               Dim originalIds As New List(Of ObjectId)(objectIds)
 
                Try
                    Dim count As Integer = objectIds.Count - 1
@@ -121,11 +122,12 @@ Public Class ManagerLayer
                    t.Commit()
                    t.Dispose()
                Catch ex As Exception
-                   ' On any failure the transaction is aborted, so no erase takes effect, and 0
-                   ' is returned. Ids already removed from the list before the failure stay
-                   ' removed.
+                   ' On any failure the transaction is aborted, so no erase takes effect, the
+                   ' list is put back as it was, and 0 is returned.
                    m_editor.EventMessageLogger.LogMessage(CType(3, AECLAND.AeccEventMessageType), "ManagerLayer.DeleteObjects", "Unable to delete entity '" & entityName & "' - Reason: " & ex.Message)
                    t.Abort()
+                   objectIds.Clear()
+                   objectIds.AddRange(originalIds)
                    numErased = 0
                Finally
                    t.Dispose()

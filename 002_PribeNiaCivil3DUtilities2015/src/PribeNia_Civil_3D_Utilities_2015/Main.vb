@@ -690,23 +690,23 @@ Public Class Main
     End Function
 
     <CommandMethod("BCFIXRXL")> Public Sub AdjustRXLExportFile()
-        Dim LastTemplate As String
+        Dim LastStation As String
         Dim DeletedStations As List(Of String)
         Dim DelRXStations As List(Of String)
 
-        Dim BadStationCount As Integer
+        Dim GoodPlusInterpolatedStationCount As Integer
         Dim InterpolatedStationCount As Integer
         Dim NoneStationCount As Integer
 
         Dim TotalStationCount As Integer
         Dim GoodStationCount As Integer
-        Dim GoodPlusPlusStationCount As Integer
         Dim GoodPlusNoneStationCount As Integer
+        Dim NonePlusInterpolatedStationCount As Integer
 
         Dim StationStartPTFound As Boolean
         Dim sourceFile As New OpenFileDialog
         Dim targetfilename As String = GetSetting("ENGTools", "BCFixRXL", "XMLFilename", "c:\test.xml")
-        Dim ErrMsg As String
+        Dim OutputFileName As String
         Dim LogFileName As String
 
         ' Falls back to a fixed path when the remembered folder no longer exists. The file name is
@@ -726,7 +726,7 @@ Public Class Main
 
             DelRXStations = New List(Of String)
             DeletedStations = New List(Of String)
-            LastTemplate = ""
+            LastStation = ""
             StationStartPTFound = False
 
             Dim xDoc As XDocument = XDocument.Load(targetfilename)
@@ -750,27 +750,27 @@ Public Class Main
 
             ' This count covers stations with one None side and one Interpolate side. It is added
             ' into the empty total, not the good one.
-            GoodPlusNoneStationCount = xDoc.Descendants("ApplyTemplates").
+            NonePlusInterpolatedStationCount = xDoc.Descendants("ApplyTemplates").
         Where(Function(e) e.Value.Contains("None") AndAlso e.Value.Contains("Interpolate")).
         Count
 
             ' This count covers UserDefined plus None, meaning data on one side only.
-            GoodPlusPlusStationCount = xDoc.Descendants("ApplyTemplates").
+            GoodPlusNoneStationCount = xDoc.Descendants("ApplyTemplates").
             Where(Function(e) e.Value.Contains("None") AndAlso e.Value.Contains("UserDefined")).
             Count
 
             ' This count covers UserDefined plus Interpolate, and it is passed to the dialog as
             ' the good-plus-interpolated figure.
-            BadStationCount = xDoc.Descendants("ApplyTemplates").
+            GoodPlusInterpolatedStationCount = xDoc.Descendants("ApplyTemplates").
             Where(Function(e) e.Value.Contains("Interpolate") AndAlso e.Value.Contains("UserDefined")).
             Count
 
             Dim checklist = New CheckBoxList With {
                 .NumStations = TotalStationCount,
-                .NumStationsEmpty = NoneStationCount + InterpolatedStationCount + GoodPlusNoneStationCount,
+                .NumStationsEmpty = NoneStationCount + InterpolatedStationCount + NonePlusInterpolatedStationCount,
                 .NumStationsGood = GoodStationCount,
-                .NumStationsGoodPlusInterpolated = BadStationCount,
-                .NumStationsGoodPlusNone = GoodPlusPlusStationCount
+                .NumStationsGoodPlusInterpolated = GoodPlusInterpolatedStationCount,
+                .NumStationsGoodPlusNone = GoodPlusNoneStationCount
             }
 
             checklist.ShowDialog()
@@ -840,7 +840,7 @@ Public Class Main
                     ' Descendants(...).Last() is evaluated again on every pass, so the loop's cost
                     ' grows with the square of the station count.
                     If StProcList Is xDoc.Descendants("ApplyTemplates").Last() Then
-                        LastTemplate = StProcList.Descendants("Station").Value
+                        LastStation = StProcList.Descendants("Station").Value
                     End If
                 Next
             Catch err As System.Exception
@@ -851,10 +851,10 @@ Public Class Main
                 NewElementSub2 = New XElement("Station")
                 ' Moves the closing station 0.02 past the last one, working in hundredths. For
                 ' example, "123.456" becomes 12346 hundredths, plus 2 gives 12348, formatted as
-                ' "123.48000". LastTemplate must hold a numeric station here.
-                LastTemplate = ((CInt(CDbl(LastTemplate) * 100) + 2) * 0.01).ToString("0.00000")
+                ' "123.48000". LastStation must hold a numeric station here.
+                LastStation = ((CInt(CDbl(LastStation) * 100) + 2) * 0.01).ToString("0.00000")
 
-                NewElementSub2.Value = LastTemplate
+                NewElementSub2.Value = LastStation
                 NewElement.Add(NewElementSub2)
                 NewElementSub = New XElement("LeftSide")
                 NewElementSub2 = New XElement("RightSide")
@@ -873,11 +873,11 @@ Public Class Main
             End If
 
             If checklist.CleanItem1 Then
-                ' LastTemplate names the station that has to stay. When a closing station was
-                ' appended above, LastTemplate holds that same formatted string, so the new
+                ' LastStation names the station that has to stay. When a closing station was
+                ' appended above, LastStation holds that same formatted string, so the new
                 ' station survives and the old last one is removed.
                 xDoc.Descendants("ApplyTemplates").
-                    Where(Function(e) e.Value.Contains("UserDefined").Equals(False) AndAlso e.Descendants("Station").Value.Equals(LastTemplate).Equals(False)).
+                    Where(Function(e) e.Value.Contains("UserDefined").Equals(False) AndAlso e.Descendants("Station").Value.Equals(LastStation).Equals(False)).
                     Remove()
             End If
 
@@ -903,7 +903,7 @@ Public Class Main
             End If
 
             Dim targetSaveAsFile = New SaveFileDialog
-            ErrMsg = targetfilename
+            OutputFileName = targetfilename
             targetSaveAsFile.ShowHelp = False
             targetSaveAsFile.Filter = "RXL Documents (*.rxl)|*.rxl|XML Documents (*.xml)|*.xml"
             targetSaveAsFile.FilterIndex = 1
@@ -911,12 +911,12 @@ Public Class Main
             targetSaveAsFile.RestoreDirectory = True
             targetSaveAsFile.FileName = Path.GetFileName(targetfilename)
             If targetSaveAsFile.ShowDialog() = DialogResult.OK Then
-                ErrMsg = targetSaveAsFile.FileName
+                OutputFileName = targetSaveAsFile.FileName
 
-                xDoc.Save(ErrMsg)
+                xDoc.Save(OutputFileName)
 
                 ' Replaces the extension with "log", so "road.rxl" produces "road.log".
-                LogFileName = ErrMsg.Substring(0, ErrMsg.LastIndexOf(".") + 1) & "log"
+                LogFileName = OutputFileName.Substring(0, OutputFileName.LastIndexOf(".") + 1) & "log"
                 Dim logFile As New IO.StreamWriter(LogFileName)
                 ' pad with spaces
                 Dim padding As Integer = TotalStationCount.ToString("0").Length
@@ -924,7 +924,7 @@ Public Class Main
                 logFile.WriteLine("==========")
                 logFile.WriteLine("")
                 logFile.WriteLine("Input filename:  " & targetfilename)
-                logFile.WriteLine("Output filename: " & ErrMsg)
+                logFile.WriteLine("Output filename: " & OutputFileName)
                 logFile.WriteLine("")
                 logFile.WriteLine("Starting # stations:  " & CommonCode.PadLeftSpaces(padding, TotalStationCount))
                 logFile.WriteLine(" Deleted # stations:  " & CommonCode.PadLeftSpaces(padding, DeletedStations.Count))
@@ -934,9 +934,9 @@ Public Class Main
                 logFile.WriteLine("")
                 logFile.WriteLine(CommonCode.PadLeftSpaces(padding, GoodStationCount) & " station(s) with data on both sides (UserDefined/UserDefined)")
                 logFile.WriteLine("")
-                logFile.WriteLine(CommonCode.PadLeftSpaces(padding, NoneStationCount + InterpolatedStationCount + GoodPlusNoneStationCount) & " station(s) with no data (mix of None/Interpolate)")
-                logFile.WriteLine(CommonCode.PadLeftSpaces(padding, BadStationCount) & " station(s) with data on only one side (UserDefined plus Interpolate)")
-                logFile.WriteLine(CommonCode.PadLeftSpaces(padding, GoodPlusPlusStationCount) & " station(s) with data on only one side (UserDefined plus None)")
+                logFile.WriteLine(CommonCode.PadLeftSpaces(padding, NoneStationCount + InterpolatedStationCount + NonePlusInterpolatedStationCount) & " station(s) with no data (mix of None/Interpolate)")
+                logFile.WriteLine(CommonCode.PadLeftSpaces(padding, GoodPlusInterpolatedStationCount) & " station(s) with data on only one side (UserDefined plus Interpolate)")
+                logFile.WriteLine(CommonCode.PadLeftSpaces(padding, GoodPlusNoneStationCount) & " station(s) with data on only one side (UserDefined plus None)")
                 If DeletedStations.Count > 0 Then
                     logFile.WriteLine("")
                     logFile.WriteLine("Stations removed:")

@@ -998,38 +998,36 @@ Public Class Main
             Dim xBoundary = xSurface.Descendants(NS + "Boundary")
             Dim PLst(2) As String
             Dim BLLst As New List(Of String)
-            Dim RecStart As Integer = 0
+            Dim PointCount As Integer = 0
             Dim I As Integer
             Dim J As Integer
-            Dim ErrMsg As String
+            Dim CsvFileName As String
 
             ' Only the last PntList3D under DataPoints survives this loop, because each pass
-            ' overwrites PLst and RecStart.
+            ' overwrites PLst and PointCount.
             For Each xe In xPList.Descendants(NS + "PntList3D")
                 If xe.Value.Contains(" ") Then
                     ' Tokens are read as north, east, elevation triples split on single spaces.
-                    ' For example, "100 200 5 101 201 6" gives 6 tokens and RecStart = 2 points.
+                    ' For example, "100 200 5 101 201 6" gives 6 tokens and PointCount = 2 points.
                     PLst = xe.Value.Split(New Char() {" "c})
                     If PLst.Length >= 3 AndAlso PLst.Length Mod 3 = 0 Then
-                        RecStart = PLst.Length \ 3
+                        PointCount = PLst.Length \ 3
                     Else
                         ' A token count that is not a multiple of 3 cannot be split into whole
                         ' points.
-                        RecStart = -1 'bad file format
+                        PointCount = -1 'bad file format
                     End If
                 Else
-                    RecStart = 0 ' no points in list
+                    PointCount = 0 ' no points in list
                 End If
             Next
 
 
-            If RecStart = 0 Then
-                ErrMsg = "NEZ list of DataPoints not found, expecting TBC surface LandXML export."
-                MsgBox(ErrMsg, MsgBoxStyle.Exclamation, "BCXMLTOCSV")
+            If PointCount = 0 Then
+                MsgBox("NEZ list of DataPoints not found, expecting TBC surface LandXML export.", MsgBoxStyle.Exclamation, "BCXMLTOCSV")
                 Exit Sub
-            ElseIf RecStart = -1 Then
-                ErrMsg = "NEZ list of DataPoints not found, improperly formated line."
-                MsgBox(ErrMsg, MsgBoxStyle.Exclamation, "BCXMLTOCSV")
+            ElseIf PointCount = -1 Then
+                MsgBox("NEZ list of DataPoints not found, improperly formated line.", MsgBoxStyle.Exclamation, "BCXMLTOCSV")
                 Exit Sub
             End If
 
@@ -1042,10 +1040,10 @@ Public Class Main
                         ' -1, and -1 Mod 3 is -1 in VB, so the test also rejects it.
                         J = BLLst.IndexOf(PLst(I))
                         If J Mod 3 = 0 AndAlso BLLst(J + 1) = PLst(I + 1) AndAlso BLLst(J + 2) = PLst(I + 2) Then
-                            ' An emptied north value marks the point as excluded. RecStart keeps
+                            ' An emptied north value marks the point as excluded. PointCount keeps
                             ' the number of points still to be written.
                             PLst(I) = ""
-                            RecStart -= 1
+                            PointCount -= 1
                         End If
                     End If
                 Next
@@ -1059,46 +1057,46 @@ Public Class Main
                         J = BLLst.IndexOf(PLst(I))
                         If J Mod 3 = 0 AndAlso BLLst(J + 1) = PLst(I + 1) AndAlso BLLst(J + 2) = PLst(I + 2) Then
                             PLst(I) = ""
-                            RecStart -= 1
+                            PointCount -= 1
                         End If
                     End If
                 Next
             Next
 
-            If RecStart <= 0 Then
+            If PointCount <= 0 Then
                 MsgBox("No points found that are not part of the breaklines or boundary.", MsgBoxStyle.Exclamation, "BCXMLTOCSV")
                 Exit Sub
             End If
 
             ' For example, "site.xml" becomes "site.data_points.nez.csv". The user is only asked
             ' for a name when that file already exists.
-            ErrMsg = IO.Path.ChangeExtension(targetfilename, ".data_points.nez.csv")
+            CsvFileName = IO.Path.ChangeExtension(targetfilename, ".data_points.nez.csv")
 
-            If File.Exists(ErrMsg) Then
+            If File.Exists(CsvFileName) Then
                 Dim targetSaveAsFile = New SaveFileDialog
                 targetSaveAsFile.Filter = "CSV Files (*.csv)|*.csv"
                 targetSaveAsFile.FilterIndex = 1
                 targetSaveAsFile.InitialDirectory = Path.GetDirectoryName(targetfilename)
                 targetSaveAsFile.RestoreDirectory = True
-                targetSaveAsFile.FileName = Path.GetFileName(ErrMsg)
+                targetSaveAsFile.FileName = Path.GetFileName(CsvFileName)
                 If targetSaveAsFile.ShowDialog() = DialogResult.OK Then
-                    ErrMsg = targetSaveAsFile.FileName
+                    CsvFileName = targetSaveAsFile.FileName
                 Else
                     Exit Sub
                 End If
             End If
 
-            Dim logFile As New IO.StreamWriter(ErrMsg)
+            Dim csvFile As New IO.StreamWriter(CsvFileName)
 
             For I = PLst.GetLowerBound(0) To PLst.GetUpperBound(0) Step 3
                 ' Writes N,E,Z for every point not matched on a breakline or boundary.
-                If PLst(I).Length > 0 Then logFile.WriteLine(PLst(I) & "," & PLst(I + 1) & "," & PLst(I + 2))
+                If PLst(I).Length > 0 Then csvFile.WriteLine(PLst(I) & "," & PLst(I + 1) & "," & PLst(I + 2))
             Next
 
-            logFile.Close()
-            MsgBox(RecStart.ToString("0") & " data point(s) written to CSV file.", MsgBoxStyle.Exclamation, "BCXMLTOCSV")
+            csvFile.Close()
+            MsgBox(PointCount.ToString("0") & " data point(s) written to CSV file.", MsgBoxStyle.Exclamation, "BCXMLTOCSV")
 
-            Process.Start(ErrMsg)
+            Process.Start(CsvFileName)
         End If
     End Sub
 

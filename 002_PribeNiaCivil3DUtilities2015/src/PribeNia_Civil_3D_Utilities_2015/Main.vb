@@ -334,11 +334,6 @@ Public Class Main
 
     <CommandMethod("BCSETPIVCLEADERSCALE")>
     Public Sub SetVerticalScaleForPIVC()
-        Dim input1 = "{Grade In}"
-        Dim input2 = "{Grade Out}"
-        Dim len1 = input1.Length
-        Dim len2 = input2.Length
-
         Dim exp1 As String
         Dim exp2 As String
         Dim exp3 As String
@@ -530,8 +525,7 @@ Public Class Main
                             msg = "No cogo points were found."
                             If ssp.Status = PromptStatus.OK Then
                                 If ssp.Value IsNot Nothing Then
-                                    Dim numcogopoints = ssp.Value.Count
-                                    msg = numcogopoints.ToString("0") & " cogo point(s) found and selected."
+                                    msg = ssp.Value.Count.ToString("0") & " cogo point(s) found and selected."
                                 End If
                             End If
 

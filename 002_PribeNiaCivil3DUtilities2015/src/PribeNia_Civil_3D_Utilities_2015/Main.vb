@@ -81,18 +81,18 @@ Public Class Main
         Dim I As Integer
         Dim J As Integer
         Dim Flag As Boolean
-        Dim QS() As String
+        Dim FieldNames() As String
         Dim Holder As String
 
-        ReDim QS(7)
-        QS(0) = "kId"
-        QS(1) = "kRevision"
-        QS(2) = "kName"
-        QS(3) = "kBreakline"
-        QS(4) = "kLotLine"
-        QS(5) = "kLayer"
-        QS(6) = "kStyle"
-        QS(7) = "kSite"
+        ReDim FieldNames(7)
+        FieldNames(0) = "kId"
+        FieldNames(1) = "kRevision"
+        FieldNames(2) = "kName"
+        FieldNames(3) = "kBreakline"
+        FieldNames(4) = "kLotLine"
+        FieldNames(5) = "kLayer"
+        FieldNames(6) = "kStyle"
+        FieldNames(7) = "kSite"
 
         If CommonCode.InitDLL() = False Then
             MsgBox("Unable to find GALDALIA FenteVex Civil 3D files", MsgBoxStyle.Information, "Operation Cancelled")
@@ -123,9 +123,9 @@ Public Class Main
                     ' Records stay where they are in the document. Their eight field values are
                     ' swapped instead, which moves each record's content as a whole.
                     For J = 0 To 7
-                        Holder = FNode.Item(QS(J)).InnerText
-                        FNode.Item(QS(J)).InnerText = NextFNode.Item(QS(J)).InnerText
-                        NextFNode.Item(QS(J)).InnerText = Holder
+                        Holder = FNode.Item(FieldNames(J)).InnerText
+                        FNode.Item(FieldNames(J)).InnerText = NextFNode.Item(FieldNames(J)).InnerText
+                        NextFNode.Item(FieldNames(J)).InnerText = Holder
                     Next
                     Flag = False
                 End If

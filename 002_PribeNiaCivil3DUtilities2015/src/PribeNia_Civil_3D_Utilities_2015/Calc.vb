@@ -1143,40 +1143,37 @@ Public NotInheritable Class Calc
         Dim isEasting = False
         Dim isNorthing = False
 
-        ' isNorthing carries the sign of the easting change and isEasting that of the northing
-        ' change. The quadrant tests below depend on that pairing, so renaming only the flags or
-        ' only the tests changes the bearing.
         If (DeltaEasting >= 0) Then
-            isNorthing = True
-        Else
-            isNorthing = False
-        End If
-
-        If (DeltaNorthing >= 0) Then
             isEasting = True
         Else
             isEasting = False
         End If
 
+        If (DeltaNorthing >= 0) Then
+            isNorthing = True
+        Else
+            isNorthing = False
+        End If
+
         Dim Angle As Double = ConvertAngle.toDecimalDegrees(Abs(Atan(DeltaEasting / DeltaNorthing)), 0)
 
         'The Azimuth
-        If isNorthing Then
-            If (isEasting = True) Then
+        If isEasting Then
+            If (isNorthing = True) Then
                 dAz = Angle ' NE
             End If
         End If
 
-        If isNorthing AndAlso isEasting = False Then
+        If isEasting AndAlso isNorthing = False Then
             dAz = 180 - Angle ' SE
         End If
 
-        If isNorthing = False AndAlso isEasting = False Then
+        If isEasting = False AndAlso isNorthing = False Then
             dAz = 180 + Angle ' SW
         End If
 
-        If (isNorthing = False) Then
-            If (isEasting = True) Then
+        If (isEasting = False) Then
+            If (isNorthing = True) Then
                 dAz = 360 - Angle ' NW
             End If
         End If
@@ -1217,39 +1214,37 @@ Public NotInheritable Class Calc
         Dim isEasting = False
         Dim isNorthing = False
 
-        ' Same crossed pairing as the Point2d form: isNorthing holds the easting sign and
-        ' isEasting the northing sign.
         If (DeltaEasting >= 0) Then
-            isNorthing = True
-        Else
-            isNorthing = False
-        End If
-
-        If (DeltaNorthing >= 0) Then
             isEasting = True
         Else
             isEasting = False
         End If
 
+        If (DeltaNorthing >= 0) Then
+            isNorthing = True
+        Else
+            isNorthing = False
+        End If
+
         Dim Angle As Double = ConvertAngle.toDecimalDegrees(Abs(Atan(DeltaEasting / DeltaNorthing)), 0)
 
         'The Azimuth
-        If isNorthing Then
-            If (isEasting = True) Then
+        If isEasting Then
+            If (isNorthing = True) Then
                 dAz = Angle ' NE
             End If
         End If
 
-        If isNorthing AndAlso isEasting = False Then
+        If isEasting AndAlso isNorthing = False Then
             dAz = 180 - Angle ' SE
         End If
 
-        If isNorthing = False AndAlso isEasting = False Then
+        If isEasting = False AndAlso isNorthing = False Then
             dAz = 180 + Angle ' SW
         End If
 
-        If (isNorthing = False) Then
-            If (isEasting = True) Then
+        If (isEasting = False) Then
+            If (isNorthing = True) Then
                 dAz = 360 - Angle ' NW
             End If
         End If

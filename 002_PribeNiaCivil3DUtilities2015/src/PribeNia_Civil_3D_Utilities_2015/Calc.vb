@@ -50,31 +50,31 @@ Public NotInheritable Class Calc
     Public Shared Function Arc_Delta(ByVal ptA As Point2d, ByVal ptB As Point2d, ByVal ptC As Point2d, ByVal iAngleUnit As UInteger) As Double
 
         Dim dDelta As Double = 0
-        Dim dAC As Double = 0
-        Dim dBC As Double = 0
-        Dim dCA As Double = 0
-        Dim dACAngle As Double = 0
+        Dim dDistBC As Double = 0
+        Dim dDistAC As Double = 0
+        Dim dDistAB As Double = 0
+        Dim dAngleB As Double = 0
 
-        dAC = 0
-        dBC = 0
-        dCA = 0
-        dACAngle = 0
+        dDistBC = 0
+        dDistAC = 0
+        dDistAB = 0
+        dAngleB = 0
 
         'find the triangle angles
-        dAC = Calc.Distance2D(ptB, ptC)
-        dBC = Calc.Distance2D(ptA, ptC)
-        dCA = Calc.Distance2D(ptA, ptB)
+        dDistBC = Calc.Distance2D(ptB, ptC)
+        dDistAC = Calc.Distance2D(ptA, ptC)
+        dDistAB = Calc.Distance2D(ptA, ptB)
 
-        ' The law of cosines with a = |GALDALIA| (dAC), b = |AC| (dBC) and c = |AB| (dCA) gives the
+        ' The law of cosines with a = |GALDALIA| (dDistBC), b = |AC| (dDistAC) and c = |AB| (dDistAB) gives the
         ' interior angle at ptB, the middle point. Math.Acos yields 0 to 180 degrees. A ratio
         ' pushed past ±1 by rounding, or ptB on top of ptA or ptC, gives NaN.
-        dACAngle = ConvertAngle.toDecimalDegrees(Math.Acos(((dAC ^ 2) - (dBC ^ 2) + (dCA ^ 2)) / (2 * dAC * dCA)), 0)
+        dAngleB = ConvertAngle.toDecimalDegrees(Math.Acos(((dDistBC ^ 2) - (dDistAC ^ 2) + (dDistAB ^ 2)) / (2 * dDistBC * dDistAB)), 0)
 
         ' An inscribed angle at ptB spans the arc that does not hold ptB, so angle B = 180 − Δ/2
         ' and Δ = 360 − 2·B. Example: A (1,0), B (0.7071,0.7071) and C (0,1) on a unit circle give
         ' B = 135 and Δ = 90. A result over 180 means ptB lies on the major arc. Collinear points
         ' give 0.
-        dDelta = 360.0 - 2 * dACAngle
+        dDelta = 360.0 - 2 * dAngleB
 
         'return the value in arc unit
         Select Case iAngleUnit
@@ -144,24 +144,24 @@ Public NotInheritable Class Calc
     Public Shared Function Arc_Delta(ByVal ptA As Point3d, ByVal ptB As Point3d, ByVal ptC As Point3d, ByVal iAngleUnit As UInteger) As Double
 
         Dim dDelta As Double = 0
-        Dim dAC As Double = 0
-        Dim dBC As Double = 0
-        Dim dCA As Double = 0
-        Dim dACAngle As Double = 0
+        Dim dDistBC As Double = 0
+        Dim dDistAC As Double = 0
+        Dim dDistAB As Double = 0
+        Dim dAngleB As Double = 0
 
-        dAC = 0
-        dBC = 0
-        dCA = 0
-        dACAngle = 0
+        dDistBC = 0
+        dDistAC = 0
+        dDistAB = 0
+        dAngleB = 0
 
         'find the triangle angles
-        dAC = Calc.Distance2D(ptB, ptC)
-        dBC = Calc.Distance2D(ptA, ptC)
-        dCA = Calc.Distance2D(ptA, ptB)
+        dDistBC = Calc.Distance2D(ptB, ptC)
+        dDistAC = Calc.Distance2D(ptA, ptC)
+        dDistAB = Calc.Distance2D(ptA, ptB)
 
-        dACAngle = ConvertAngle.toDecimalDegrees(Math.Acos(((dAC ^ 2) - (dBC ^ 2) + (dCA ^ 2)) / (2 * dAC * dCA)), 0)
+        dAngleB = ConvertAngle.toDecimalDegrees(Math.Acos(((dDistBC ^ 2) - (dDistAC ^ 2) + (dDistAB ^ 2)) / (2 * dDistBC * dDistAB)), 0)
 
-        dDelta = 360.0 - (2 * dACAngle)
+        dDelta = 360.0 - (2 * dAngleB)
 
         'return the value in arc unit
         Select Case iAngleUnit

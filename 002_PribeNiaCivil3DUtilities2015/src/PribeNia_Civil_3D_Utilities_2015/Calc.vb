@@ -23,18 +23,13 @@ Public NotInheritable Class Calc
     Public Shared Function Arc_Chord(ByVal dRadius As Double, ByVal dDelta As Double, ByVal iAngleUnit As UInteger) As Double
 
         Dim dDeltaRad As Double = 0
-        Dim dTangent As Double = 0
-        Dim dExternal As Double = 0
         Dim dChord As Double = 0
 
         'convert delta angle to radian if it is not in Radian
         dDeltaRad = ConvertAngle.toRadians(dDelta, iAngleUnit)
-        dTangent = Math.Abs(dRadius * Math.Tan(dDeltaRad / 2))
         ' Chord = 2R·sin(Δ/2). Abs keeps the length positive for a negative radius or delta.
         ' Example: R 100 and Δ 60 degrees give 100.
         dChord = Math.Abs(dRadius * 2 * Math.Sin(dDeltaRad / 2))
-        dExternal = dTangent * Math.Tan(dDeltaRad / 4)
-        Dim dMid As Double = Math.Cos(dDeltaRad / 2)
 
         Return dChord
     End Function
@@ -105,15 +100,12 @@ Public NotInheritable Class Calc
     Public Shared Function Arc_Delta(ByVal ptPC As Point2d, ByVal ptPT As Point2d, ByVal dRadius As Double, ByVal iAngleUnit As UInteger) As Double
 
         Dim dDeltaRadianAbs As Double = 0
-        Dim dExternalAbs As Double = 0
 
         ' Δ = 2·asin(chord / 2R), so the result is always 0 to 180 degrees and these overloads
         ' treat the arc as the minor one. Example: chord 100 and R 100 give asin(0.5) = 30 and Δ =
         ' 60. A chord longer than 2R, or R of 0, gives NaN. Abs makes a negative radius give the
         ' same delta.
         dDeltaRadianAbs = Math.Abs(Math.Asin(Calc.Distance2D(ptPC, ptPT) / (2 * dRadius)) * 2)
-        dExternalAbs = Math.Abs(dRadius * Math.Tan(dDeltaRadianAbs / 2)) * Math.Tan(dDeltaRadianAbs / 4)
-        Dim dMid As Double = Math.Cos(dDeltaRadianAbs / 2)
 
         'return the value in arc unit
         Select Case iAngleUnit
@@ -188,11 +180,8 @@ Public NotInheritable Class Calc
     Public Shared Function Arc_Delta(ByVal ptPC As Point3d, ByVal ptPT As Point3d, ByVal dRadius As Double, ByVal iAngleUnit As UInteger) As Double
 
         Dim dDeltaRadianAbs As Double = 0
-        Dim dExternalAbs As Double = 0
 
         dDeltaRadianAbs = Math.Abs(Math.Asin(Calc.Distance2D(ptPC, ptPT) / (2 * dRadius)) * 2)
-        dExternalAbs = Math.Abs(dRadius * Math.Tan(dDeltaRadianAbs / 2)) * Math.Tan(dDeltaRadianAbs / 4)
-        Dim dMid As Double = Math.Cos(dDeltaRadianAbs / 2)
 
         'return the value in arc unit
         Select Case iAngleUnit
@@ -230,7 +219,6 @@ Public NotInheritable Class Calc
         ' External E = T·tan(Δ/4), with T = R·tan(Δ/2); this equals R(sec(Δ/2) − 1). Example: R
         ' 100 and chord 100 give Δ 60, T 57.735 and E 15.47.
         dExternalAbs = Math.Abs(dRadius * Math.Tan(dDeltaRadianAbs / 2)) * Math.Tan(dDeltaRadianAbs / 4)
-        Dim dMid As Double = Math.Cos(dDeltaRadianAbs / 2)
 
         Return dExternalAbs
     End Function
@@ -249,7 +237,6 @@ Public NotInheritable Class Calc
 
         dDeltaRadianAbs = Math.Abs(Math.Asin(Calc.Distance2D(ptPC, ptPT) / (2 * dRadius)) * 2)
         dExternalAbs = Math.Abs(dRadius * Math.Tan(dDeltaRadianAbs / 2)) * Math.Tan(dDeltaRadianAbs / 4)
-        Dim dMid As Double = Math.Cos(dDeltaRadianAbs / 2)
 
         Return dExternalAbs
     End Function
@@ -271,7 +258,6 @@ Public NotInheritable Class Calc
         ' Same external formula with Δ in the caller's unit. Example: R 100 and Δ 60 degrees give
         ' 15.47.
         dExternal = Math.Abs(dRadius * Math.Tan(dDeltaRad / 2)) * Math.Tan(dDeltaRad / 4)
-        Dim dMid As Double = Math.Cos(dDeltaRad / 2)
 
         Return dExternal
     End Function
@@ -871,14 +857,11 @@ Public NotInheritable Class Calc
 
         Dim dDeltaRadianAbs As Double = 0
         Dim dTangentAbs As Double = 0
-        Dim dExternalAbs As Double = 0
 
         dDeltaRadianAbs = Math.Abs(Math.Asin(Calc.Distance2D(ptPC, ptPT) / (2 * dRadius)) * 2)
         ' T = R·tan(Δ/2). Δ from asin stays at or below 180, and near 180 the tangent grows
         ' without bound. Example: R 100 and chord 100 give 57.735.
         dTangentAbs = Math.Abs(dRadius * Math.Tan(dDeltaRadianAbs / 2))
-        dExternalAbs = dTangentAbs * Math.Tan(dDeltaRadianAbs / 4)
-        Dim dMid As Double = Math.Cos(dDeltaRadianAbs / 2)
 
         Return dTangentAbs
     End Function
@@ -892,12 +875,9 @@ Public NotInheritable Class Calc
 
         Dim dDeltaRadianAbs As Double = 0
         Dim dTangentAbs As Double = 0
-        Dim dExternalAbs As Double = 0
 
         dDeltaRadianAbs = Math.Abs(Math.Asin(Calc.Distance2D(ptPC, ptPT) / (2 * dRadius)) * 2)
         dTangentAbs = Math.Abs(dRadius * Math.Tan(dDeltaRadianAbs / 2))
-        dExternalAbs = dTangentAbs * Math.Tan(dDeltaRadianAbs / 4)
-        Dim dMid As Double = Math.Cos(dDeltaRadianAbs / 2)
 
         Return dTangentAbs
     End Function
@@ -911,12 +891,9 @@ Public NotInheritable Class Calc
 
         Dim dDeltaRadianAbs As Double = 0
         Dim dTangentAbs As Double = 0
-        Dim dExternalAbs As Double = 0
 
         dDeltaRadianAbs = ConvertAngle.toRadians(dDelta, iAngleUnit)
         dTangentAbs = Math.Abs(dRadius * Math.Tan(dDeltaRadianAbs / 2))
-        dExternalAbs = dTangentAbs * Math.Tan(dDeltaRadianAbs / 4)
-        Dim dMid As Double = Math.Cos(dDeltaRadianAbs / 2)
 
         Return dTangentAbs
     End Function

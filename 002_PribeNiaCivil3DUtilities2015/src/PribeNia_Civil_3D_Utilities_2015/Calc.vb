@@ -380,13 +380,12 @@ Public NotInheritable Class Calc
     ''' <param name="iAngleUnit"></param>
     ''' <returns></returns>
     Public Shared Function Arc_Length(ByVal dRadius As Double, ByVal dDelta As Double, ByVal iAngleUnit As UInteger) As Double
-        Dim dRad As Double = dRadius
         Dim dD As Double = 0
 
         ' Length = R·Δ in radians, reached through degrees as R·deg·π/180. Example: R 100 and Δ 60
         ' degrees give 104.72. Abs keeps it positive for negative inputs.
         dD = ConvertAngle.toDecimalDegrees(dDelta, iAngleUnit)
-        Return Math.Abs(dRad * dD * Math.PI / 180)
+        Return Math.Abs(dRadius * dD * Math.PI / 180)
     End Function
     ''' <summary>
     ''' Middle ordinate M = E·cos(Δ/2), equal to R(1 − cos(Δ/2)), with Δ from chord and radius and
@@ -1327,10 +1326,7 @@ Public NotInheritable Class Calc
     ''' Point representing the middle between ptStart and ptEnd.
     ''' </returns>
     Public Shared Function Line_MidPoint(ptStart As Point2d, ptEnd As Point2d) As Point2d
-        Dim dX As Double = (ptStart.X + ptEnd.X) / 2
-        Dim glPoint As New Point2d(dX, (ptStart.Y + ptEnd.Y) / 2)
-
-        Return glPoint
+        Return New Point2d((ptStart.X + ptEnd.X) / 2, (ptStart.Y + ptEnd.Y) / 2)
     End Function
     ''' <summary>
     ''' Find the middle point of the line given two end points by averaging their respective coordinates.
@@ -1341,10 +1337,7 @@ Public NotInheritable Class Calc
     ''' Point representing the middle between ptStart and ptEnd. The Z coordinate of the middle point is 0.
     ''' </returns>
     Public Shared Function Line_MidPoint(ptStart As Point3d, ptEnd As Point3d) As Point3d
-        Dim dX As Double = (ptStart.X + ptEnd.X) / 2
-        Dim glPoint As New Point3d(dX, (ptStart.Y + ptEnd.Y) / 2, 0)
-
-        Return glPoint
+        Return New Point3d((ptStart.X + ptEnd.X) / 2, (ptStart.Y + ptEnd.Y) / 2, 0)
     End Function
     ''' <summary>
     ''' Calculate the thrid point of triangle with known two point and angle.
@@ -1371,11 +1364,7 @@ Public NotInheritable Class Calc
         dx = dDist * Math.Sin(angleRad)
         dY = dDist * Math.Cos(angleRad)
 
-        Dim newX As Double = ptAt.X + dx
-
-        Dim p As New Point2d(newX, ptAt.Y + dY)
-
-        Return p
+        Return New Point2d(ptAt.X + dx, ptAt.Y + dY)
     End Function
 
 
@@ -1397,11 +1386,7 @@ Public NotInheritable Class Calc
         dx = dDist * Math.Sin(angleRad)
         dY = dDist * Math.Cos(angleRad)
 
-        Dim newX As Double = ptOcc.X + dx
-
-        Dim p As New Point3d(newX, ptOcc.Y + dY, 0)
-
-        Return p
+        Return New Point3d(ptOcc.X + dx, ptOcc.Y + dY, 0)
     End Function
     Public Shared Function Point_By_Angle_Distance(ByVal dAzBS As Double,
                                                    ByVal dAzFS As Double, ByVal ptOcc As Point2d,
@@ -1416,11 +1401,7 @@ Public NotInheritable Class Calc
         Dim angleRad As Double = dAzBS + dAzFS
 
         'get this point for onward process
-        Dim newX As Double = ptOcc.X + dDist * Math.Sin(angleRad)
-
-        Dim p2d As New Point2d(newX, ptOcc.Y + dDist * Math.Cos(angleRad))
-
-        Return p2d
+        Return New Point2d(ptOcc.X + dDist * Math.Sin(angleRad), ptOcc.Y + dDist * Math.Cos(angleRad))
     End Function
 
     ''' <summary>
@@ -1437,11 +1418,7 @@ Public NotInheritable Class Calc
         Dim angleRad As Double = dAzBS + dAzFS
 
         'get this point for onward process
-        Dim newX As Double = ptOcc.X + dDist * Math.Sin(angleRad)
-
-        Dim p3d As New Point3d(newX, ptOcc.Y + dDist * Math.Cos(angleRad), 0)
-
-        Return p3d
+        Return New Point3d(ptOcc.X + dDist * Math.Sin(angleRad), ptOcc.Y + dDist * Math.Cos(angleRad), 0)
     End Function
 
 

@@ -399,9 +399,9 @@ Public Class FigureLabel
             Dim db As Database = acApp.DocumentManager.MdiActiveDocument.Database
             Dim Scale As AnnotationScale = acApp.DocumentManager.MdiActiveDocument.Database.Cannoscale
             Dim rot As Double = 0
-            Dim delta As Double
+            Dim slope As Double
             Dim pc As New Point3d
-            Dim sDistance As String, sDistance3D As String, sMessage As String, sDelta As String, sRadius As String, sSlope As String, sMTextMessage As String
+            Dim sDistance As String, sDistance3D As String, sBearing As String, sDelta As String, sRadius As String, sSlope As String, sMTextMessage As String
 
             Dim vx As New Vector2d
             Dim eyeToWorld As Matrix3d = vd.Viewport.EyeToWorldTransform
@@ -482,12 +482,10 @@ Public Class FigureLabel
                     vx = (Data1.Point.GetVectorTo(Data2.Point)).Convert2d(plane)
                     If Data1.Type = PointType.LineStart Then
                         'This code creates the label for line segments
-                        Dim dx As Double = Data2.Point.Z - Data1.Point.Z
-                        Dim dy As Double = Data1.Point.GetVectorTo(Data2.Point).Length
                         ' Slope here is rise over 3D segment length. Entries from
                         ' Get_PolylinePoints all have Z = 0 and give 0. A zero-length segment
                         ' gives 0/0, which is NaN, not an exception.
-                        delta = dx / dy
+                        slope = (Data2.Point.Z - Data1.Point.Z) / Data1.Point.GetVectorTo(Data2.Point).Length
                         pc = Data1.Point + Data1.Point.GetVectorTo(Data2.Point) * 0.5
                         sDistance = "\H0.5x;" & "L=" & "\H2.0x" & FormatUtilities.FormatDistance(vx.Length)
                         sDistance3D = "\H0.5x;" & "D=" & "\H2.0x" & FormatUtilities.FormatDistance(Data1.Point.GetVectorTo(Data2.Point).Length)
@@ -495,14 +493,14 @@ Public Class FigureLabel
                         sRadius = ""
                         ' The absolute value hides whether the segment rises or falls; 0.02 prints
                         ' as 2.00%.
-                        sSlope = "\H0.5x;" & "S=" & "\H2.0x" & FormatUtilities.FormatGradeSlope(Math.Abs(delta))
+                        sSlope = "\H0.5x;" & "S=" & "\H2.0x" & FormatUtilities.FormatGradeSlope(Math.Abs(slope))
                     Else
                         'This code creates the label for arc segments
                         Dim carc As CircularArc2d = Data1.Arc
                         Dim spt As Double = carc.GetParameterOf(carc.StartPoint)
                         Dim ept As Double = carc.GetParameterOf(carc.EndPoint)
                         Dim midpt As Point2d = carc.EvaluatePoint(((spt + ept) * 0.5))
-                        delta = 0
+                        slope = 0
                         sDelta = "\H0.5x;" & "Δ=" & "\H2.0x;" & FormatUtilities.FormatAngle(carc.EndAngle - carc.StartAngle)
                         sRadius = "\H0.5x;" & "R=" & "\H2.0x" & FormatUtilities.FormatDistance(carc.Radius)
                         sDistance = "\H0.5x;" & "L=" & "\H2.0x" & FormatUtilities.FormatDistance(carc.GetLength(spt, ept))
@@ -512,7 +510,7 @@ Public Class FigureLabel
                     End If
 
                     rot = vx.Angle
-                    sMessage = FormatUtilities.FormatDirection(rot)
+                    sBearing = FormatUtilities.FormatDirection(rot)
 
                     'rotation adjust
                     rot = rot - cvportucsangle + cvportangle
@@ -534,7 +532,7 @@ Public Class FigureLabel
                     ' empty adds no line.
                     sMTextMessage = CombineString("", sName, FigureLabelPart_Name)
                     sMTextMessage = CombineString(sMTextMessage, sDesc, FigureLabelPart_Description)
-                    sMTextMessage = CombineString(sMTextMessage, sMessage, FigureLabelPart_Bearing)
+                    sMTextMessage = CombineString(sMTextMessage, sBearing, FigureLabelPart_Bearing)
                     sMTextMessage = CombineString(sMTextMessage, sDistance, FigureLabelPart_Distance)
                     sMTextMessage = CombineString(sMTextMessage, sDistance3D, FigureLabelPart_Distance3D)
                     sMTextMessage = CombineString(sMTextMessage, sRadius, FigureLabelPart_Radius)
@@ -600,14 +598,14 @@ Public Class FigureLabel
         Private Shared Sub LabelPolyline3D(ByVal vd As Autodesk.AutoCAD.GraphicsInterface.ViewportDraw, ByVal poly As Polyline, ByVal pts As Point3dCollection, ByVal sName As String, ByVal sDesc As String, ByVal sLayer As String, ByVal iColor As Autodesk.AutoCAD.Colors.Color)
             Dim db As Database = acApp.DocumentManager.MdiActiveDocument.Database
             Dim Scale As AnnotationScale = acApp.DocumentManager.MdiActiveDocument.Database.Cannoscale
-            Dim delta As Double, rot As Double, radius As Double = 0
+            Dim slope As Double, rot As Double, arrowUnit As Double = 0
             Dim index As Integer = 0
-            Dim index2 As Integer = 0
+            Dim iVertex As Integer = 0
             Dim p0, p1, pc As Point3d
             ' An empty grip list throws here; ViewportDraw's catch chain absorbs it and nothing is
             ' labelled.
             p0 = pts.Item(0)
-            Dim sDistance As String, sDistance3D As String, sDelta As String, sRadius As String, sSlope As String, sMessage As String
+            Dim sDistance As String, sDistance3D As String, sDelta As String, sRadius As String, sSlope As String, sBearing As String
 
             Dim eyeToWorld As Matrix3d = vd.Viewport.EyeToWorldTransform
             Dim cd As CoordinateSystem3d = eyeToWorld.CoordinateSystem3d
@@ -646,12 +644,12 @@ Public Class FigureLabel
                     End Try
                     mtext.Location = p1
                     mtext.TextHeight = FigureLabelSIZE / Scale.Scale
-                    ' index2 numbers every grip point from 1, duplicates included.
-                    index2 = index2 + 1
+                    ' iVertex numbers every grip point from 1, duplicates included.
+                    iVertex = iVertex + 1
                     If FigureLabelRomanS = True Then
-                        mtext.Contents = "{" & "\Fromans;" & "\H0.5x;" & index2.ToString("0") & "E=" & "\H2.0x;" & FormatUtilities.FormatElevation(p1.Z) & vbLf & "\H0.01x; }"
+                        mtext.Contents = "{" & "\Fromans;" & "\H0.5x;" & iVertex.ToString("0") & "E=" & "\H2.0x;" & FormatUtilities.FormatElevation(p1.Z) & vbLf & "\H0.01x; }"
                     Else
-                        mtext.Contents = "{" & "\Farial;" & "\H0.5x;" & index2.ToString("0") & "E=" & "\H2.0x;" & FormatUtilities.FormatElevation(p1.Z) & vbLf & "\H0.01x; }"
+                        mtext.Contents = "{" & "\Farial;" & "\H0.5x;" & iVertex.ToString("0") & "E=" & "\H2.0x;" & FormatUtilities.FormatElevation(p1.Z) & vbLf & "\H0.01x; }"
                     End If
                     mtext.Attachment = AttachmentPoint.BottomCenter
                     mtext.Rotation = 0 + cvportangle
@@ -661,8 +659,8 @@ Public Class FigureLabel
                 ' Equal consecutive grip points get an elevation label but no segment label.
                 If Not p0 = p1 Then
                     pc = p0 + p0.GetVectorTo(p1) * 0.5
-                    ' radius is the text height in drawing units and is the arrow's unit length.
-                    radius = FigureLabelSIZE / Scale.Scale
+                    ' arrowUnit is the text height in drawing units and is the arrow's unit length.
+                    arrowUnit = FigureLabelSIZE / Scale.Scale
                     Dim plane As New Plane(New Point3d(0, 0, 0), (New Vector3d(0, 0, 1)))
                     vx = (p0.GetVectorTo(p1)).Convert2d(plane)
                     Dim p02d, p12d As Point2d
@@ -678,7 +676,7 @@ Public Class FigureLabel
                         Dim ept As Double = carc.GetParameterOf(carc.EndPoint)
                         Dim midpt As Point2d = carc.EvaluatePoint(((spt + ept) * 0.5))
                         ' Slope of an arc is rise over arc length.
-                        delta = (p1.Z - p0.Z) / carc.GetLength(spt, ept)
+                        slope = (p1.Z - p0.Z) / carc.GetLength(spt, ept)
                         sRadius = "\H0.5x;" & "R=" & "\H2.0x" & FormatUtilities.FormatDistance(carc.Radius)
                         sDistance = "\H0.5x;" & "L=" & "\H2.0x" & FormatUtilities.FormatDistance(carc.GetLength(spt, ept))
                         sDistance3D = ""
@@ -696,17 +694,17 @@ Public Class FigureLabel
                         sDelta = ""
                         ' Slope of a line is rise over horizontal distance. For example, a rise of
                         ' 0.5 over 25 gives 0.02, shown as 2.00%.
-                        delta = (p1.Z - p0.Z) / p0.Convert2d(plane).GetDistanceTo(p1.Convert2d(plane))
+                        slope = (p1.Z - p0.Z) / p0.Convert2d(plane).GetDistanceTo(p1.Convert2d(plane))
                     End If
                     ' 0.0005 is half the last digit shown by FormatElevation, so a rise that
                     ' prints as 0.000 counts as level.
                     Dim V2D As Boolean = (Math.Abs(p0.Z - p1.Z) < 0.0005)
-                    ' Up is true when the segment falls from p0 to p1.
-                    Dim Up As Boolean = p0.Z > p1.Z
+                    ' Falling is true when the segment falls from p0 to p1.
+                    Dim Falling As Boolean = p0.Z > p1.Z
 
                     rot = vx.Angle
-                    sMessage = FormatUtilities.FormatDirection(rot)
-                    sSlope = "\H0.5x;" & "S=" & "\H2.0x" & FormatUtilities.FormatGradeSlope(Math.Abs(delta))
+                    sBearing = FormatUtilities.FormatDirection(rot)
+                    sSlope = "\H0.5x;" & "S=" & "\H2.0x" & FormatUtilities.FormatGradeSlope(Math.Abs(slope))
 
                     rot = rot - cvportucsangle + cvportangle
 
@@ -714,7 +712,7 @@ Public Class FigureLabel
                     Dim sMTextMessage As String
                     sMTextMessage = CombineString("", sName, FigureLabelPart_Name)
                     sMTextMessage = CombineString(sMTextMessage, sDesc, FigureLabelPart_Description)
-                    sMTextMessage = CombineString(sMTextMessage, sMessage, FigureLabelPart_Bearing)
+                    sMTextMessage = CombineString(sMTextMessage, sBearing, FigureLabelPart_Bearing)
                     sMTextMessage = CombineString(sMTextMessage, sDistance, FigureLabelPart_Distance)
                     sMTextMessage = CombineString(sMTextMessage, sDistance3D, FigureLabelPart_Distance3D)
                     sMTextMessage = CombineString(sMTextMessage, sRadius, FigureLabelPart_Radius)
@@ -738,7 +736,7 @@ Public Class FigureLabel
                             End If
                             If FigureLabelPart_Flow = True Then
                                 'Adds arrow to show the direction of flow.
-                                If Not (bFlipped Xor Up) OrElse V2D Then
+                                If Not (bFlipped Xor Falling) OrElse V2D Then
                                     If FigureLabelRomanS Then
                                         ' Each branch opens one brace that the arrow step below
                                         ' closes, so the contents stay balanced.
@@ -751,7 +749,7 @@ Public Class FigureLabel
                                 Else
                                     sMTextMessage = "{" & "\Farial;" & sMTextMessage
                                 End If
-                                If (bFlipped Xor Up) OrElse V2D Then
+                                If (bFlipped Xor Falling) OrElse V2D Then
                                     If sMTextMessage.Contains(vbLf) Then
                                         If FigureLabelRomanS Then
                                             ' The arrow goes just before the first line feed, at
@@ -843,33 +841,33 @@ Public Class FigureLabel
                             Dim Line1 As Point2d
                             ' Line1 is pc moved sideways by 0.25h plus 0.5h. With h = 2 the offset
                             ' is 0.5 + 1.0 = 1.5.
-                            Line1 = Centerline - (vx.GetPerpendicularVector * 0.25 * radius * AW)
+                            Line1 = Centerline - (vx.GetPerpendicularVector * 0.25 * arrowUnit * AW)
                             Line1 = Line1 - (vx.GetPerpendicularVector * AW * FigureLabelSIZE / Scale.Scale * (0.5))
                             ' Negated only after Line1 is built, so the arrow stays on the same
                             ' side of the segment and only its direction changes. A falling
-                            ' segment makes radius negative and the head points toward p1.
-                            If delta < 0 Then radius = -radius
+                            ' segment makes arrowUnit negative and the head points toward p1.
+                            If slope < 0 Then arrowUnit = -arrowUnit
                             If V2D = True Then
                                 ' Level segment: a 4h shape centred on Line1 with a head at each
                                 ' end, each h long and 0.4h wide.
-                                Dim Pt3 As Point2d = Line1 + (vx * 2 * radius)
-                                Dim Pt2 As Point2d = Pt3 - (vx * 1 * radius)
-                                Dim Pt1 As Point2d = Pt2 - (vx * 2 * radius)
-                                Dim Pt0 As Point2d = Pt1 - (vx * 1 * radius)
-                                Arrow1.AddVertexAt(0, Pt3, 0, 0, 2 / 5 * Math.Abs(radius))
+                                Dim Pt3 As Point2d = Line1 + (vx * 2 * arrowUnit)
+                                Dim Pt2 As Point2d = Pt3 - (vx * 1 * arrowUnit)
+                                Dim Pt1 As Point2d = Pt2 - (vx * 2 * arrowUnit)
+                                Dim Pt0 As Point2d = Pt1 - (vx * 1 * arrowUnit)
+                                Arrow1.AddVertexAt(0, Pt3, 0, 0, 2 / 5 * Math.Abs(arrowUnit))
                                 Arrow1.AddVertexAt(1, Pt2, 0, 0, 0)
-                                Arrow1.AddVertexAt(2, Pt1, 0, 2 / 5 * Math.Abs(radius), 0)
+                                Arrow1.AddVertexAt(2, Pt1, 0, 2 / 5 * Math.Abs(arrowUnit), 0)
                                 Arrow1.AddVertexAt(3, Pt0, 0, 0, 0)
                             Else
-                                ' With radius equal to the text height h, the shaft runs 2h from
+                                ' With arrowUnit equal to the text height h, the shaft runs 2h from
                                 ' Pt2 back to Pt1. The head is h long, 0.4h wide at Pt1 and
-                                ' narrows to a point at Pt0, facing back toward p0 while radius is
+                                ' narrows to a point at Pt0, facing back toward p0 while arrowUnit is
                                 ' positive.
-                                Dim Pt2 As Point2d = Line1 + (vx * 1.5 * radius)
-                                Dim Pt1 As Point2d = Pt2 - (vx * 2 * radius)
-                                Dim Pt0 As Point2d = Pt1 - (vx * 1 * radius)
+                                Dim Pt2 As Point2d = Line1 + (vx * 1.5 * arrowUnit)
+                                Dim Pt1 As Point2d = Pt2 - (vx * 2 * arrowUnit)
+                                Dim Pt0 As Point2d = Pt1 - (vx * 1 * arrowUnit)
                                 Arrow1.AddVertexAt(0, Pt2, 0, 0, 0)
-                                Arrow1.AddVertexAt(1, Pt1, 0, 2 / 5 * Math.Abs(radius), 0)
+                                Arrow1.AddVertexAt(1, Pt1, 0, 2 / 5 * Math.Abs(arrowUnit), 0)
                                 Arrow1.AddVertexAt(2, Pt0, 0, 0, 0)
                             End If
                             CType(Arrow1, Drawable).ViewportDraw(vd)

@@ -396,7 +396,6 @@ Public Class FigureLabel
         ''' elevation label per vertex and one text per segment at the segment's middle.
         ''' </summary>
         Private Shared Sub LabelPolyline2D(ByVal vd As Autodesk.AutoCAD.GraphicsInterface.ViewportDraw, ByVal pointList As List(Of Point3DInfo), ByVal sName As String, ByVal sDesc As String, ByVal sLayer As String, ByVal iColor As Autodesk.AutoCAD.Colors.Color)
-            Dim db As Database = acApp.DocumentManager.MdiActiveDocument.Database
             Dim Scale As AnnotationScale = acApp.DocumentManager.MdiActiveDocument.Database.Cannoscale
             Dim rot As Double = 0
             Dim slope As Double
@@ -596,7 +595,6 @@ Public Class FigureLabel
         ''' onto world XY (poly, which supplies arc shape).
         ''' </summary>
         Private Shared Sub LabelPolyline3D(ByVal vd As Autodesk.AutoCAD.GraphicsInterface.ViewportDraw, ByVal poly As Polyline, ByVal pts As Point3dCollection, ByVal sName As String, ByVal sDesc As String, ByVal sLayer As String, ByVal iColor As Autodesk.AutoCAD.Colors.Color)
-            Dim db As Database = acApp.DocumentManager.MdiActiveDocument.Database
             Dim Scale As AnnotationScale = acApp.DocumentManager.MdiActiveDocument.Database.Cannoscale
             Dim slope As Double, rot As Double, arrowUnit As Double = 0
             Dim index As Integer = 0

@@ -201,14 +201,14 @@ Public Class PointRotation
 
     End Sub
 
-    Private Sub FigureDesc_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub PointRotation_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
 
         SetBusy()
         cc.UnLoadCOMObjects(False)
 
     End Sub
 
-    Private Sub FigureDesc_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub PointRotation_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         ' We could load up in a state where there is no drawing open
 
         If cc.LoadCOMObjects = False Then
@@ -437,7 +437,7 @@ Public Class PointRotation
 
     End Sub
 
-    Private Sub btnWriteDescription_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnRestore.Click
+    Private Sub btnRestore_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnRestore.Click
 
         Dim bSelection As Boolean = False
         Dim bAll As Boolean = False

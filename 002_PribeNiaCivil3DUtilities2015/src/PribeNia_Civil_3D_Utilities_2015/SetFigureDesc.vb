@@ -85,7 +85,7 @@ Public Class SetFigureDesc
         Dim sFilter() As TypedValue
         Dim res As PromptSelectionResult
         ssFigures = Nothing
-        Dim doc As Editor = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Editor
+        Dim ed As Editor = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Editor
 
         If rbSelect.Checked = False Then
             ' Checking this unchecks "All figures", whose handler clears ssFigures. That happens
@@ -103,7 +103,7 @@ Public Class SetFigureDesc
         Call Me.Hide()
         System.Windows.Forms.Application.DoEvents()
 
-        res = doc.GetSelection(ssFilter)
+        res = ed.GetSelection(ssFilter)
 
         System.Windows.Forms.Application.DoEvents()
         Call Me.Show()
@@ -136,12 +136,12 @@ Public Class SetFigureDesc
         System.Windows.Forms.Application.DoEvents()
 
         Dim res As PromptSelectionResult
-        Dim doc As Editor = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Editor
+        Dim ed As Editor = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Editor
         Dim sFilter() As TypedValue
         ReDim sFilter(0)
         sFilter.SetValue(New TypedValue(DxfCode.Start, "AECC_SVFIGURE"), 0)
         Dim ssFilter As SelectionFilter = New SelectionFilter(sFilter)
-        res = doc.SelectAll(ssFilter)
+        res = ed.SelectAll(ssFilter)
 
         If res.Status <> PromptStatus.OK Then Exit Sub
 

@@ -181,17 +181,17 @@ Public Class RotatePoints
             ' The marker rotation is 90° minus the bearing, minus the marker step. Example: a
             ' bearing of 0.5236 (30°) with no step gives 1.0472 (60°). With a 45° step it gives
             ' 0.2618 (15°).
-            Dim tmpBearing As Double = PI * 0.5 - Bearing - dblAddIncr
+            Dim dRotation As Double = PI * 0.5 - Bearing - dblAddIncr
             ' Wraps the angle into 0..2π by whole turns. A value of exactly 2π is kept as it is.
-            While tmpBearing > 2.0 * PI OrElse tmpBearing < 0 : tmpBearing += If(tmpBearing < 0, 1, -1) * 2 * PI : End While
-            cogoPoint.MarkerRotation = tmpBearing
+            While dRotation > 2.0 * PI OrElse dRotation < 0 : dRotation += If(dRotation < 0, 1, -1) * 2 * PI : End While
+            cogoPoint.MarkerRotation = dRotation
             If cbMatch.Checked OrElse cbManual.Checked Then
                 ' With Match, the label follows the marker minus the label step. Set is applied
                 ' after Match, so Set wins if both are checked.
-                If cbMatch.Checked Then tmpBearing = cogoPoint.MarkerRotation - dblAddIncrLabel
-                If cbManual.Checked Then tmpBearing = LabelAngle
-                While tmpBearing > 2.0 * PI OrElse tmpBearing < 0 : tmpBearing += If(tmpBearing < 0, 1, -1) * 2 * PI : End While
-                cogoPoint.LabelRotation = tmpBearing
+                If cbMatch.Checked Then dRotation = cogoPoint.MarkerRotation - dblAddIncrLabel
+                If cbManual.Checked Then dRotation = LabelAngle
+                While dRotation > 2.0 * PI OrElse dRotation < 0 : dRotation += If(dRotation < 0, 1, -1) * 2 * PI : End While
+                cogoPoint.LabelRotation = dRotation
             End If
         End If
     End Sub
@@ -292,13 +292,13 @@ Public Class RotatePoints
                     ' transaction is then disposed without Commit, so the rotations from this run
                     ' are discarded.
                     If IAMCLOSING Then Exit Sub
-                    Dim userValDeg As Double
+                    Dim userValRad As Double
                     ' With ANGDIR = 1, angles run clockwise in the drawing, so the typed label
                     ' angle is negated before it is converted to radians.
                     If CInt(Core.Application.GetSystemVariable("ANGDIR")).Equals(1) Then
-                        userValDeg = -Val(txtAngle.Text) * PI / 180
+                        userValRad = -Val(txtAngle.Text) * PI / 180
                     Else
-                        userValDeg = Val(txtAngle.Text) * PI / 180
+                        userValRad = Val(txtAngle.Text) * PI / 180
                     End If
 
                     If selectionResult.Status <> PromptStatus.OK Then
@@ -309,7 +309,7 @@ Public Class RotatePoints
                             If alignMode.Equals(AlignModeType.AlignWithNext) OrElse alignMode.Equals(AlignModeType.AlignWithBoth) Then
                                 'rotate previous
                                 If bearingPoint0 IsNot Nothing Then
-                                    SetRotation(bearingPoint0, bearing, userValDeg)
+                                    SetRotation(bearingPoint0, bearing, userValRad)
                                     ed.Regen() : System.Windows.Forms.Application.DoEvents()
                                 End If
                             End If
@@ -328,27 +328,27 @@ Public Class RotatePoints
                         ssPoints = selectionResult.Value
                     End If
 
-                    Dim p1x As CogoPoint = tr.GetObject(ssPoints.Item(0).ObjectId, OpenMode.ForWrite)
+                    Dim pickedPoint As CogoPoint = tr.GetObject(ssPoints.Item(0).ObjectId, OpenMode.ForWrite)
 
                     If rbBatch.Checked Then
-                    ElseIf bearingPoint0 IsNot Nothing AndAlso bearingPoint0.Handle = p1x.Handle Then
+                    ElseIf bearingPoint0 IsNot Nothing AndAlso bearingPoint0.Handle = pickedPoint.Handle Then
                         BreakOut = True
                     Else
                         If alignMode.Equals(AlignModeType.AlignWithAlignment) Then
                             'trust StartEnabled() works i.e. alignment was selected
-                            Dim xFirst As Double
-                            Dim yFirst As Double
+                            Dim dStation As Double
+                            Dim dOffset As Double
 
                             Try
-                                ' StationOffset fills xFirst and yFirst with the point's station
+                                ' StationOffset fills dStation and dOffset with the point's station
                                 ' and offset. PointLocation then gives the alignment bearing at
                                 ' that station. A point outside the alignment's station range
                                 ' throws, and the exception is caught below.
-                                pickAlignment.StationOffset(p1x.Easting, p1x.Northing, 0.0001, xFirst, yFirst)
-                                pickAlignment.PointLocation(xFirst, yFirst, 0.0001, Nothing, Nothing, bearing)
-                                SetRotation(p1x, bearing, userValDeg)
-                                bearingPoint0 = p1x
-                                cogoPointManualAdjust = p1x
+                                pickAlignment.StationOffset(pickedPoint.Easting, pickedPoint.Northing, 0.0001, dStation, dOffset)
+                                pickAlignment.PointLocation(dStation, dOffset, 0.0001, Nothing, Nothing, bearing)
+                                SetRotation(pickedPoint, bearing, userValRad)
+                                bearingPoint0 = pickedPoint
+                                cogoPointManualAdjust = pickedPoint
                                 ed.Regen() : System.Windows.Forms.Application.DoEvents()
                             Catch ex As System.Exception
                                 errBearing = " - invalid bearing calc, marker rotation not set"
@@ -360,23 +360,23 @@ Public Class RotatePoints
                             ' The first interactive pick is only stored. Bearings start with the
                             ' second pick, measured from the stored point to the new one.
                             If indexPoint.Equals(0) Then
-                                bearingPoint0 = p1x
+                                bearingPoint0 = pickedPoint
                             Else
                                 ' A failed bearing leaves bearingPoint0 where it was, so the next
                                 ' pick measures from that older point.
                                 Dim holdBearing As Double = bearing
-                                bearing = Calc.Azimuth(bearingPoint0.Easting, bearingPoint0.Northing, p1x.Easting, p1x.Northing, 0)
+                                bearing = Calc.Azimuth(bearingPoint0.Easting, bearingPoint0.Northing, pickedPoint.Easting, pickedPoint.Northing, 0)
                                 If Double.IsNaN(bearing) OrElse Double.IsInfinity(bearing) Then
                                     errBearing = " - invalid bearing calc, marker rotation not set"
                                 Else
                                     If alignMode = AlignModeType.AlignWithPrevious Or alignMode = AlignModeType.AlignWithBoth Then
                                         If alignMode = AlignModeType.AlignWithPrevious Then
-                                            SetRotation(p1x, bearing, userValDeg)
-                                            cogoPointManualAdjust = p1x
+                                            SetRotation(pickedPoint, bearing, userValRad)
+                                            cogoPointManualAdjust = pickedPoint
                                         End If
                                         If indexPoint = 1 AndAlso cbAuto.Checked Then
                                             If alignMode.Equals(AlignModeType.AlignWithPrevious) OrElse alignMode.Equals(AlignModeType.AlignWithBoth) Then
-                                                SetRotation(bearingPoint0, bearing, userValDeg)
+                                                SetRotation(bearingPoint0, bearing, userValRad)
                                                 cogoPointManualAdjust = bearingPoint0
                                             End If
                                         End If
@@ -384,15 +384,15 @@ Public Class RotatePoints
                                         ' its incoming and outgoing segments. Because of this, its
                                         ' marker lags one pick behind.
                                         If indexPoint > 1 And alignMode = AlignModeType.AlignWithBoth Then
-                                            SetRotation(bearingPoint0, AverageBearing(holdBearing, bearing), userValDeg)
+                                            SetRotation(bearingPoint0, AverageBearing(holdBearing, bearing), userValRad)
                                             cogoPointManualAdjust = bearingPoint0
                                         End If
-                                        bearingPoint0 = p1x
+                                        bearingPoint0 = pickedPoint
                                         ed.Regen() : System.Windows.Forms.Application.DoEvents()
                                     ElseIf alignMode = AlignModeType.AlignWithNext Then
-                                        SetRotation(bearingPoint0, bearing, userValDeg)
-                                        bearingPoint0 = p1x
-                                        cogoPointManualAdjust = p1x
+                                        SetRotation(bearingPoint0, bearing, userValRad)
+                                        bearingPoint0 = pickedPoint
+                                        cogoPointManualAdjust = pickedPoint
                                         ed.Regen() : System.Windows.Forms.Application.DoEvents()
                                     End If
                                 End If
@@ -401,7 +401,7 @@ Public Class RotatePoints
                     End If
 
                     If rbBatch.Checked Then
-                        Dim s As String = p1x.PointName & If(ssPoints.Count = 1, "", " and " & (ssPoints.Count - 1).ToString("0") & " more")
+                        Dim s As String = pickedPoint.PointName & If(ssPoints.Count = 1, "", " and " & (ssPoints.Count - 1).ToString("0") & " more")
                         lblPoint.Text = "Selected point(s): " & s
                         lblPoint.Tag = lblPoint.Text
                         txtHighlight = s
@@ -410,9 +410,9 @@ Public Class RotatePoints
                             MsgBox("Point selected twice. Command cancelled.", vbInformation, "Done")
                             Exit Do
                         Else
-                            lblPoint.Text = "Selected/last point: " & p1x.PointName & errBearing
+                            lblPoint.Text = "Selected/last point: " & pickedPoint.PointName & errBearing
                             lblPoint.Tag = lblPoint.Text
-                            txtHighlight = p1x.PointName
+                            txtHighlight = pickedPoint.PointName
                         End If
                     End If
                     HighlightLabelText(lblPoint, txtHighlight)
@@ -558,11 +558,11 @@ Public Class RotatePoints
         If IAMBUSY Then Exit Sub
         IAMBUSY = True
         '######################
-        Dim userValDeg As Double
+        Dim userValRad As Double
         If CInt(Core.Application.GetSystemVariable("ANGDIR")).Equals(1) Then
-            userValDeg = -Val(txtAngle.Text) * PI / 180
+            userValRad = -Val(txtAngle.Text) * PI / 180
         Else
-            userValDeg = Val(txtAngle.Text) * PI / 180
+            userValRad = Val(txtAngle.Text) * PI / 180
         End If
 
         lblPoint.Text = lblPoint.Tag
@@ -614,35 +614,35 @@ Public Class RotatePoints
                 If Not alignmentId.IsNull Then pickAlignment = tr.GetObject(alignmentId, OpenMode.ForRead)
                 Dim ed As Editor = Core.Application.DocumentManager.MdiActiveDocument.Editor
                 While indexPoint < ssPoints.Count
-                    Dim p1x As CogoPoint = tr.GetObject(ssPoints.Item(indexPoint).ObjectId, OpenMode.ForWrite)
+                    Dim pickedPoint As CogoPoint = tr.GetObject(ssPoints.Item(indexPoint).ObjectId, OpenMode.ForWrite)
 
                     If alignMode.Equals(AlignModeType.AlignWithAlignment) Then
                         'trust StartEnabled() works i.e. alignment was selected
-                        Dim xFirst As Double
-                        Dim yFirst As Double
-                        Dim xLast As Double
-                        Dim yLast As Double
+                        Dim dEasting As Double
+                        Dim dNorthing As Double
+                        Dim dStation As Double
+                        Dim dOffset As Double
 
                         Try
-                            pickAlignment.StationOffset(p1x.Easting, p1x.Northing, 0.0001, xLast, yLast)
-                            pickAlignment.PointLocation(xLast, yLast, 0.0001, xFirst, yFirst, bearing)
-                            SetRotation(p1x, bearing, userValDeg)
+                            pickAlignment.StationOffset(pickedPoint.Easting, pickedPoint.Northing, 0.0001, dStation, dOffset)
+                            pickAlignment.PointLocation(dStation, dOffset, 0.0001, dEasting, dNorthing, bearing)
+                            SetRotation(pickedPoint, bearing, userValRad)
                         Catch ex As System.Exception
-                            errBearing &= If(errBearing = "", "", vbLf) & p1x.PointName & " - invalid bearing calc, marker rotation not set"
+                            errBearing &= If(errBearing = "", "", vbLf) & pickedPoint.PointName & " - invalid bearing calc, marker rotation not set"
                             errCount += 1
                         End Try
-                        prevPoint = p1x
+                        prevPoint = pickedPoint
                     Else
                         'not AlignWithAlignment - so prevPoint, nextPoint, both
                         If indexPoint.Equals(0) Then
-                            prevPoint = p1x
+                            prevPoint = pickedPoint
                         Else
                             ' The bearing of the incoming segment is kept, so Both mode can
                             ' average it with the outgoing segment at the middle point.
                             Dim holdBearing As Double = bearing
-                            bearing = Calc.Azimuth(prevPoint.Easting, prevPoint.Northing, p1x.Easting, p1x.Northing, 0)
+                            bearing = Calc.Azimuth(prevPoint.Easting, prevPoint.Northing, pickedPoint.Easting, pickedPoint.Northing, 0)
                             If Double.IsNaN(bearing) OrElse Double.IsInfinity(bearing) Then
-                                errBearing &= If(errBearing = "", "", vbLf) & p1x.PointName & " - invalid bearing calc, marker rotation not set"
+                                errBearing &= If(errBearing = "", "", vbLf) & pickedPoint.PointName & " - invalid bearing calc, marker rotation not set"
                                 errCount += 1
                             Else
                                 If alignMode.Equals(AlignModeType.AlignWithPrevious) Then
@@ -650,21 +650,21 @@ Public Class RotatePoints
                                     ' before it. The first point has no predecessor, so it is
                                     ' rotated only with Auto, and then gets the first segment's
                                     ' bearing.
-                                    If indexPoint.Equals(1) AndAlso cbAuto.Checked Then SetRotation(prevPoint, bearing, userValDeg)
-                                    SetRotation(p1x, bearing, userValDeg)
+                                    If indexPoint.Equals(1) AndAlso cbAuto.Checked Then SetRotation(prevPoint, bearing, userValRad)
+                                    SetRotation(pickedPoint, bearing, userValRad)
                                 ElseIf alignMode.Equals(AlignModeType.AlignWithBoth) Then
-                                    If indexPoint = 1 AndAlso cbAuto.Checked Then SetRotation(prevPoint, bearing, userValDeg)
+                                    If indexPoint = 1 AndAlso cbAuto.Checked Then SetRotation(prevPoint, bearing, userValRad)
                                     ' In Both mode a middle point is rotated only once the next
                                     ' point is known. The end points are handled here with Auto
                                     ' and after the loop.
-                                    If indexPoint > 1 Then SetRotation(prevPoint, AverageBearing(holdBearing, bearing), userValDeg)
+                                    If indexPoint > 1 Then SetRotation(prevPoint, AverageBearing(holdBearing, bearing), userValRad)
                                 ElseIf alignMode.Equals(AlignModeType.AlignWithNext) Then
                                     ' In Next mode the earlier point of each pair takes the
                                     ' bearing toward the later one.
-                                    SetRotation(prevPoint, bearing, userValDeg)
+                                    SetRotation(prevPoint, bearing, userValRad)
                                 End If
                             End If
-                            prevPoint = p1x
+                            prevPoint = pickedPoint
                         End If
                     End If
                     indexPoint += 1
@@ -674,7 +674,7 @@ Public Class RotatePoints
                 ' because no point follows it. With Auto it takes the last segment bearing. The
                 ' index test always holds once the loop has finished.
                 If indexPoint.Equals(ssPoints.Count) AndAlso (alignMode.Equals(AlignModeType.AlignWithNext) OrElse alignMode.Equals(AlignModeType.AlignWithBoth)) AndAlso cbAuto.Checked Then
-                    SetRotation(prevPoint, bearing, userValDeg)
+                    SetRotation(prevPoint, bearing, userValRad)
                 End If
 
                 tr.Commit()

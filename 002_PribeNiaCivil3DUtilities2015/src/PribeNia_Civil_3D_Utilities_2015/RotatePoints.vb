@@ -510,7 +510,7 @@ Public Class RotatePoints
         If addDeg < 0 Then addDeg += 360
         addDeg += 45
         If addDeg > 180 Then addDeg -= 360
-        dblAddIncr = Val(addDeg) / 180 * PI
+        dblAddIncr = addDeg / 180 * PI
 
         ' The Tag holds "Add 0°" with a single "0", which is replaced by the new step.
         cbAddIncr.Text = cbAddIncr.Tag.ToString.Replace("0", addDeg.ToString("0"))
@@ -524,7 +524,7 @@ Public Class RotatePoints
         If addDeg < 0 Then addDeg += 360
         addDeg += 45
         If addDeg > 180 Then addDeg -= 360
-        dblAddIncrLabel = Val(addDeg) / 180 * PI
+        dblAddIncrLabel = addDeg / 180 * PI
 
         cbAddIncrLabel.Text = cbAddIncrLabel.Tag.ToString.Replace("0", addDeg.ToString("0"))
         cbAddIncrLabel.Checked = Not (addDeg = 0)

@@ -74,14 +74,14 @@ Public Class Transform
                 ' The display maps type 0 to Unity, 1 to User-Defined and 2 to Reference Point,
                 ' and any other value to Prismoidal Formula. Numbers show six decimals, so 0.9996
                 ' prints as 0.999600.
-                returnvalue = returnvalue & vbLf & "Grid scale factor: " & If(tsGridScaleFactorType = 1, "User-Defined", If(tsGridScaleFactorType = 2, "Reference Point", If(tsGridScaleFactorType = 0, "Unity", "Prismoidal Formula"))) & " (scale: " & tsGridScaleFactor.ToString(DisplayAccuracy) & ")"
+                returnvalue = returnvalue & vbLf & "Grid scale factor: " & If(tsGridScaleFactorType = Autodesk.Civil.Settings.GridScaleFactorType.UserDefined, "User-Defined", If(tsGridScaleFactorType = Autodesk.Civil.Settings.GridScaleFactorType.ReferencePoint, "Reference Point", If(tsGridScaleFactorType = Autodesk.Civil.Settings.GridScaleFactorType.Unity, "Unity", "Prismoidal Formula"))) & " (scale: " & tsGridScaleFactor.ToString(DisplayAccuracy) & ")"
                 returnvalue = returnvalue & vbLf
                 returnvalue = returnvalue & vbLf & "Reference NE local: " & tsLocalY.ToString(DisplayAccuracy) & ", " & tsLocalX.ToString(DisplayAccuracy)
                 returnvalue = returnvalue & vbLf & "Reference NE grid:   " & tsReferenceY.ToString(DisplayAccuracy) & ", " & tsReferenceX.ToString(DisplayAccuracy)
                 returnvalue = returnvalue & vbLf
                 ' Type 0 is treated as point-based rotation and shows the rotation points; any
                 ' other type shows the two angles.
-                If tsRotationType = 0 Then
+                If tsRotationType = Autodesk.Civil.Settings.SpecifyRotationType.Point Then
                     returnvalue = returnvalue & vbLf & "Rotation Pnt NE local: " & tsRotationLocalY.ToString(DisplayAccuracy) & ", " & tsRotationLocalX.ToString(DisplayAccuracy)
                     returnvalue = returnvalue & vbLf & "Rotation Pnt NE grid:   " & tsRotationReferenceY.ToString(DisplayAccuracy) & ", " & tsRotationReferenceX.ToString(DisplayAccuracy)
                 Else
@@ -145,7 +145,7 @@ Public Class Transform
                                 ' and the saved type is switched back last. In this branch the
                                 ' angles go in under Azimuth, then Finally returns to Point before
                                 ' the points are written.
-                                If tsRotationType(Which) = 0 Then
+                                If tsRotationType(Which) = Autodesk.Civil.Settings.SpecifyRotationType.Point Then
                                     Try
                                         SettingsDrawing.TransformationSettings.SpecifyRotationType = Autodesk.Civil.Settings.SpecifyRotationType.Azimuth
                                         SettingsDrawing.TransformationSettings.RotationToGridAzimuth = tsRotationAzimuth(Which)
@@ -196,7 +196,7 @@ Public Class Transform
                                     SettingsDrawing.TransformationSettings.LocalReferencePoint = New Autodesk.AutoCAD.Geometry.Point2d(tsLocalX(Which), tsLocalY(Which))
                                     SettingsDrawing.TransformationSettings.GridReferencePoint = New Autodesk.AutoCAD.Geometry.Point2d(tsReferenceX(Which), tsReferenceY(Which))
                                     SettingsDrawing.TransformationSettings.SpecifyRotationType = tsRotationType(Which)
-                                    If tsRotationType(Which) = 0 Then
+                                    If tsRotationType(Which) = Autodesk.Civil.Settings.SpecifyRotationType.Point Then
                                         Try
                                             SettingsDrawing.TransformationSettings.SpecifyRotationType = Autodesk.Civil.Settings.SpecifyRotationType.Azimuth
                                             SettingsDrawing.TransformationSettings.RotationToGridAzimuth = tsRotationAzimuth(Which)

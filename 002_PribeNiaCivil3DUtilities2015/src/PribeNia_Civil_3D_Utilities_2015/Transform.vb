@@ -574,7 +574,7 @@ Public Class Transform
                     tsRotationReferenceX(2) = Convert.ToDouble(GetINIValue("ROT_GRID_E", "", ""))
                     tsRotationNorth(2) = Convert.ToDouble(GetINIValue("ROT_GRID_TONORTH", "", ""))
                     tsRotationAzimuth(2) = Convert.ToDouble(GetINIValue("ROT_GRID_AZIMUTH", "", ""))
-                    Dim x As String = GetINIValue("", "", "")
+                    GetINIValue("", "", "")
                     tsRead(2) = True
                     tsError(2) = False
 
@@ -616,11 +616,11 @@ Public Class Transform
     Private Sub LabelSizeChanged()
         Dim newX As Integer = Me.lblInfo.Location.X + Me.lblInfo.Size.Width
         Dim tmpX As Integer = Me.lblInfo.Location.X * 3
-        Dim newY As Integer = 0
+        Dim maxX As Integer = 0
         newX = newX + tmpX
         tmpX = Me.Size.Width \ 2
-        newY = (Me.btnSave.Location.X + Me.btnSave.Size.Width) - Me.lblSaved.Size.Width
-        newX = Math.Min(Math.Max(tmpX, newX), newY)
+        maxX = (Me.btnSave.Location.X + Me.btnSave.Size.Width) - Me.lblSaved.Size.Width
+        newX = Math.Min(Math.Max(tmpX, newX), maxX)
         Me.lblSaved.Location = New System.Drawing.Point(newX, Me.lblSaved.Location.Y)
     End Sub
     Private Sub lblInfo_SizeChanged(sender As Object, e As EventArgs) Handles lblInfo.SizeChanged

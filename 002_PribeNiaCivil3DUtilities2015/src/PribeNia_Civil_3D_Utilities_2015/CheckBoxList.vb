@@ -69,20 +69,17 @@ Public Class CheckBoxList
         Get
             ' The count guard makes an empty list return False. GetItemChecked would throw on an
             ' index that is out of range.
-            Dim b As Boolean = CheckedListBoxChoice.Items.Count > 0
-            Return (b AndAlso CheckedListBoxChoice.GetItemChecked(0))
+            Return (CheckedListBoxChoice.Items.Count > 0 AndAlso CheckedListBoxChoice.GetItemChecked(0))
         End Get
     End Property
     Public ReadOnly Property CleanItem2() As Boolean
         Get
-            Dim b As Boolean = CheckedListBoxChoice.Items.Count > 1
-            Return (b AndAlso CheckedListBoxChoice.GetItemChecked(1))
+            Return (CheckedListBoxChoice.Items.Count > 1 AndAlso CheckedListBoxChoice.GetItemChecked(1))
         End Get
     End Property
     Public ReadOnly Property CleanItem3() As Boolean
         Get
-            Dim b As Boolean = CheckedListBoxChoice.Items.Count > 2
-            Return (b AndAlso CheckedListBoxChoice.GetItemChecked(2))
+            Return (CheckedListBoxChoice.Items.Count > 2 AndAlso CheckedListBoxChoice.GetItemChecked(2))
         End Get
     End Property
     ''' <summary>
@@ -120,8 +117,7 @@ Public Class CheckBoxList
         For I As Integer = 0 To CheckedListBoxChoice.Items.Count - 1
             ' With no saved value, item 0 defaults to checked and the other items to unchecked.
             Dim itmStr As String = GetSetting("ENGTools", "BCFixRXL", "DefaultCleanItem" & I.ToString("0"), If(I = 0, "True", "False"))
-            Dim b As Boolean = (itmStr = "True")
-            CheckedListBoxChoice.SetItemChecked(I, b)
+            CheckedListBoxChoice.SetItemChecked(I, itmStr = "True")
         Next
     End Sub
 

@@ -246,8 +246,8 @@ Namespace PribeNia_Civil_3D_Utilities_2015
         Public ReadOnly Property Document() As Autodesk.AutoCAD.Interop.AcadDocument
             Get
                 ' The running AutoCAD instance, taken in process from the host.
-                Dim oAeccSurveyDatabase As Autodesk.AutoCAD.Interop.AcadApplication = acApp.AcadApplication
-                Document = oAeccSurveyDatabase.ActiveDocument
+                Dim oAcadApplication As Autodesk.AutoCAD.Interop.AcadApplication = acApp.AcadApplication
+                Document = oAcadApplication.ActiveDocument
             End Get
         End Property
 

@@ -31,7 +31,7 @@ Public Class SSMRenumberSheets
             Dim DbEnum As IAcSmEnumDatabase
             Dim Db As IAcSmDatabase
             Dim myStat As AcSmLockStatus
-            Dim bIsSheetSetOpen As Integer
+            Dim nSheetSetsOpen As Integer
             Dim myComp As IAcSmEnumComponent
 
             ' initialize the number of top-level "first-order" sheets in
@@ -42,11 +42,11 @@ Public Class SSMRenumberSheets
             ' Later steps take the first database from the enumerator, which is the intended one
             ' only because exactly one sheet set is open. SheetSetsOpen returns 0 when it catches
             ' an error, so that case is reported as no sheet set open.
-            bIsSheetSetOpen = SheetSetsOpen()
-            If bIsSheetSetOpen > 1 Then
+            nSheetSetsOpen = SheetSetsOpen()
+            If nSheetSetsOpen > 1 Then
                 MsgBox("More than one Sheet Set are open. Make sure only one is open.", vbCritical)
                 Return
-            ElseIf bIsSheetSetOpen = 0 Then
+            ElseIf nSheetSetsOpen = 0 Then
                 MsgBox("No Sheet Set is open. Make sure one is open.", vbCritical)
                 Return
             End If
@@ -142,14 +142,14 @@ Public Class SSMRenumberSheets
             Dim DbEnum As IAcSmEnumDatabase
             Dim Db As IAcSmDatabase
             Dim myStat As AcSmLockStatus
-            Dim bIsSheetSetOpen As Integer
+            Dim nSheetSetsOpen As Integer
             Dim myComp As IAcSmEnumComponent
 
-            bIsSheetSetOpen = SheetSetsOpen()
-            If bIsSheetSetOpen > 1 Then
+            nSheetSetsOpen = SheetSetsOpen()
+            If nSheetSetsOpen > 1 Then
                 MsgBox("More than one Sheet Set are open. Make sure only one is open.", vbCritical)
                 Return
-            ElseIf bIsSheetSetOpen = 0 Then
+            ElseIf nSheetSetsOpen = 0 Then
                 MsgBox("No Sheet Set is open. Make sure one is open.", vbCritical)
                 Return
             End If
@@ -236,13 +236,13 @@ Public Class SSMRenumberSheets
             Dim mySSMDatabase As IAcSmDatabase
             Dim myDbEnum As IAcSmEnumDatabase
             Dim myStat As AcSmLockStatus
-            Dim bIsSheetSetOpen As Integer
+            Dim nSheetSetsOpen As Integer
 
-            bIsSheetSetOpen = SheetSetsOpen()
-            If bIsSheetSetOpen > 1 Then
+            nSheetSetsOpen = SheetSetsOpen()
+            If nSheetSetsOpen > 1 Then
                 MsgBox("More than one Sheet Set are open. Make sure only one is open.", vbCritical)
                 Return
-            ElseIf bIsSheetSetOpen = 0 Then
+            ElseIf nSheetSetsOpen = 0 Then
                 MsgBox("No Sheet Set is open. Make sure one is open.", vbCritical)
                 Return
             End If

@@ -340,10 +340,9 @@ Public Class SSMRenumberSheets
                                     Dim iProp As AcSmCustomPropertyValue
                                     Dim g As Guid = New Guid("BC056EF6-3DFC-49CA-AA0B-166A37DAE72B")
                                     iProp = New AcSmCustomPropertyValue()
-                                    Dim nFlag As Long = 2
 
                                     iProp.InitNew(oSheetComp)
-                                    iProp.SetFlags(CInt(nFlag))
+                                    iProp.SetFlags(PropertyFlags.CUSTOM_SHEET_PROP)
                                     iProp.SetValue(Chr(160))
                                     oSheetComp.GetCustomPropertyBag.SetProperty(sName, iProp)
                                     iProp = Nothing
@@ -412,12 +411,11 @@ Public Class SSMRenumberSheets
             Dim g As Guid = New Guid("BC056EF6-3DFC-49CA-AA0B-166A37DAE72B")
             iProp = New AcSmCustomPropertyValue()
             Dim myCursBag As IAcSmCustomPropertyBag = oSheet.GetCustomPropertyBag
-            Dim nFlag As Long = 2
 
             ' A new value object is built on each call and stored under sProperty with flag 2, the
             ' same flag CheckForSheetSetCustomProp uses.
             iProp.InitNew(myCursBag)
-            iProp.SetFlags(CInt(nFlag))
+            iProp.SetFlags(PropertyFlags.CUSTOM_SHEET_PROP)
             iProp.SetValue(sValue)
             myCursBag.SetProperty(sProperty, iProp)
             iProp = Nothing
@@ -448,7 +446,6 @@ Public Class SSMRenumberSheets
             Dim valueC As AcSmCustomPropertyValue = Nothing
             Dim myUtilities As UtilitiesFree
             Dim myCursBag As IAcSmCustomPropertyBag
-            Dim nFlag As Long
 
             Dim g As Guid = New Guid("B1C4EDD8-0266-46C9-A9BB-1F9655D5E402")
 
@@ -510,8 +507,7 @@ Public Class SSMRenumberSheets
                         sTotal = CStr(TS)
 
                         myCursBag = sheetSet.GetCustomPropertyBag
-                        nFlag = 1
-                        valueC.SetFlags(CInt(nFlag))
+                        valueC.SetFlags(PropertyFlags.CUSTOM_SHEETSET_PROP)
                         valueC.SetValue(sTotal)
                         myCursBag.SetProperty(propName, valueC)
                         valueC = Nothing
@@ -619,7 +615,6 @@ Public Class SSMRenumberSheets
             Dim sheetEnum As IAcSmEnumComponent
             Dim sheetSet As AcSmSheetSet
             Dim CndMgr As AcSmSheetSetMgr
-            Dim nFlag As Long
             Dim propEnum As IAcSmEnumProperty
             Dim propName As String
             Dim valueC As AcSmCustomPropertyValue = Nothing
@@ -674,10 +669,9 @@ Public Class SSMRenumberSheets
             newvalueC = New AcSmCustomPropertyValue()
 
             myCursBag = sheetSet.GetCustomPropertyBag
-            nFlag = 2
 
             newvalueC.InitNew(myCursBag)
-            newvalueC.SetFlags(CInt(nFlag))
+            newvalueC.SetFlags(PropertyFlags.CUSTOM_SHEET_PROP)
             newvalueC.SetValue("Value")
             myCursBag.SetProperty(sSheetSetCustom, newvalueC)
 

@@ -74,9 +74,7 @@ Public Class UtilitiesFree
                 ' Exit If the user presses ESC or cancels the command
                 Return Nothing
             Else
-                Dim acSSet As SelectionSet = acSources.Value
-                Dim arObjIds As ObjectId() = acSSet.GetObjectIds()
-                Return arObjIds
+                Return acSources.Value.GetObjectIds()
             End If
 
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
@@ -104,8 +102,7 @@ Public Class UtilitiesFree
         ' A cancel returns the point (0, 0, -9999999) as a marker. Other non-OK statuses return
         ' whatever Value holds.
         If acPtRes.Status = PromptStatus.Cancel Then
-            Dim cPoint As New Point3d(0, 0, -9999999.0#)
-            Return cPoint
+            Return New Point3d(0, 0, -9999999.0#)
         End If
         Return acPoint
 
@@ -135,8 +132,7 @@ Public Class UtilitiesFree
         Dim acCurDb As Database = acDoc.Database
         Try
             Dim conv As Long = Convert.ToInt64(Hndl, 16)
-            Dim AcHdl As Handle = New Handle(conv)
-            Return AcHdl
+            Return New Handle(conv)
         Catch ex As System.Exception
             acCurEd.WriteMessage("Error Converting Handle:" + Hndl + vbLf)
         End Try
@@ -165,8 +161,7 @@ Public Class UtilitiesFree
         ' Point 2
         Dim dx2 As Double = dDist * Math.Cos(dAng)
         Dim dy2 As Double = dDist * Math.Sin(dAng)
-        Dim acPoint As New Point3d(Pt(0) + dx2, Pt(1) + dy2, Pt(2))
-        Return acPoint
+        Return New Point3d(Pt(0) + dx2, Pt(1) + dy2, Pt(2))
 
     End Function
 #End Region
@@ -179,20 +174,17 @@ Public Class UtilitiesFree
     ''' </summary>
     Private Shared Sub handle_promptEntityOptions(ByVal sender As Object, ByVal e As PromptEntityOptionsEventArgs)
         '// this is the options object that was used
-        Dim options As PromptEntityOptions = e.Options
-        useThisEntityOption = options
+        useThisEntityOption = e.Options
 
     End Sub
     Private Shared Sub handle_promptEntityResult(ByVal sender As Object, ByVal e As PromptEntityResultEventArgs)
         '// the PromptEntityResult object that was returned for
         '// the GetEntity() call made
-        Dim returnedResult As PromptEntityResult = e.Result
-        useThisEntityResult = returnedResult
+        useThisEntityResult = e.Result
     End Sub
 
     Private Shared Sub handle_SelectionAdded(sender As Object,
         e As SelectionAddedEventArgs)
-        Dim selection As SelectionSet = e.Selection
         ' The counter is shared and never reset in this class, so the first selected item is
         ' dropped only on the second SelectionAdded event.
         SelentityCount = SelentityCount + 1
@@ -205,8 +197,6 @@ Public Class UtilitiesFree
         e As PromptSelectionResultEventArgs)
         ' Retrieve the PromptSelectionResult object
         ' that is returned
-        Dim selRes As PromptSelectionResult = e.Result
-
         UseThisSelectionResult = e.Result
 
     End Sub
@@ -215,9 +205,8 @@ Public Class UtilitiesFree
             sender As Object,
             e As PromptSelectionOptionsEventArgs)
         ' This is the options object that was used
-        Dim options As PromptSelectionOptions = e.Options
 
-        UseThisSelectionOption = options
+        UseThisSelectionOption = e.Options
     End Sub
     ''' <summary>
     ''' The change is kept only if Commit runs before the Using block disposes the transaction. A

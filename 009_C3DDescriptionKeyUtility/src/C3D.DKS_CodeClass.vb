@@ -69,24 +69,24 @@ Public Class CodeClass
 
 
         Select Case CivilDoc.Settings.DrawingSettings.AmbientSettings.Angle.Format.Value
-            Case 2468
+            Case Autodesk.Civil.AngleFormatType.DecimalDegrees
                 AngleFormat = "DD"
-            Case 2471
+            Case Autodesk.Civil.AngleFormatType.DegreesMinutesSeconds
                 AngleFormat = "DDMMSS"
-            Case 2470
+            Case Autodesk.Civil.AngleFormatType.DegreesMinutesSecondsSpaced
                 AngleFormat = "DD MM SS"
-            Case 2469
+            Case Autodesk.Civil.AngleFormatType.DegreesMinutesSecondsDecimal
                 AngleFormat = "DD.MMSS"
             Case Else
                 AngleFormat = "DD"
         End Select
 
         Select Case CivilDoc.Settings.DrawingSettings.AmbientSettings.Angle.Unit.Value
-            Case 179
+            Case Autodesk.Civil.AngleUnitType.Degree
                 AngleType = "D"
-            Case 180
+            Case Autodesk.Civil.AngleUnitType.Grad
                 AngleType = "G"
-            Case 178
+            Case Autodesk.Civil.AngleUnitType.Radian
                 AngleType = "R"
             Case Else
                 AngleType = "D"
@@ -103,11 +103,11 @@ Public Class CodeClass
     Public Function GetAngleType() As String
 
         Select Case CivilDoc.Settings.DrawingSettings.AmbientSettings.Angle.Unit.Value
-            Case 180
+            Case Autodesk.Civil.AngleUnitType.Grad
                 Return "G"
-            Case 178
+            Case Autodesk.Civil.AngleUnitType.Radian
                 Return "R"
-            Case 179
+            Case Autodesk.Civil.AngleUnitType.Degree
                 Return "D"
             Case Else
                 Return "D"
@@ -973,7 +973,7 @@ EndSubSilent:
 
             'Other props
             oPntDesKey.RotationDirection =
-                If(sRow(i + 24).ToUpper.Contains("YES"), 0, 1)
+                If(sRow(i + 24).ToUpper.Contains("YES"), Autodesk.Civil.RotationDirectionType.Clockwise, Autodesk.Civil.RotationDirectionType.CounterClockwise)
 
             AddUpdateDescriptionKey = True
         Catch
@@ -1223,13 +1223,13 @@ EndSubSilent:
                                     strTemp &=
                                         vbTab &
                                         IIf(
-                                            oPntDesKey.RotationDirection = 0,
+                                            oPntDesKey.RotationDirection = Autodesk.Civil.RotationDirectionType.Clockwise,
                                             "Yes", "No")
 
                                     ' Column order must stay in step with what
                                     ' AddUpdateDescriptionKey reads, so an exported row can be
-                                    ' pasted back unchanged. RotationDirection 0 is written as
-                                    ' "Yes", which reads back as 0. Each row starts with a CRLF
+                                    ' pasted back unchanged. RotationDirection Clockwise is written as
+                                    ' "Yes", which reads back as Clockwise. Each row starts with a CRLF
                                     ' that is removed once after the loop.
                                     KeySetOutput &= vbCrLf & strTemp
                                     dbCount += 1

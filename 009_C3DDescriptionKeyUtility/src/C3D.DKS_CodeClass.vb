@@ -2134,38 +2134,38 @@ CheckErr:
         Dim PROGIDACAD As String
         Dim PROGIDLAND As String
         Dim PROGIDSURVEY As String
-        Dim HKLM As String
+        Dim ProductRootKey As String
 
-        HKLM = HostApplicationServices.Current.UserRegistryProductRootKey
+        ProductRootKey = HostApplicationServices.Current.UserRegistryProductRootKey
 
         LoadCOMObjects = False
-        If HKLM.Contains("R23.0\ACAD-2000") Then
+        If ProductRootKey.Contains("R23.0\ACAD-2000") Then
             PROGIDACAD = "AutoCAD.Application.23"
             PROGIDLAND = "AeccXUiLand.AeccApplication.13.0"
             PROGIDSURVEY = "AeccXUiSurvey.AeccSurveyApplication.13.0"
-        ElseIf HKLM.Contains("R23.1\ACAD-3000") Then
+        ElseIf ProductRootKey.Contains("R23.1\ACAD-3000") Then
             PROGIDACAD = "AutoCAD.Application.23.1"
             PROGIDLAND = "AeccXUiLand.AeccApplication.13.2"
             PROGIDSURVEY = "AeccXUiSurvey.AeccSurveyApplication.13.2"
-        ElseIf HKLM.Contains("R24.0\ACAD-4100") Then
+        ElseIf ProductRootKey.Contains("R24.0\ACAD-4100") Then
             PROGIDACAD = "AutoCAD.Application.24"
             PROGIDLAND = "AeccXUiLand.AeccApplication.13.3"
             PROGIDSURVEY = "AeccXUiSurvey.AeccSurveyApplication.13.3"
-        ElseIf HKLM.Contains("R24.1\ACAD-5100") Then
+        ElseIf ProductRootKey.Contains("R24.1\ACAD-5100") Then
             PROGIDACAD = "AutoCAD.Application.24.1"
             PROGIDLAND = "AeccXUiLand.AeccApplication.13.4"
             PROGIDSURVEY = "AeccXUiSurvey.AeccSurveyApplication.13.4"
-        ElseIf HKLM.Contains("R24.2\ACAD-6100") Then
+        ElseIf ProductRootKey.Contains("R24.2\ACAD-6100") Then
             PROGIDACAD = "AutoCAD.Application.24.2"
             PROGIDLAND = "AeccXUiLand.AeccApplication.13.5"
             PROGIDSURVEY = "AeccXUiSurvey.AeccSurveyApplication.13.5"
-        ElseIf HKLM.Contains("R24.3\ACAD-7100") Then
+        ElseIf ProductRootKey.Contains("R24.3\ACAD-7100") Then
             PROGIDACAD = "AutoCAD.Application.24.3"
             PROGIDLAND = "AeccXUiLand.AeccApplication.13.6"
             PROGIDSURVEY = "AeccXUiSurvey.AeccSurveyApplication.13.6"
         Else
             MessageBox.Show(
-                "Unsupported version of Civil 3D" & Environment.NewLine & Environment.NewLine & "Registry key:" & Environment.NewLine & HKLM)
+                "Unsupported version of Civil 3D" & Environment.NewLine & Environment.NewLine & "Registry key:" & Environment.NewLine & ProductRootKey)
             Exit Function
         End If
 

@@ -80,13 +80,13 @@ Public Class CreateXLSReport
 
 #Region "XML File"
 
-    Private Function GetStation(ByVal a As Integer) As String
+    Private Function GetStation(ByVal index As Integer) As String
         Dim sStation As String = ""
         If lbStations.Items.Count > 0 Then
-            ' This is true only for 0 <= a < Count. An out-of-range index or an empty list returns
+            ' This is true only for 0 <= index < Count. An out-of-range index or an empty list returns
             ' "".
-            If (Enumerable.Range(1, lbStations.Items.Count)).Contains(a + 1) Then
-                sStation = lbStations.Items(a).ToString.Trim
+            If (Enumerable.Range(1, lbStations.Items.Count)).Contains(index + 1) Then
+                sStation = lbStations.Items(index).ToString.Trim
             End If
         End If
         Return sStation

@@ -216,9 +216,7 @@ public class Civil3dApi
 	{
 		get
 		{
-			string sFigPrefDb = "";
-			sFigPrefDb = pSvUserSettings.CurrentFigurePrefixDatabase;
-			return sFigPrefDb;
+			return pSvUserSettings.CurrentFigurePrefixDatabase;
 		}
 	}
 
@@ -1059,8 +1057,8 @@ public class Civil3dApi
 			{
 				if (pSvFiguresCol[i] != null)
 				{
-					int i2 = (int)(pSvFiguresCol[i] as AeccSurvey.IAeccSurveyFigure).GetObjectId(oAcDb);
-					if (i2 == iId)
+					int iFigId = (int)pSvFiguresCol[i].GetObjectId(oAcDb);
+					if (iFigId == iId)
 					{ sName = pSvFiguresCol[i].Name; break; }
 				}
 			}

@@ -20,12 +20,12 @@ public sealed class ConvertAngle
         switch (kAngleUnit)
         {
             case AngleUnit.DegreesMinutesSeconds:
-                int i1 = (int)dAngle;
-                int i2 = (int)Math.Round((dAngle - i1) * 100, 9);
-                double dTmp = 10000 * (dAngle - i1 - (i2 / 100.00));
-                double d2 = i2 / 60.00;
-                double d3 = dTmp / 3600.00;
-                dAngle = i1 + (d2 + d3);
+                int iDegrees = (int)dAngle;
+                int iMinutes = (int)Math.Round((dAngle - iDegrees) * 100, 9);
+                double dSeconds = 10000 * (dAngle - iDegrees - (iMinutes / 100.00));
+                double dMinutesInDegrees = iMinutes / 60.00;
+                double dSecondsInDegrees = dSeconds / 3600.00;
+                dAngle = iDegrees + (dMinutesInDegrees + dSecondsInDegrees);
                 break;
 
             case AngleUnit.Gradians:
@@ -77,12 +77,12 @@ public sealed class ConvertAngle
         switch (kAngleUnit)
         {
             case AngleUnit.DecimalDegrees:
-                int i1 = (int)dAngle;
-                double dTmp = dAngle - i1;
-                double dTmp2 = dTmp * 60;
-                int i2 = (int)dTmp2;
-                double dTmp3 = (dTmp2 - i2) * 60;
-                dAngle = i1 + ((i2 / 100.00) + (dTmp3 / 10000.00));
+                int iDegrees = (int)dAngle;
+                double dFraction = dAngle - iDegrees;
+                double dMinutes = dFraction * 60;
+                int iMinutes = (int)dMinutes;
+                double dSeconds = (dMinutes - iMinutes) * 60;
+                dAngle = iDegrees + ((iMinutes / 100.00) + (dSeconds / 10000.00));
                 break;
 
             case AngleUnit.Gradians:

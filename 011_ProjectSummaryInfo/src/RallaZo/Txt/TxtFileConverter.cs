@@ -191,18 +191,18 @@ namespace RallaZo.Txt
                             }
                         );
 
-                        int temp = CurrentHeaderItems.IndexOf(hiDesc);
+                        int descIndex = CurrentHeaderItems.IndexOf(hiDesc);
 
-                        if (values[temp].Length == 0)
+                        if (values[descIndex].Length == 0)
                         {
                             result = true;
                             AppendToLog(lineIdx, "Description field (feature code) empty.  Line ignored.", LogEntryTypeEnum.Warning);
                         }
                         else
                         {
-                            char test = values[temp].ToCharArray().First();
+                            char firstChar = values[descIndex].ToCharArray().First();
 
-                            if (Misc.IsNumeric(test))
+                            if (Misc.IsNumeric(firstChar))
                             {
                                 result = true;
                                 AppendToLog(lineIdx, "Numeric char found at start of Description field (feature code).  Line ignored.", LogEntryTypeEnum.Warning);
@@ -278,9 +278,9 @@ namespace RallaZo.Txt
                         AppendToLog(liNbr, string.Format("Mismatched header/field count:  Header count = {0}; Field Count = {1}", headerItems.Count.ToString(), fields.Count().ToString()), LogEntryTypeEnum.Warning);
                     }
 
-                    int loop1 = headerItems.Count > fields.Count() ? fields.Count() : headerItems.Count; // ignore extra fields
+                    int columnCount = headerItems.Count > fields.Count() ? fields.Count() : headerItems.Count; // ignore extra fields
 
-                    for (int i = 0; i < loop1; i++)
+                    for (int i = 0; i < columnCount; i++)
                     {
                         HeaderItem headerItem = headerItems[i];
                         PropertyInfo pi = headerItem.GetPiTag();

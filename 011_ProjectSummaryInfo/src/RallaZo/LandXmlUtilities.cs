@@ -497,20 +497,20 @@ namespace RallaZo
               else
               {
                 // set the DTMAttribute from parts.First()
-                string text = parts.First().ToUpper();
+                string dtmCode = parts.First().ToUpper();
                 // set the pointGeometry from parts.Last()
-                string matrix = parts.Last().ToUpper();
+                string geometryCode = parts.Last().ToUpper();
 
-                if (text.StartsWith("F"))
+                if (dtmCode.StartsWith("F"))
                   p.DTMAttribute = DTMAttributeType.Fall_Line_Pt;
-                else if (text.StartsWith("G"))
+                else if (dtmCode.StartsWith("G"))
                   p.DTMAttribute = DTMAttributeType.General;
-                else if (text.StartsWith("X"))
+                else if (dtmCode.StartsWith("X"))
                   p.DTMAttribute = DTMAttributeType.Intersection;
-                else if (text.StartsWith("U"))
+                else if (dtmCode.StartsWith("U"))
                   p.DTMAttribute = DTMAttributeType.Undefined;
 
-                if (matrix.StartsWith("C"))
+                if (geometryCode.StartsWith("C"))
                   p.pointGeometry = pointGeometryType.crvElem;
                 else
                   p.pointGeometry = pointGeometryType.stringPt;

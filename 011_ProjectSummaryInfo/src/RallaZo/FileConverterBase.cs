@@ -873,13 +873,13 @@ namespace RallaZo
             catch (Exception e)
             {
                 ProcessDataElementArgsBase podeArgs = state as ProcessDataElementArgsBase;
-                int globalIndex = _UnknownLocationLogIndex;
+                int lineIndex = _UnknownLocationLogIndex;
                 if (podeArgs != null)
                 {
-                    globalIndex = podeArgs.LineIndex();
+                    lineIndex = podeArgs.LineIndex();
                 }
 
-                AppendToLog(globalIndex, string.Format("Subroutine ProcessDataElement Error: {0}", e.Message), LogEntryTypeEnum.Error);
+                AppendToLog(lineIndex, string.Format("Subroutine ProcessDataElement Error: {0}", e.Message), LogEntryTypeEnum.Error);
             }
             finally
             {

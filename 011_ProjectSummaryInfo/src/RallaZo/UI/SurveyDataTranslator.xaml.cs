@@ -713,14 +713,14 @@ namespace RallaZo.UI
 
             try
             {
-                StreamReader sw = new StreamReader(m_txtSrcFile.Text);
-                while (!sw.EndOfStream)
+                StreamReader sr = new StreamReader(m_txtSrcFile.Text);
+                while (!sr.EndOfStream)
                 {
-                    bInlineHeaders = sw.ReadLine().Contains(">>");
+                    bInlineHeaders = sr.ReadLine().Contains(">>");
                     if (bInlineHeaders)
                         break;
                 }
-                sw.Close();
+                sr.Close();
             }
             catch
             {
@@ -732,7 +732,7 @@ namespace RallaZo.UI
 
         void ConvertInlineHeaders()
         {
-            StreamReader sw = null;
+            StreamReader sr = null;
             StreamWriter sf = null;
 
             string cDefHdr = "PointName,Northing,Easting,Elevation,Description";
@@ -754,12 +754,12 @@ namespace RallaZo.UI
             try
             {
                 sHdrTextFile = sHdrTextFile.Substring(0, sHdrTextFile.LastIndexOf(".")) + ".hdr.txt";
-                sw = new StreamReader(m_txtSrcFile.Text);
+                sr = new StreamReader(m_txtSrcFile.Text);
                 sf = new StreamWriter(sHdrTextFile);
 
-                while (!sw.EndOfStream)
+                while (!sr.EndOfStream)
                 {
-                    cOnePoint = sw.ReadLine();
+                    cOnePoint = sr.ReadLine();
                     linenumber++;
                     cHdr = cDefHdr;
 
@@ -830,7 +830,7 @@ namespace RallaZo.UI
             {
                 try
                 {
-                    if (sw != null) sw.Close();
+                    if (sr != null) sr.Close();
                     if (sf != null) sf.Close();
                 }
                 catch
@@ -1082,7 +1082,7 @@ namespace RallaZo.UI
         {
             m_sCodeList.Clear();
             string filename = string.Empty;
-            StreamReader sw = null;
+            StreamReader sr = null;
 
             OpenFileDialog dlg = new OpenFileDialog();
             dlg.Filter = "Feature codes file (*.codes)|*.codes|ASCII text file (*.txt)|*.txt";
@@ -1094,12 +1094,12 @@ namespace RallaZo.UI
             {
                 m_txtCodes.Clear();
                 filename = dlg.FileName;
-                sw = new StreamReader(filename);
-                while (!sw.EndOfStream)
+                sr = new StreamReader(filename);
+                while (!sr.EndOfStream)
                 {
-                    m_sCodeList.Add(sw.ReadLine());
+                    m_sCodeList.Add(sr.ReadLine());
                 }
-                sw.Close();
+                sr.Close();
 
                 string text = string.Empty;
                 foreach (string line in m_sCodeList)

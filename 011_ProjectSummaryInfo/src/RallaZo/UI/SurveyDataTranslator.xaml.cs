@@ -1909,7 +1909,7 @@ namespace RallaZo.UI
             String sVersion = sRegistry.Split('\\')[4];
             String sApplications = "Applications";
             String sProfiles = "Profiles";
-            String sTemp = "";
+            String sProfile = "";
             String sPreferences = "Preferences";
             String sSurveyDataTranslator = "SurveyDataTranslator";
             String sApp = "SDT_TempFiles";
@@ -1934,8 +1934,8 @@ namespace RallaZo.UI
                 keyAps = keyVer.OpenSubKey(sVersion);
                 Microsoft.Win32.RegistryKey keyApps = keyAps.OpenSubKey(sApplications);
                 Microsoft.Win32.RegistryKey keyPrfls = keyAps.OpenSubKey(sProfiles);
-                sTemp = keyPrfls.GetValue("").ToString();
-                keyRoot = keyPrfls.OpenSubKey(sTemp);
+                sProfile = keyPrfls.GetValue("").ToString();
+                keyRoot = keyPrfls.OpenSubKey(sProfile);
                 keyStgs = keyRoot.OpenSubKey(sPreferences, true);
                 keyComp = keyStgs.CreateSubKey(sSurveyDataTranslator);
                 keyData = keyComp.CreateSubKey(sApp);
@@ -1968,7 +1968,7 @@ namespace RallaZo.UI
             String sVersion = sRegistry.Split('\\')[4];
             String sApplications = "Applications";
             String sProfiles = "Profiles";
-            String sTemp = "";
+            String sProfile = "";
             String sPreferences = "Preferences";
             String sSurveyDataTranslator = "SurveyDataTranslator";
             String sApp = "SDT_TempFiles";
@@ -1993,8 +1993,8 @@ namespace RallaZo.UI
                 keyAps = keyVer.OpenSubKey(sVersion);
                 Microsoft.Win32.RegistryKey keyApps = keyAps.OpenSubKey(sApplications);
                 Microsoft.Win32.RegistryKey keyPrfls = keyAps.OpenSubKey(sProfiles);
-                sTemp = keyPrfls.GetValue("").ToString();
-                keyRoot = keyPrfls.OpenSubKey(sTemp);
+                sProfile = keyPrfls.GetValue("").ToString();
+                keyRoot = keyPrfls.OpenSubKey(sProfile);
                 keyStgs = keyRoot.OpenSubKey(sPreferences, true);
                 keyComp = keyStgs.CreateSubKey(sSurveyDataTranslator);
                 keyData = keyComp.CreateSubKey(sApp);

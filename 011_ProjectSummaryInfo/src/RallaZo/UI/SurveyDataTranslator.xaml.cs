@@ -111,7 +111,7 @@ namespace RallaZo.UI
             var executingAssembly = System.Reflection.Assembly.GetExecutingAssembly();
             System.IO.FileInfo fi = new System.IO.FileInfo(executingAssembly.Location);
             DateTime datetime = fi.LastWriteTime;
-            string version = executingAssembly.FullName.ToString();
+            string version = executingAssembly.FullName;
             version = version.Substring(0, version.LastIndexOf(","));
             version = version.Substring(0, version.LastIndexOf(","));
             m_lblVersion.Content = version.Trim() + datetime.ToString(", yyyy/MM/dd");

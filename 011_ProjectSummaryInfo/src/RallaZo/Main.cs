@@ -176,7 +176,7 @@ namespace RallaZo
       string pkey5 = akey.Split(new char[] { '\\' })[4];
       string pkey6 = "Applications";
       string pkey7 = "Profiles";
-      string pkeyAutoCAD = "";
+      string pkeyProfile = "";
       string pkey8 = "Preferences";
       string pkey9 = "SurveyDataTranslator";
       string pkey10 = "SDT_TempFiles";
@@ -204,11 +204,11 @@ namespace RallaZo
         pkeyRoot5 = pkeyRoot4.OpenSubKey(pkey5);
         pkeyRoot6 = pkeyRoot5.OpenSubKey(pkey6);
         pkeyRoot7 = pkeyRoot5.OpenSubKey(pkey7);
-        pkeyAutoCAD = pkeyRoot7.GetValue(string.Empty).ToString();
-        pkeyRoot8 = pkeyRoot7.OpenSubKey(pkeyAutoCAD);
+        pkeyProfile = pkeyRoot7.GetValue(string.Empty).ToString();
+        pkeyRoot8 = pkeyRoot7.OpenSubKey(pkeyProfile);
         pkeyRoot9 = pkeyRoot8.OpenSubKey(pkey8, true);
-        Microsoft.Win32.RegistryKey pkeyPres = pkeyRoot9.CreateSubKey(pkey9);
-        Microsoft.Win32.RegistryKey pkeySDT = pkeyPres.CreateSubKey(pkey10);
+        Microsoft.Win32.RegistryKey pkeyTranslator = pkeyRoot9.CreateSubKey(pkey9);
+        Microsoft.Win32.RegistryKey pkeySDT = pkeyTranslator.CreateSubKey(pkey10);
 
         if (pkeySDT != null)
         {

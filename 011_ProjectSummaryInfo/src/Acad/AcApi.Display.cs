@@ -3,9 +3,9 @@ using System.Collections.Generic;
 
 using autocad            = Autodesk.AutoCAD;
 using colors             = Autodesk.AutoCAD.Colors;
-using drawingfoundation  = Autodesk.AutoCAD.DatabaseServices;
-using drawinginterface   = Autodesk.AutoCAD.GraphicsInterface;
-using drawinggeometry    = Autodesk.AutoCAD.Geometry;
+using databaseservices   = Autodesk.AutoCAD.DatabaseServices;
+using graphicsinterface  = Autodesk.AutoCAD.GraphicsInterface;
+using geometry           = Autodesk.AutoCAD.Geometry;
 
 namespace Acad
 {
@@ -18,13 +18,13 @@ namespace Acad
             if(pDb.TileMode) return new int[0];
 
             IList<int> list = new List<int>();
-            using (drawingfoundation.Transaction transaction = pDb.TransactionManager.StartTransaction() ) {
-                drawingfoundation.Viewport viewport = transaction.GetObject(pEditor.ActiveViewportId, drawingfoundation.OpenMode.ForRead) as drawingfoundation.Viewport;
+            using (databaseservices.Transaction transaction = pDb.TransactionManager.StartTransaction() ) {
+                databaseservices.Viewport viewport = transaction.GetObject(pEditor.ActiveViewportId, databaseservices.OpenMode.ForRead) as databaseservices.Viewport;
                 if (viewport != null && viewport.Number == 1) {
                     list.Add(1);
                 } else {
-                    foreach (drawingfoundation.ObjectId id in pDb.GetViewports(includeSystem: false)) {
-                        viewport = (drawingfoundation.Viewport)transaction.GetObject(id, drawingfoundation.OpenMode.ForRead);
+                    foreach (databaseservices.ObjectId id in pDb.GetViewports(includeSystem: false)) {
+                        viewport = (databaseservices.Viewport)transaction.GetObject(id, databaseservices.OpenMode.ForRead);
                         list.Add(viewport.Number);
                     }
                 }
@@ -36,43 +36,43 @@ namespace Acad
             return vpNumbers;
         }
 
-        public static void drawTransientGraphic(drawingfoundation.Entity entity, System.Drawing.Color color)
+        public static void drawTransientGraphic(databaseservices.Entity entity, System.Drawing.Color color)
         {
-            drawinggeometry.IntegerCollection integers = new drawinggeometry.IntegerCollection();
+            geometry.IntegerCollection integers = new geometry.IntegerCollection();
             entity.Color = colors.Color.FromColor(System.Drawing.Color.Red);
-            entity.LineWeight = drawingfoundation.LineWeight.LineWeight050;
-            pCtm.AddTransient(entity, drawinginterface.TransientDrawingMode.DirectShortTerm, 0, integers);
+            entity.LineWeight = databaseservices.LineWeight.LineWeight050;
+            pCtm.AddTransient(entity, graphicsinterface.TransientDrawingMode.DirectShortTerm, 0, integers);
         }
-        public static void eraseTransientGraphic(drawingfoundation.Entity entity)
+        public static void eraseTransientGraphic(databaseservices.Entity entity)
         {
-            drawinggeometry.IntegerCollection integers = new drawinggeometry.IntegerCollection();
+            geometry.IntegerCollection integers = new geometry.IntegerCollection();
             pCtm.EraseTransient(entity, integers);
         }
 
-        public static void drawTransientGraphics(List<drawinginterface.Drawable> drawables, System.Drawing.Color color, uint lineWeight)
+        public static void drawTransientGraphics(List<graphicsinterface.Drawable> drawables, System.Drawing.Color color, uint lineWeight)
         {
-            drawinggeometry.IntegerCollection integers = new drawinggeometry.IntegerCollection();
-            foreach (drawinginterface.Drawable drawable in drawables) {
-                pCtm.AddTransient(drawable, drawinginterface.TransientDrawingMode.DirectShortTerm, 0, integers);
+            geometry.IntegerCollection integers = new geometry.IntegerCollection();
+            foreach (graphicsinterface.Drawable drawable in drawables) {
+                pCtm.AddTransient(drawable, graphicsinterface.TransientDrawingMode.DirectShortTerm, 0, integers);
             }
         }
-        public static void clearTransientGraphics(List<drawinginterface.Drawable> drawables)
+        public static void clearTransientGraphics(List<graphicsinterface.Drawable> drawables)
         {
-            pCtm.EraseTransients(drawinginterface.TransientDrawingMode.DirectShortTerm, 0, new drawinggeometry.IntegerCollection());
+            pCtm.EraseTransients(graphicsinterface.TransientDrawingMode.DirectShortTerm, 0, new geometry.IntegerCollection());
 
-            foreach (drawinginterface.Drawable drawable in drawables) {
+            foreach (graphicsinterface.Drawable drawable in drawables) {
                 drawable.Dispose();
             }
         }
 
-        public static void zoomToEntity(drawingfoundation.Entity entity)
+        public static void zoomToEntity(databaseservices.Entity entity)
         {
-            using (drawingfoundation.Transaction trans = pTm.StartTransaction()) {
-                drawingfoundation.Extents3d ext = new drawingfoundation.Extents3d();
+            using (databaseservices.Transaction trans = pTm.StartTransaction()) {
+                databaseservices.Extents3d ext = new databaseservices.Extents3d();
                 ext = entity.GeometricExtents;
-                drawinggeometry.Point2d p1 = new drawinggeometry.Point2d(ext.MinPoint.X, ext.MinPoint.Y);
-                drawinggeometry.Point2d p2 = new drawinggeometry.Point2d(ext.MaxPoint.X, ext.MaxPoint.Y);
-                drawingfoundation.ViewTableRecord view = new drawingfoundation.ViewTableRecord();
+                geometry.Point2d p1 = new geometry.Point2d(ext.MinPoint.X, ext.MinPoint.Y);
+                geometry.Point2d p2 = new geometry.Point2d(ext.MaxPoint.X, ext.MaxPoint.Y);
+                databaseservices.ViewTableRecord view = new databaseservices.ViewTableRecord();
                 view.CenterPoint = p1 + ((p2 - p1) / 2.0);
                 view.Height = p2.Y - p1.Y;
                 view.Width = p2.X - p1.X;

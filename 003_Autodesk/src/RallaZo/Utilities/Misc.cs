@@ -63,9 +63,7 @@ namespace RallaZo.Utilities
 
         public static string ConvertToString(string value)
         {
-            string temp = value.Trim();
-
-            return temp;
+            return value.Trim();
         }
     }
 }

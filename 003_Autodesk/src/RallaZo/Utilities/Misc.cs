@@ -18,15 +18,15 @@ namespace RallaZo.Utilities
             value = value.Trim();
             List<char> temp = new List<char>();
 
-            bool isRightmostNumberFound = false;
+            bool isNonDigitFound = false;
             foreach (char item in value.ToCharArray().Reverse())
             {
-                if (!isRightmostNumberFound && !Misc.IsNumeric(item))
+                if (!isNonDigitFound && !Misc.IsNumeric(item))
                 {
-                    isRightmostNumberFound = true;
+                    isNonDigitFound = true;
                 }
 
-                if (isRightmostNumberFound)
+                if (isNonDigitFound)
                 {
                     temp.Add(item);
                 }

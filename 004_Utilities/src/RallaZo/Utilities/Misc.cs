@@ -16,14 +16,14 @@ namespace RallaZo.Utilities
 
             var result = new List<char>();
 
-            var numberAppeared = false;
+            var nonDigitAppeared = false;
 
             foreach (var character in value.ToCharArray().Reverse()) {
-                if (!numberAppeared && !IsNumeric(character)) {
-                    numberAppeared = true;
+                if (!nonDigitAppeared && !IsNumeric(character)) {
+                    nonDigitAppeared = true;
                 }
 
-                if (numberAppeared) {
+                if (nonDigitAppeared) {
                     result.Add(character);
                 }
             }

@@ -324,43 +324,43 @@ Public Class BCRockCheck
             ' just don't take the offset target
         End Try
 
-        Dim dOffsetSub As Double
+        Dim dLaneSlope As Double
 
         ' Any value outside 1 to 8, and any failure to read the alignment, leaves the slope at
         ' DefaultSlope. AlignmentDB is opened only here, so it stays Nothing when superelevation
         ' is off.
         If nUseSuperelevation = 0 Then
-            dOffsetSub = dDefaultSlope
+            dLaneSlope = dDefaultSlope
         Else
-            dOffsetSub = dDefaultSlope
+            dLaneSlope = dDefaultSlope
             Try
                 AlignmentDB = docTrans.GetObject(AlignmentId, OpenMode.ForRead, False)
 
                 Select Case nUseSuperelevation
                     Case 1
-                        dOffsetSub = AlignmentDB.GetCrossSlopeAtStation(Origin.Station, SuperelevationCrossSegmentType.LeftOutLane, True)
+                        dLaneSlope = AlignmentDB.GetCrossSlopeAtStation(Origin.Station, SuperelevationCrossSegmentType.LeftOutLane, True)
                     Case 2
-                        dOffsetSub = AlignmentDB.GetCrossSlopeAtStation(Origin.Station, SuperelevationCrossSegmentType.RightOutLane, True)
+                        dLaneSlope = AlignmentDB.GetCrossSlopeAtStation(Origin.Station, SuperelevationCrossSegmentType.RightOutLane, True)
                     Case 3
-                        dOffsetSub = AlignmentDB.GetCrossSlopeAtStation(Origin.Station, SuperelevationCrossSegmentType.RightOutShoulder, True)
+                        dLaneSlope = AlignmentDB.GetCrossSlopeAtStation(Origin.Station, SuperelevationCrossSegmentType.RightOutShoulder, True)
                     Case 4
-                        dOffsetSub = AlignmentDB.GetCrossSlopeAtStation(Origin.Station, SuperelevationCrossSegmentType.LeftOutShoulder, True)
+                        dLaneSlope = AlignmentDB.GetCrossSlopeAtStation(Origin.Station, SuperelevationCrossSegmentType.LeftOutShoulder, True)
                     Case 5
-                        dOffsetSub = AlignmentDB.GetCrossSlopeAtStation(Origin.Station, SuperelevationCrossSegmentType.LeftInLane, True)
+                        dLaneSlope = AlignmentDB.GetCrossSlopeAtStation(Origin.Station, SuperelevationCrossSegmentType.LeftInLane, True)
                     Case 6
-                        dOffsetSub = AlignmentDB.GetCrossSlopeAtStation(Origin.Station, SuperelevationCrossSegmentType.RightInLane, True)
+                        dLaneSlope = AlignmentDB.GetCrossSlopeAtStation(Origin.Station, SuperelevationCrossSegmentType.RightInLane, True)
                     Case 7
-                        dOffsetSub = AlignmentDB.GetCrossSlopeAtStation(Origin.Station, SuperelevationCrossSegmentType.RightInShoulder, True)
+                        dLaneSlope = AlignmentDB.GetCrossSlopeAtStation(Origin.Station, SuperelevationCrossSegmentType.RightInShoulder, True)
                     Case 8
-                        dOffsetSub = AlignmentDB.GetCrossSlopeAtStation(Origin.Station, SuperelevationCrossSegmentType.LeftInShoulder, True)
+                        dLaneSlope = AlignmentDB.GetCrossSlopeAtStation(Origin.Station, SuperelevationCrossSegmentType.LeftInShoulder, True)
                 End Select
             Catch
             End Try
         End If
 
-        dSubgradeSlope = BCCommon.GetSubgradeSuper(nSubgradeSuperelevation, nSubgradeUseSuperelevation, dOffsetSub, dSubgradeDefaultSlope, dDefaultSlope, AlignmentDB, Origin.Station, corridorState, docTrans, SASName)
+        dSubgradeSlope = BCCommon.GetSubgradeSuper(nSubgradeSuperelevation, nSubgradeUseSuperelevation, dLaneSlope, dSubgradeDefaultSlope, dDefaultSlope, AlignmentDB, Origin.Station, corridorState, docTrans, SASName)
 
-        dOffsetSub = dOffsetSub * nReverse
+        dLaneSlope = dLaneSlope * nReverse
         dSubgradeSlope = dSubgradeSlope * nReverse
 
         Dim dSubElevTgt As Double
@@ -383,7 +383,7 @@ Public Class BCRockCheck
         ' After SideSlopeCalc, index 7 becomes the PSS. It is taken from the last layer with
         ' depth: point 3 if Gran2 and Gran3 are both zero, point 5 if only Gran3 is zero,
         ' otherwise point 7.
-        Call BCCommon.SideSlopeCalc(dX, dY, dGran1Depth, dGran2Depth, dGran3Depth, 0, nSign, dOffsetSub, dGran12S, dGran3S, dSubgradeSlope, nSlopeDirection.Equals(1))
+        Call BCCommon.SideSlopeCalc(dX, dY, dGran1Depth, dGran2Depth, dGran3Depth, 0, nSign, dLaneSlope, dGran12S, dGran3S, dSubgradeSlope, nSlopeDirection.Equals(1))
 
         '7 is the slope and shoulder
         dX(7) = dX(If(dGran3Depth + dGran2Depth = 0, 3, If(dGran3Depth = 0, 5, 7)))

@@ -150,7 +150,7 @@ Public Class BCRockDitch
         Dim alignmentId As ObjectId
         Dim alignTemp As Autodesk.Civil.DatabaseServices.Alignment
 
-        Dim iFx As Double
+        Dim DLaneSlope As Double
         Dim Sde As Long
         Dim GranWd12S As Double
         Dim GranWd3S As Double
@@ -158,7 +158,7 @@ Public Class BCRockDitch
         Dim DFSlope As Double
         Dim DBSlope As Double
         Dim DODW As Double
-        Dim Dto As Double
+        Dim DIDS As Double
         Dim DesSlp As Double
         Dim SGradeSlp As Double
         Dim Gran1D As Double
@@ -240,7 +240,7 @@ Public Class BCRockDitch
         ' both are saved back under their own keys.
         DIDW = GetParameter(PDc, "IDW", IDWDefault)
         DODW = GetParameter(PDc, "ODW", ODWDefault)
-        Dto = GetParameter(PDc, "IDS", IDSDefault)
+        DIDS = GetParameter(PDc, "IDS", IDSDefault)
         DBMode = GetParameter(Plc, "BMode", DaylightDefault)
         DBSlope = GetParameter(PDc, "BKS", BackSlopeDefault)
         Btoe = ToeCodesDefault
@@ -310,8 +310,8 @@ Public Class BCRockDitch
         returnPoint = New PointInMem
         Utilities.GetAlignmentAndOrigin(corridorState, alignmentId, returnPoint)
 
-        Dim sd07 As Double
-        sd07 = SubgradeDefaultSlopeDefault
+        Dim DSubgradeSlope As Double
+        DSubgradeSlope = SubgradeDefaultSlopeDefault
 
         'If offset target exists at input then its called in shaping mode=2, so we can use additional resources below
         'If offset target is not set at input then the drawing is being done in layout or insertion mode, call from the AutoCAD command line
@@ -325,11 +325,11 @@ Public Class BCRockDitch
             ' Layout mode reads no alignment and uses the design slope directly.
             ' SubgradeSuperelevation 0 makes the subgrade follow it; any other value uses
             ' SubgradeDefaultSlope.
-            iFx = DesSlp * SDS
+            DLaneSlope = DesSlp * SDS
             If SubgradeSupE = 0 Then
-                sd07 = iFx
+                DSubgradeSlope = DLaneSlope
             Else
-                sd07 = SGradeSlp * SDS
+                DSubgradeSlope = SGradeSlp * SDS
             End If
         Else
 
@@ -361,42 +361,42 @@ Public Class BCRockDitch
             End Try
 
             If (SG1SupE = 0) Then
-                iFx = DesSlp
+                DLaneSlope = DesSlp
             Else
-                iFx = DesSlp
+                DLaneSlope = DesSlp
                 Try
                     alignTemp = CType(tm.GetObject(alignmentId, OpenMode.ForRead, False), Autodesk.Civil.DatabaseServices.Alignment)
                     ' Cases 1 to 8 pick a superelevation segment of the alignment. Any other value
                     ' or any failure leaves the design slope.
                     Select Case SG1SupE
                         Case 1
-                            iFx = alignTemp.GetCrossSlopeAtStation(returnPoint.Station, SuperelevationCrossSegmentType.LeftInLaneCrossSlope, True)
+                            DLaneSlope = alignTemp.GetCrossSlopeAtStation(returnPoint.Station, SuperelevationCrossSegmentType.LeftInLaneCrossSlope, True)
                         Case 2
-                            iFx = alignTemp.GetCrossSlopeAtStation(returnPoint.Station, SuperelevationCrossSegmentType.RightOutLaneCrossSlope, True)
+                            DLaneSlope = alignTemp.GetCrossSlopeAtStation(returnPoint.Station, SuperelevationCrossSegmentType.RightOutLaneCrossSlope, True)
                         Case 3
-                            iFx = alignTemp.GetCrossSlopeAtStation(returnPoint.Station, SuperelevationCrossSegmentType.RightOutShoulderCrossSlope, True)
+                            DLaneSlope = alignTemp.GetCrossSlopeAtStation(returnPoint.Station, SuperelevationCrossSegmentType.RightOutShoulderCrossSlope, True)
                         Case 4
-                            iFx = alignTemp.GetCrossSlopeAtStation(returnPoint.Station, SuperelevationCrossSegmentType.LeftInShoulderCrossSlope, True)
+                            DLaneSlope = alignTemp.GetCrossSlopeAtStation(returnPoint.Station, SuperelevationCrossSegmentType.LeftInShoulderCrossSlope, True)
                         Case 5
-                            iFx = alignTemp.GetCrossSlopeAtStation(returnPoint.Station, SuperelevationCrossSegmentType.LeftOutLaneCrossSlope, True)
+                            DLaneSlope = alignTemp.GetCrossSlopeAtStation(returnPoint.Station, SuperelevationCrossSegmentType.LeftOutLaneCrossSlope, True)
                         Case 6
-                            iFx = alignTemp.GetCrossSlopeAtStation(returnPoint.Station, SuperelevationCrossSegmentType.RightInLaneCrossSlope, True)
+                            DLaneSlope = alignTemp.GetCrossSlopeAtStation(returnPoint.Station, SuperelevationCrossSegmentType.RightInLaneCrossSlope, True)
                         Case 7
-                            iFx = alignTemp.GetCrossSlopeAtStation(returnPoint.Station, SuperelevationCrossSegmentType.RightInShoulderCrossSlope, True)
+                            DLaneSlope = alignTemp.GetCrossSlopeAtStation(returnPoint.Station, SuperelevationCrossSegmentType.RightInShoulderCrossSlope, True)
                         Case 8
-                            iFx = alignTemp.GetCrossSlopeAtStation(returnPoint.Station, SuperelevationCrossSegmentType.LeftOutShoulderCrossSlope, True)
+                            DLaneSlope = alignTemp.GetCrossSlopeAtStation(returnPoint.Station, SuperelevationCrossSegmentType.LeftOutShoulderCrossSlope, True)
                     End Select
                 Catch
                 End Try
             End If
 
             ' Subgrade Superelevation
-            sd07 = BCCommon.GetSubgradeSuper(SubgradeSupE, SubgradeUseSuperElevation, iFx, SGradeSlp, DesSlp, alignTemp, returnPoint.Station, corridorState, tm, SASName)
+            DSubgradeSlope = BCCommon.GetSubgradeSuper(SubgradeSupE, SubgradeUseSuperElevation, DLaneSlope, SGradeSlp, DesSlp, alignTemp, returnPoint.Station, corridorState, tm, SASName)
 
             ' The slope-direction sign is applied after the lookup, so superelevation values flip
             ' too.
-            iFx = iFx * SDS
-            sd07 = sd07 * SDS
+            DLaneSlope = DLaneSlope * SDS
+            DSubgradeSlope = DSubgradeSlope * SDS
 
             'PROFILE TARGET TYPES
 
@@ -454,7 +454,7 @@ Public Class BCRockDitch
             PointLabelToggles = PointLabelToggles + StrDup(12 - PointLabelToggles.Length, "N"c)
         End If
 
-        BCCommon.SideSlopeCalc(Xint, Yint, Gran1D, Gran2D, Gran3D, 0, WInDir, iFx, GranWd12S, GranWd3S, sd07, SESlpDir.Equals(1))
+        BCCommon.SideSlopeCalc(Xint, Yint, Gran1D, Gran2D, Gran3D, 0, WInDir, DLaneSlope, GranWd12S, GranWd3S, DSubgradeSlope, SESlpDir.Equals(1))
         BCCommon.SideSlopeDraw(PtsC, LnksC, ShpsC, PtId, LkId, ShId, Xint, Yint, Gran1D, Gran2D, Gran3D, False, 0, PointLabelToggles)
 
         Dim Shlder As Integer
@@ -487,7 +487,7 @@ Public Class BCRockDitch
                     Yint(9) = Yint(8)
                 Else
                     Xint(9) = Xint(8) + (WInDir * DIDW)
-                    Yint(9) = Yint(8) - (DIDW * Dto)
+                    Yint(9) = Yint(8) - (DIDW * DIDS)
                 End If
             Else
                 Xint(8) = Xint(7)
@@ -498,7 +498,7 @@ Public Class BCRockDitch
                     Yint(9) = Yint(8)
                 ElseIf DitUse = 2 Then
                     Xint(9) = Xint(8) + (WInDir * DIDW)
-                    Yint(9) = Yint(8) - (DIDW * Dto)
+                    Yint(9) = Yint(8) - (DIDW * DIDS)
                 End If
             End If
         End If
@@ -520,7 +520,7 @@ Public Class BCRockDitch
                         Yint(8) = Yint(7) - DDepth
                         If (DTargetOffset * WInDir) > (Xint(8) * WInDir) Then
                             Xint(9) = DTargetOffset
-                            Yint(9) = Yint(8) - ((DTargetOffset - Xint(8)) * Dto * WInDir)
+                            Yint(9) = Yint(8) - ((DTargetOffset - Xint(8)) * DIDS * WInDir)
                         Else
                             Utilities.RecordInfo(corridorState, CorridorError.None, "Ditch width is zero, due to offset target being at or inside the first ditch point", SASName)
                             Xint(9) = Xint(8)
@@ -567,7 +567,7 @@ Public Class BCRockDitch
 
                 If (DTargetOffset * WInDir) > (Xint(8) * WInDir) Then
                     Xint(9) = DTargetOffset
-                    Yint(9) = Yint(8) - ((DTargetOffset - Xint(8)) * Dto * WInDir)
+                    Yint(9) = Yint(8) - ((DTargetOffset - Xint(8)) * DIDS * WInDir)
                 Else
                     Utilities.RecordInfo(corridorState, CorridorError.None, "Ditch width is zero, due to offset target being at or inside the first ditch point", SASName)
                     Xint(9) = Xint(8)
@@ -590,7 +590,7 @@ Public Class BCRockDitch
                     Xint(8) = Xint(7) + WInDir * DDepth / DFSlope
                     Yint(8) = Yint(7) - DDepth
                     Xint(9) = Xint(8) + (WInDir * DIDW)
-                    Yint(9) = Yint(8) - (DIDW * Dto)
+                    Yint(9) = Yint(8) - (DIDW * DIDS)
                 End If
             End If
         End If
@@ -751,10 +751,10 @@ Public Class BCRockDitch
                 ' offset target keeps the width already set.
                 If DvD2IND2 > IfRockC1 And UseRock = 1 Or DvD2IND2 > 10 Then
                     Xint(9) = Xint(8) + (WInDir * DODW)
-                    Yint(9) = Yint(8) - (DODW * Dto)
+                    Yint(9) = Yint(8) - (DODW * DIDS)
                 Else
                     Xint(9) = Xint(8) + (WInDir * DIDW)
-                    Yint(9) = Yint(8) - (DIDW * Dto)
+                    Yint(9) = Yint(8) - (DIDW * DIDS)
                 End If
             End If
         End If
@@ -939,7 +939,7 @@ Public Class BCRockDitch
         Plc.Add("DitchType", DitUse)
         PDc.Add("IDW", DIDW)
         PDc.Add("ODW", DODW)
-        PDc.Add("IDS", Dto)
+        PDc.Add("IDS", DIDS)
         Plc.Add("RockHeightCheck", UseRock)
         PDc.Add("RockHeight1", IfRockC1)
         PDc.Add("RockHeight2", IfRockC2)

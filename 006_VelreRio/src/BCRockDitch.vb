@@ -138,7 +138,7 @@ Public Class BCRockDitch
         Dim targetStation As Double
         Dim targetOffset As Double
 
-        Dim LinkTop2 As Boolean
+        Dim bForce3 As Boolean
         Dim LinkTop3 As Boolean
         Dim LinkTopBC As Boolean
         Dim BresponseTop1 As Boolean
@@ -172,8 +172,8 @@ Public Class BCRockDitch
         Dim DBMode As Long
         Dim Btoe As String
         Dim UseRock As Long
-        Dim IfRockC1 As Double
-        Dim IfRockC2 As Double
+        Dim DRockHeight1 As Double
+        Dim DRockHeight2 As Double
         Dim Rck1C As Double
         Dim RockSl As Double
         Dim DCatch1 As Double
@@ -247,8 +247,8 @@ Public Class BCRockDitch
         ' ToeCodes is read only for versions above 1.01; older ones keep the default list.
         If (Val(VerNo) > 1.01) Then Btoe = GetParameter(PStrc, "ToeCodes", ToeCodesDefault)
         UseRock = GetParameter(Plc, "RockHeightCheck", RockCheckDefault)
-        IfRockC1 = GetParameter(PDc, "RockHeight1", Height1Default)
-        IfRockC2 = GetParameter(PDc, "RockHeight2", Height2Default)
+        DRockHeight1 = GetParameter(PDc, "RockHeight1", Height1Default)
+        DRockHeight2 = GetParameter(PDc, "RockHeight2", Height2Default)
         RockSl = GetParameter(PDc, "RockCheckSlope", RockCheckSlopeDefault)
         ' CW1 is the catch width for a low rock cut, CW2 for the middle band, and CW3 for cuts
         ' above RockHeight2. Keep these in step with the save block at the end.
@@ -422,12 +422,12 @@ Public Class BCRockDitch
         Dim Xint(11) As Double
         Dim Yint(11) As Double
         Dim WdthITC As Double
-        Dim DvD1IND1 As Double
+        Dim DDitchWidth As Double
         Dim RodO As Integer
-        Dim bIS As Boolean
-        Dim bBad As Boolean
-        Dim iFz2 As Integer
-        Dim DvD2IND2 As Double
+        Dim bForce1 As Boolean
+        Dim bForce2 As Boolean
+        Dim iDaylightSurface As Integer
+        Dim DRockCutHeight As Double
         Dim Rck2C As Double
         Dim Rck3C As Double
         Dim RckSrf1 As Double
@@ -441,9 +441,9 @@ Public Class BCRockDitch
         Dim ToeList() As String
         Dim ISub As Integer
 
-        Dim pty As PointInMem
-        Dim alid As ObjectId
-        Dim pt0 As IPoint
+        Dim InPt As PointInMem
+        Dim RockId As ObjectId
+        Dim PtRock As IPoint
         Dim bRockFound3 As Boolean
         Dim bRockFound1 As Boolean
         Dim bRockFound2 As Boolean
@@ -470,9 +470,9 @@ Public Class BCRockDitch
         Yint(0) = Yint(7) - (100.0 * DFSlope)
 
         WdthITC = Math.Abs(Xint(7) - Xint(1))
-        ' DvD1IND1 is the width from Xint(1) to the ditch bottom when the foreslope falls exactly
+        ' DDitchWidth is the width from Xint(1) to the ditch bottom when the foreslope falls exactly
         ' DDepth. For example, WdthITC 2.0, DDepth 0.3 and ForeSlope 0.5 give 2.6.
-        DvD1IND1 = DDepth / DFSlope + WdthITC
+        DDitchWidth = DDepth / DFSlope + WdthITC
 
         If elevationTargetExists.Equals(True) And pointTargetExists.Equals(False) Then
             If ditchElevationTarget < Yint(7) Then
@@ -578,11 +578,11 @@ Public Class BCRockDitch
 
         If pointTargetExists.Equals(False) And elevationTargetExists.Equals(False) Then
             If DitUse = 1 Then
-                ' Math.Max keeps the catch width no narrower than DvD1IND1, so the ditch is at
+                ' Math.Max keeps the catch width no narrower than DDitchWidth, so the ditch is at
                 ' least DDepth deep. For example, CW1 3.0 and WdthITC 2.0 give a run of 1.0 and,
                 ' at ForeSlope 0.5, a drop of 0.5.
-                Xint(8) = Xint(7) + (WInDir * (Math.Max(DCatch1, DvD1IND1) - WdthITC))
-                Yint(8) = Yint(7) - ((Math.Max(DCatch1, DvD1IND1) - WdthITC) * DFSlope)
+                Xint(8) = Xint(7) + (WInDir * (Math.Max(DCatch1, DDitchWidth) - WdthITC))
+                Yint(8) = Yint(7) - ((Math.Max(DCatch1, DDitchWidth) - WdthITC) * DFSlope)
                 Xint(9) = Xint(8)
                 Yint(9) = Yint(8)
             Else
@@ -618,9 +618,9 @@ Public Class BCRockDitch
         RckSrf1 = Rck1C + 1
         RckSrf2 = Rck2C + 1
         RckSrf3 = Rck3C + 1
-        bIS = True
-        bBad = True
-        LinkTop2 = True
+        bForce1 = True
+        bForce2 = True
+        bForce3 = True
 
         bRockFound1 = False
         bRockFound2 = False
@@ -648,34 +648,34 @@ Public Class BCRockDitch
             End If
         End If
 
-        pty = New PointInMem
-        Dim iFzv As Integer
+        InPt = New PointInMem
+        Dim iRockSurface As Integer
 
         ' Up to four rock surfaces are tried. An unset surface throws and is skipped by the empty
         ' Catch. Layout mode (Mode 1) reads no surfaces, so the start values above stand.
-        For iFzv = 1 To 4
+        For iRockSurface = 1 To 4
             If corridorState.Mode = 1 Then Exit For
             Try
-                Select Case iFzv
-                    Case 3 : alid = pzc.Value("Rock Surface A2")
-                    Case 2 : alid = pzc.Value("Rock Surface A1")
-                    Case 1 : alid = pzc.Value("Rock Surface")
-                    Case Else : alid = pzc.Value("Rock Surface A3")
+                Select Case iRockSurface
+                    Case 3 : RockId = pzc.Value("Rock Surface A2")
+                    Case 2 : RockId = pzc.Value("Rock Surface A1")
+                    Case 1 : RockId = pzc.Value("Rock Surface")
+                    Case Else : RockId = pzc.Value("Rock Surface A3")
                 End Select
 
                 'Top point surface intersection
                 Try
-                    pty.Station = returnPoint.Station
-                    pty.Offset = returnPoint.Offset + Xint(7)
-                    pty.Elevation = returnPoint.Elevation + Yint(7)
+                    InPt.Station = returnPoint.Station
+                    InPt.Offset = returnPoint.Offset + Xint(7)
+                    InPt.Elevation = returnPoint.Elevation + Yint(7)
 
                     ' The flag is true for Side 0 and false for Side 1, and the search slope is
                     ' RockCheckSlope.
-                    pt0 = corridorState.IntersectSurface(alid, alignmentId, pty, If(Sde.Equals(1), False, True), RockSl)
+                    PtRock = corridorState.IntersectSurface(RockId, alignmentId, InPt, If(Sde.Equals(1), False, True), RockSl)
                     ' The first hit replaces the +1.0 start value; after that only a higher
                     ' surface wins, so each point is measured to the highest of the four surfaces.
-                    If pt0 IsNot Nothing AndAlso (bRockFound1 = False Or bRockFound1 And (pt0.Elevation > RckSrf1)) Then
-                        RckSrf1 = pt0.Elevation
+                    If PtRock IsNot Nothing AndAlso (bRockFound1 = False Or bRockFound1 And (PtRock.Elevation > RckSrf1)) Then
+                        RckSrf1 = PtRock.Elevation
                         bRockFound1 = True
                     End If
                 Catch
@@ -683,12 +683,12 @@ Public Class BCRockDitch
 
                 'Ditch bottom inside point surface intersection
                 Try
-                    pty.Station = returnPoint.Station
-                    pty.Offset = returnPoint.Offset + Xint(8)
-                    pty.Elevation = returnPoint.Elevation + Yint(8)
-                    pt0 = corridorState.IntersectSurface(alid, alignmentId, pty, If(Sde.Equals(1), False, True), RockSl)
-                    If pt0 IsNot Nothing AndAlso (bRockFound2 = False Or bRockFound2 And (pt0.Elevation > RckSrf2)) Then
-                        RckSrf2 = pt0.Elevation
+                    InPt.Station = returnPoint.Station
+                    InPt.Offset = returnPoint.Offset + Xint(8)
+                    InPt.Elevation = returnPoint.Elevation + Yint(8)
+                    PtRock = corridorState.IntersectSurface(RockId, alignmentId, InPt, If(Sde.Equals(1), False, True), RockSl)
+                    If PtRock IsNot Nothing AndAlso (bRockFound2 = False Or bRockFound2 And (PtRock.Elevation > RckSrf2)) Then
+                        RckSrf2 = PtRock.Elevation
                         bRockFound2 = True
                     End If
                 Catch
@@ -701,12 +701,12 @@ Public Class BCRockDitch
                 Else
                     'Ditch bottom outside point surface intersection
                     Try
-                        pty.Station = returnPoint.Station
-                        pty.Offset = returnPoint.Offset + Xint(9)
-                        pty.Elevation = returnPoint.Elevation + Yint(9)
-                        pt0 = corridorState.IntersectSurface(alid, alignmentId, pty, If(Sde.Equals(1), False, True), RockSl)
-                        If pt0 IsNot Nothing AndAlso (bRockFound3 = False Or bRockFound3 And (pt0.Elevation > RckSrf3)) Then
-                            RckSrf3 = pt0.Elevation
+                        InPt.Station = returnPoint.Station
+                        InPt.Offset = returnPoint.Offset + Xint(9)
+                        InPt.Elevation = returnPoint.Elevation + Yint(9)
+                        PtRock = corridorState.IntersectSurface(RockId, alignmentId, InPt, If(Sde.Equals(1), False, True), RockSl)
+                        If PtRock IsNot Nothing AndAlso (bRockFound3 = False Or bRockFound3 And (PtRock.Elevation > RckSrf3)) Then
+                            RckSrf3 = PtRock.Elevation
                             bRockFound3 = True
                         End If
                     Catch
@@ -716,29 +716,29 @@ Public Class BCRockDitch
             End Try
         Next
 
-        bIS = (Rck1C < RckSrf1)
-        bBad = (Rck2C < RckSrf2)
-        LinkTop2 = (Rck3C < RckSrf3)
+        bForce1 = (Rck1C < RckSrf1)
+        bForce2 = (Rck2C < RckSrf2)
+        bForce3 = (Rck3C < RckSrf3)
         ' Rock cut height runs from the inside ditch bottom up to the highest rock found above the
         ' outermost ditch point. It drives the V-ditch catch width and the flat-bottom width
         ' below.
-        DvD2IND2 = RckSrf3 - Rck2C
+        DRockCutHeight = RckSrf3 - Rck2C
 
         ' A V ditch with no targets is re-sized by rock cut height: above RockHeight2 it uses CW3,
         ' above RockHeight1 CW2, otherwise CW1. RockHeightCheck is not consulted here; with
         ' defaults a 10.0 cut uses CW2 = 4.
         If DitUse = 1 Then
             If pointTargetExists.Equals(False) And elevationTargetExists.Equals(False) Then
-                If DvD2IND2 > IfRockC2 Then
-                    Xint(8) = Xint(7) + (WInDir * ((Math.Max(DCatch3, DvD1IND1)) - WdthITC))
-                    Yint(8) = Yint(7) - ((Math.Max(DCatch3, DvD1IND1) - WdthITC) * DFSlope)
+                If DRockCutHeight > DRockHeight2 Then
+                    Xint(8) = Xint(7) + (WInDir * ((Math.Max(DCatch3, DDitchWidth)) - WdthITC))
+                    Yint(8) = Yint(7) - ((Math.Max(DCatch3, DDitchWidth) - WdthITC) * DFSlope)
                 Else
-                    If DvD2IND2 > IfRockC1 Then
-                        Xint(8) = Xint(7) + (WInDir * (Math.Max(DCatch2, DvD1IND1) - WdthITC))
-                        Yint(8) = Yint(7) - ((Math.Max(DCatch2, DvD1IND1) - WdthITC) * DFSlope)
+                    If DRockCutHeight > DRockHeight1 Then
+                        Xint(8) = Xint(7) + (WInDir * (Math.Max(DCatch2, DDitchWidth) - WdthITC))
+                        Yint(8) = Yint(7) - ((Math.Max(DCatch2, DDitchWidth) - WdthITC) * DFSlope)
                     Else
-                        Xint(8) = Xint(7) + (WInDir * (Math.Max(DCatch1, DvD1IND1) - WdthITC))
-                        Yint(8) = Yint(7) - ((Math.Max(DCatch1, DvD1IND1) - WdthITC) * DFSlope)
+                        Xint(8) = Xint(7) + (WInDir * (Math.Max(DCatch1, DDitchWidth) - WdthITC))
+                        Yint(8) = Yint(7) - ((Math.Max(DCatch1, DDitchWidth) - WdthITC) * DFSlope)
                     End If
                 End If
                 Xint(9) = Xint(8)
@@ -749,7 +749,7 @@ Public Class BCRockDitch
                 ' And binds tighter than Or, so a cut above 10 always gets the ODW width, even
                 ' with RockHeightCheck off. A cut above RockHeight1 needs RockHeightCheck = 1. An
                 ' offset target keeps the width already set.
-                If DvD2IND2 > IfRockC1 And UseRock = 1 Or DvD2IND2 > 10 Then
+                If DRockCutHeight > DRockHeight1 And UseRock = 1 Or DRockCutHeight > 10 Then
                     Xint(9) = Xint(8) + (WInDir * DODW)
                     Yint(9) = Yint(8) - (DODW * DIDS)
                 Else
@@ -763,7 +763,7 @@ Public Class BCRockDitch
             ' The threshold is 0.299999 rather than 0.3, so a depth that rounds to exactly 0.3 is
             ' not flagged.
             If (Yint(7) - Yint(8) < 0.299999) Then Utilities.RecordInfo(corridorState, CorridorError.None, "Rock ditch depth below subgrade shoulder may be insufficient, depth = " + (Yint(7) - Yint(8)).ToString("0.000") + ", standards requirement = 0.3m", SASName)
-            If DitUse = 1 And (DvD2IND2 > 10) Then Utilities.RecordInfo(corridorState, CorridorError.None, "Rock cut height = " + (DvD2IND2).ToString("0.000m") + ", exceeds 10.0m, a geotechnical review for remediation stabilization is required", SASName)
+            If DitUse = 1 And (DRockCutHeight > 10) Then Utilities.RecordInfo(corridorState, CorridorError.None, "Rock cut height = " + (DRockCutHeight).ToString("0.000m") + ", exceeds 10.0m, a geotechnical review for remediation stabilization is required", SASName)
         End If
 
         If DitUse = 1 Or DitUse = 2 Then
@@ -808,7 +808,7 @@ Public Class BCRockDitch
             bDBFound = False
             bDBBreak = False
 
-            For iFz2 = 1 To 4
+            For iDaylightSurface = 1 To 4
                 If corridorState.Mode = 1 Then
                     bFlatBack = If(((Yint(11) - Yint(RodO)) / DBSlope) > 2.5, True, False)
                     If (DBSlope = 0) Or bFlatBack Then
@@ -826,25 +826,25 @@ Public Class BCRockDitch
                     Exit For
                 Else
                     Try
-                        Select Case iFz2
-                            Case 3 : alid = pzc.Value("Rock Surface A2")
-                            Case 2 : alid = pzc.Value("Rock Surface A1")
-                            Case 1 : alid = pzc.Value("Rock Surface")
-                            Case Else : alid = pzc.Value("Rock Surface A3")
+                        Select Case iDaylightSurface
+                            Case 3 : RockId = pzc.Value("Rock Surface A2")
+                            Case 2 : RockId = pzc.Value("Rock Surface A1")
+                            Case 1 : RockId = pzc.Value("Rock Surface")
+                            Case Else : RockId = pzc.Value("Rock Surface A3")
                         End Select
                         Try
-                            pty.Station = returnPoint.Station
-                            pty.Offset = returnPoint.Offset + Xint(RodO)
-                            pty.Elevation = returnPoint.Elevation + Yint(RodO)
-                            pt0 = corridorState.IntersectSurface(alid, alignmentId, pty, Not (Sde = 1), DBSlope)
+                            InPt.Station = returnPoint.Station
+                            InPt.Offset = returnPoint.Offset + Xint(RodO)
+                            InPt.Elevation = returnPoint.Elevation + Yint(RodO)
+                            PtRock = corridorState.IntersectSurface(RockId, alignmentId, InPt, Not (Sde = 1), DBSlope)
                             ' As in the rock checks, the highest daylight of the four surfaces
                             ' wins. Its absolute offset and elevation are turned back into values
                             ' relative to the origin.
-                            If pt0 IsNot Nothing AndAlso (bDBFound = False Or bDBFound And (pt0.Elevation > Rod012)) Then
-                                Rod012 = pt0.Elevation
+                            If PtRock IsNot Nothing AndAlso (bDBFound = False Or bDBFound And (PtRock.Elevation > Rod012)) Then
+                                Rod012 = PtRock.Elevation
                                 bDBFound = True
-                                Xint(11) = pt0.Offset - returnPoint.Offset
-                                Yint(11) = pt0.Elevation - returnPoint.Elevation
+                                Xint(11) = PtRock.Offset - returnPoint.Offset
+                                Yint(11) = PtRock.Elevation - returnPoint.Elevation
                             End If
                         Catch
                         End Try
@@ -941,8 +941,8 @@ Public Class BCRockDitch
         PDc.Add("ODW", DODW)
         PDc.Add("IDS", DIDS)
         Plc.Add("RockHeightCheck", UseRock)
-        PDc.Add("RockHeight1", IfRockC1)
-        PDc.Add("RockHeight2", IfRockC2)
+        PDc.Add("RockHeight1", DRockHeight1)
+        PDc.Add("RockHeight2", DRockHeight2)
         PDc.Add("RockCheckSlope", RockSl)
         PDc.Add("CW1", DCatch1)
         PDc.Add("CW2", DCatch2)

@@ -423,7 +423,7 @@ Public Class BCRockDitch
         Dim Yint(11) As Double
         Dim WdthITC As Double
         Dim DDitchWidth As Double
-        Dim RodO As Integer
+        Dim iBackStart As Integer
         Dim bForce1 As Boolean
         Dim bForce2 As Boolean
         Dim iDaylightSurface As Integer
@@ -433,8 +433,8 @@ Public Class BCRockDitch
         Dim RckSrf1 As Double
         Dim RckSrf2 As Double
         Dim RckSrf3 As Double
-        Dim Rod012 As Double
-        Dim UaDv As Boolean
+        Dim DDaylightElev As Double
+        Dim bBreakAtToe As Boolean
         Dim bFlatBack As Boolean
         Dim bDBFound As Boolean
         Dim bDBBreak As Boolean
@@ -804,23 +804,23 @@ Public Class BCRockDitch
         If DBMode = 1 Then
             ' The backslope starts from the bottom point for a V ditch and from the outside bottom
             ' point for a flat bottom.
-            If DitUse = 1 Then RodO = 8 Else RodO = 9
+            If DitUse = 1 Then iBackStart = 8 Else iBackStart = 9
             bDBFound = False
             bDBBreak = False
 
             For iDaylightSurface = 1 To 4
                 If corridorState.Mode = 1 Then
-                    bFlatBack = If(((Yint(11) - Yint(RodO)) / DBSlope) > 2.5, True, False)
+                    bFlatBack = If(((Yint(11) - Yint(iBackStart)) / DBSlope) > 2.5, True, False)
                     If (DBSlope = 0) Or bFlatBack Then
-                        Yint(11) = Yint(RodO)
-                        Xint(11) = Xint(RodO) + WInDir * 2.5
+                        Yint(11) = Yint(iBackStart)
+                        Xint(11) = Xint(iBackStart) + WInDir * 2.5
                     Else
                         ' With no rock surface in layout mode, the backslope rises as far above
                         ' the shoulder as the ditch point lies below it. For example, a shoulder
                         ' at -0.5 and a ditch at -1.1 give daylight at 0.1, a rise of 1.2 and a
                         ' run of 1.2 / BKS.
-                        Yint(11) = Yint(7) - Yint(RodO) + Yint(7)
-                        Xint(11) = Xint(RodO) + WInDir * (Yint(11) - Yint(RodO)) / DBSlope
+                        Yint(11) = Yint(7) - Yint(iBackStart) + Yint(7)
+                        Xint(11) = Xint(iBackStart) + WInDir * (Yint(11) - Yint(iBackStart)) / DBSlope
                     End If
                     bDBFound = True
                     Exit For
@@ -834,14 +834,14 @@ Public Class BCRockDitch
                         End Select
                         Try
                             InPt.Station = returnPoint.Station
-                            InPt.Offset = returnPoint.Offset + Xint(RodO)
-                            InPt.Elevation = returnPoint.Elevation + Yint(RodO)
+                            InPt.Offset = returnPoint.Offset + Xint(iBackStart)
+                            InPt.Elevation = returnPoint.Elevation + Yint(iBackStart)
                             PtRock = corridorState.IntersectSurface(RockId, alignmentId, InPt, Not (Sde = 1), DBSlope)
                             ' As in the rock checks, the highest daylight of the four surfaces
                             ' wins. Its absolute offset and elevation are turned back into values
                             ' relative to the origin.
-                            If PtRock IsNot Nothing AndAlso (bDBFound = False Or bDBFound And (PtRock.Elevation > Rod012)) Then
-                                Rod012 = PtRock.Elevation
+                            If PtRock IsNot Nothing AndAlso (bDBFound = False Or bDBFound And (PtRock.Elevation > DDaylightElev)) Then
+                                DDaylightElev = PtRock.Elevation
                                 bDBFound = True
                                 Xint(11) = PtRock.Offset - returnPoint.Offset
                                 Yint(11) = PtRock.Elevation - returnPoint.Elevation
@@ -858,30 +858,30 @@ Public Class BCRockDitch
                 ' interpolation between the ditch point and daylight. For example, a ditch at
                 ' (4.0, -1.1), daylight at (7.6, 0.1) and a shoulder at -0.5 give 4.0 + 0.6 / 1.2
                 ' × 3.6 = 5.8.
-                If Yint(11) > Yint(RodO) Then
+                If Yint(11) > Yint(iBackStart) Then
                     Yint(10) = Yint(7)
-                    Xint(10) = Xint(RodO) + (((Yint(10) - Yint(RodO)) / (Yint(11) - Yint(RodO))) * (Xint(11) - Xint(RodO)))
-                    ' A crossing within 0.005 of daylight is merged into it and UaDv is set, so
+                    Xint(10) = Xint(iBackStart) + (((Yint(10) - Yint(iBackStart)) / (Yint(11) - Yint(iBackStart))) * (Xint(11) - Xint(iBackStart)))
+                    ' A crossing within 0.005 of daylight is merged into it and bBreakAtToe is set, so
                     ' the PBC code goes onto the toe point instead of a separate break point.
                     If (Math.Abs(Yint(10) - Yint(11)) < 0.005) And (Math.Abs(Xint(10) - Xint(11)) < 0.005) Then
                         Xint(10) = Xint(11)
                         Yint(10) = Yint(11)
-                        UaDv = True
+                        bBreakAtToe = True
                     Else
                         ' A break point is made only when daylight is above the shoulder and the
-                        ' ditch point below it. The cut link then starts from it (RodO = 10).
-                        If (Yint(11) > Yint(7)) And (Yint(7) > Yint(RodO)) Then bDBBreak = True
+                        ' ditch point below it. The cut link then starts from it (iBackStart = 10).
+                        If (Yint(11) > Yint(7)) And (Yint(7) > Yint(iBackStart)) Then bDBBreak = True
                     End If
                 End If
                 If bDBBreak Then
                     PtId(10) = PtsC.Add(Xint(10), Yint(10), If(LinkTopBC, BCCommon.GetBCLaneCodes(BCCommon.bcSurfaceType.kTop, BCCommon.bcCodesType.kPBC), ""))
                     ' Rock ditchback Contraint link
-                    LkId2(0) = PtId(RodO)
+                    LkId2(0) = PtId(iBackStart)
                     LkId2(1) = PtId(10)
                     LkId(12) = LnksC.Add(LkId2, BCCommon.GetBCLaneCodes(BCCommon.bcSurfaceType.kTop, BCCommon.bcCodesType.kSurface))
                     LkId(12).Codes.Add(BCCommon.GetBCLaneCodes(BCCommon.bcSurfaceType.kDatum, BCCommon.bcCodesType.kSurface))
                     LkId(12).Codes.Add("DitchOut")
-                    RodO = 10
+                    iBackStart = 10
                 Else
                     ' Points 10 and 11 are added in every branch, hidden and placed on existing
                     ' points when unused, so PtId(10) and PtId(11) are always filled.
@@ -901,9 +901,9 @@ Public Class BCRockDitch
                 Catch
                 End Try
 
-                If UaDv And LinkTopBC Then PtId(11).Codes.TryAdd(BCCommon.GetBCLaneCodes(BCCommon.bcSurfaceType.kTop, BCCommon.bcCodesType.kPBC))
+                If bBreakAtToe And LinkTopBC Then PtId(11).Codes.TryAdd(BCCommon.GetBCLaneCodes(BCCommon.bcSurfaceType.kTop, BCCommon.bcCodesType.kPBC))
 
-                LkId2(0) = PtId(RodO)
+                LkId2(0) = PtId(iBackStart)
                 LkId2(1) = PtId(11)
                 LkId(13) = LnksC.Add(LkId2, BCCommon.GetBCLaneCodes(BCCommon.bcSurfaceType.kTop, BCCommon.bcCodesType.kSurface))
                 LkId(13).Codes.Add(BCCommon.GetBCLaneCodes(BCCommon.bcSurfaceType.kDatum, BCCommon.bcCodesType.kSurface))

@@ -139,11 +139,11 @@ Public Class BCRockDitch
         Dim targetOffset As Double
 
         Dim bForce3 As Boolean
-        Dim LinkTop3 As Boolean
-        Dim LinkTopBC As Boolean
-        Dim BresponseTop1 As Boolean
-        Dim BresponseTop2 As Boolean
-        Dim LinkCode As Boolean
+        Dim bLabelPTC As Boolean
+        Dim bLabelPBC As Boolean
+        Dim bLabelDitchIn As Boolean
+        Dim bLabelDitchOut As Boolean
+        Dim bLabelPTO As Boolean
 
         Dim returnPoint As PointInMem
         Dim DTargetOffset As Double
@@ -628,22 +628,22 @@ Public Class BCRockDitch
 
         'GET SURFACE INTERSECTIONS
         'Rock line checks
-        BresponseTop1 = If(PointLabelToggles.Substring(7, 1).ToUpper().Equals("Y"), True, False)
-        BresponseTop2 = If(PointLabelToggles.Substring(8, 1).ToUpper().Equals("Y"), True, False)
-        LinkTopBC = If(PointLabelToggles.Substring(9, 1).ToUpper().Equals("Y"), True, False)
-        LinkTop3 = If(PointLabelToggles.Substring(10, 1).ToUpper().Equals("Y"), True, False)
-        LinkCode = If(PointLabelToggles.Substring(11, 1).ToUpper().Equals("Y"), True, False)
+        bLabelDitchIn = If(PointLabelToggles.Substring(7, 1).ToUpper().Equals("Y"), True, False)
+        bLabelDitchOut = If(PointLabelToggles.Substring(8, 1).ToUpper().Equals("Y"), True, False)
+        bLabelPBC = If(PointLabelToggles.Substring(9, 1).ToUpper().Equals("Y"), True, False)
+        bLabelPTC = If(PointLabelToggles.Substring(10, 1).ToUpper().Equals("Y"), True, False)
+        bLabelPTO = If(PointLabelToggles.Substring(11, 1).ToUpper().Equals("Y"), True, False)
 
         ' Before version 1.1 the toe codes come from label toggles 10 and 11 (PTC and PTO) rather
         ' than the ToeCodes string. With both off, the toe gets no code.
         If Val(VerNo) < 1.1 Then
-            If LinkTop3 And LinkCode = False Then
+            If bLabelPTC And bLabelPTO = False Then
                 Btoe = "PTC"
             End If
-            If LinkCode And LinkTop3 = False Then
+            If bLabelPTO And bLabelPTC = False Then
                 Btoe = "PTO"
             End If
-            If LinkTop3 = False And LinkCode = False Then
+            If bLabelPTC = False And bLabelPTO = False Then
                 Btoe = ""
             End If
         End If
@@ -770,9 +770,9 @@ Public Class BCRockDitch
             If DitUse = 1 Then
                 ' A V ditch bottom gets the PD2 code and a flat-bottom inside point PD1; the
                 ' flat-bottom outside point gets PD2 below.
-                PtId(8) = PtsC.Add(Xint(8), Yint(8), If(BresponseTop1, BCCommon.GetBCLaneCodes(BCCommon.bcSurfaceType.kTop, BCCommon.bcCodesType.kPD2), ""))
+                PtId(8) = PtsC.Add(Xint(8), Yint(8), If(bLabelDitchIn, BCCommon.GetBCLaneCodes(BCCommon.bcSurfaceType.kTop, BCCommon.bcCodesType.kPD2), ""))
             Else
-                PtId(8) = PtsC.Add(Xint(8), Yint(8), If(BresponseTop1, BCCommon.GetBCLaneCodes(BCCommon.bcSurfaceType.kTop, BCCommon.bcCodesType.kPD1), ""))
+                PtId(8) = PtsC.Add(Xint(8), Yint(8), If(bLabelDitchIn, BCCommon.GetBCLaneCodes(BCCommon.bcSurfaceType.kTop, BCCommon.bcCodesType.kPD1), ""))
             End If
 
             'top Link
@@ -784,7 +784,7 @@ Public Class BCRockDitch
         End If
 
         If DitUse = 2 Then
-            PtId(9) = PtsC.Add(Xint(9), Yint(9), If(BresponseTop2, BCCommon.GetBCLaneCodes(BCCommon.bcSurfaceType.kTop, BCCommon.bcCodesType.kPD2), ""))
+            PtId(9) = PtsC.Add(Xint(9), Yint(9), If(bLabelDitchOut, BCCommon.GetBCLaneCodes(BCCommon.bcSurfaceType.kTop, BCCommon.bcCodesType.kPD2), ""))
             'top Link
             LkId2(0) = PtId(8)
             LkId2(1) = PtId(9)
@@ -874,7 +874,7 @@ Public Class BCRockDitch
                     End If
                 End If
                 If bDBBreak Then
-                    PtId(10) = PtsC.Add(Xint(10), Yint(10), If(LinkTopBC, BCCommon.GetBCLaneCodes(BCCommon.bcSurfaceType.kTop, BCCommon.bcCodesType.kPBC), ""))
+                    PtId(10) = PtsC.Add(Xint(10), Yint(10), If(bLabelPBC, BCCommon.GetBCLaneCodes(BCCommon.bcSurfaceType.kTop, BCCommon.bcCodesType.kPBC), ""))
                     ' Rock ditchback Contraint link
                     LkId2(0) = PtId(iBackStart)
                     LkId2(1) = PtId(10)
@@ -901,7 +901,7 @@ Public Class BCRockDitch
                 Catch
                 End Try
 
-                If bBreakAtToe And LinkTopBC Then PtId(11).Codes.TryAdd(BCCommon.GetBCLaneCodes(BCCommon.bcSurfaceType.kTop, BCCommon.bcCodesType.kPBC))
+                If bBreakAtToe And bLabelPBC Then PtId(11).Codes.TryAdd(BCCommon.GetBCLaneCodes(BCCommon.bcSurfaceType.kTop, BCCommon.bcCodesType.kPBC))
 
                 LkId2(0) = PtId(iBackStart)
                 LkId2(1) = PtId(11)

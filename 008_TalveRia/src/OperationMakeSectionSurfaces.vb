@@ -124,11 +124,11 @@ Public Class OperationMakeSectionSurfaces
         ElseIf m_styleName <> "!! do not adjust style !!" Then
             surfaceStyleName = m_styleName
         End If
-        Dim sectionBasedSurfaceNames2 As List(Of String) = New List(Of String)(surfacesCount)
+        Dim fromSurfaceNames As List(Of String) = New List(Of String)(surfacesCount)
         Dim newSurfaceNames As List(Of String) = New List(Of String)(surfacesCount)
-        Dim sectionBasedSurfaces As List(Of Autodesk.AECC.Interop.Land.AeccTinSurface) = New List(Of AeccTinSurface)(surfacesCount)
-        Dim sourceTinSurfaces2 As List(Of Autodesk.AECC.Interop.Land.AeccTinSurface) = New List(Of AeccTinSurface)(surfacesCount)
-        Dim surfaceStyles As Dictionary(Of String, AeccSectionStyle) = New Dictionary(Of String, AeccSectionStyle)(surfacesCount)
+        Dim fromSurfaces As List(Of Autodesk.AECC.Interop.Land.AeccTinSurface) = New List(Of AeccTinSurface)(surfacesCount)
+        Dim toSurfaces As List(Of Autodesk.AECC.Interop.Land.AeccTinSurface) = New List(Of AeccTinSurface)(surfacesCount)
+        Dim sectionStyles As Dictionary(Of String, AeccSectionStyle) = New Dictionary(Of String, AeccSectionStyle)(surfacesCount)
         Dim tinSurface2 As AeccTinSurface = Nothing
         Dim newTinSurfaceCreationData As AeccTinCreationData = New AeccTinCreationData()
 
@@ -150,29 +150,29 @@ Public Class OperationMakeSectionSurfaces
         Dim newTinSurface As AeccTinSurface = Nothing
         Dim surfaceBreakline As AeccSurfaceBreakline = Nothing
         Dim elevationPoints As Double() = Nothing
-        Dim p3dPoints As Acad3DPolyline = Nothing
-        Dim breaklineMessage As String = Nothing
-        Dim breaklinesMessage As String = Nothing
-        Dim stationText2 As String = Nothing
+        Dim breaklinePolyline As Acad3DPolyline = Nothing
+        Dim newSectionBasedSurfaceName As String = Nothing
+        Dim breaklineName As String = Nothing
+        Dim stationName As String = Nothing
 
         ProgressMessage(True, "creating surfaces")
 
         For index As Integer = 0 To sourceTinSurfaces.Count - 1
             tinSurface2 = sourceTinSurfaces(index)
-            breaklineMessage = FormatSectionBasedSurfaceName(tinSurface2.Name)
+            newSectionBasedSurfaceName = FormatSectionBasedSurfaceName(tinSurface2.Name)
             ' A source whose copy already exists is skipped, so a rerun only adds the missing
             ' copies.
-            If sectionBasedSurfaceNames.Contains(breaklineMessage) = False Then
+            If sectionBasedSurfaceNames.Contains(newSectionBasedSurfaceName) = False Then
                 newTinSurfaceCreationData.BaseLayer = Me.m_editor.CivilDocument.Settings.DrawingSettings.ObjectLayerSettings.TinSurfaceLayer.Layer
                 newTinSurfaceCreationData.Layer = Me.m_editor.CivilDocument.Settings.DrawingSettings.ObjectLayerSettings.TinSurfaceLayer.Layer
                 newTinSurfaceCreationData.Description = String.Empty
-                newTinSurfaceCreationData.Name = breaklineMessage
+                newTinSurfaceCreationData.Name = newSectionBasedSurfaceName
 
                 ' With an empty surfaceNames list this is -1, so the copy keeps the source's
                 ' style.
-                Dim index2 = m_surfaceNames.IndexOf(tinSurface2.Name)
-                If Not m_styleNames Is Nothing AndAlso index2 >= 0 AndAlso index2 < m_styleNames.Count AndAlso Not m_styleNames(index2) = "" Then
-                    newTinSurfaceCreationData.Style = m_styleNames(index2)
+                Dim styleIndex = m_surfaceNames.IndexOf(tinSurface2.Name)
+                If Not m_styleNames Is Nothing AndAlso styleIndex >= 0 AndAlso styleIndex < m_styleNames.Count AndAlso Not m_styleNames(styleIndex) = "" Then
+                    newTinSurfaceCreationData.Style = m_styleNames(styleIndex)
                 Else
                     newTinSurfaceCreationData.Style = tinSurface2.StyleName
                 End If
@@ -207,17 +207,17 @@ Public Class OperationMakeSectionSurfaces
                 ' These four collections stay parallel: entry i holds the source name, copy name,
                 ' source surface and copy of the same pair. The style entry stays Nothing until a
                 ' section supplies one.
-                sectionBasedSurfaceNames2.Add(tinSurface2.Name)
-                newSurfaceNames.Add(breaklineMessage)
-                sectionBasedSurfaces.Add(tinSurface2)
-                sourceTinSurfaces2.Add(newTinSurface)
-                surfaceStyles.Add(breaklineMessage, Nothing)
+                fromSurfaceNames.Add(tinSurface2.Name)
+                newSurfaceNames.Add(newSectionBasedSurfaceName)
+                fromSurfaces.Add(tinSurface2)
+                toSurfaces.Add(newTinSurface)
+                sectionStyles.Add(newSectionBasedSurfaceName, Nothing)
             End If
         Next index
 
 
         ' Nothing new was created, so the sample line group is left untouched.
-        If sourceTinSurfaces2.Count = 0 Then
+        If toSurfaces.Count = 0 Then
             If sectionBasedSurfaceNames.Count = 0 Then
                 Me.m_editor.EventMessageLogger.LogMessage(AeccEventMessageType.aeccEventMessageTypeWarning, Me.m_name, "No section based surface has been created as the current drawing has no available TIN surface.")
             Else
@@ -226,29 +226,29 @@ Public Class OperationMakeSectionSurfaces
             Return
         End If
 
-        Dim vertexCount1 As Integer = 0
+        Dim vertexCount As Integer = 0
         For Each sampleLine In sampleLines
             ' Only the first and last vertices of each sample line are used, so every sample line
             ' needs at least two.
             position1 = sampleLine.Vertices.Item(0).Location
             position2 = sampleLine.Vertices.Item(sampleLine.Vertices.Count - 1).Location
-            stationText2 = FormatStationName(sampleLine.Station)
+            stationName = FormatStationName(sampleLine.Station)
             ProgressMessage(True, "creating breaklines for " & m_align.GetStationStringWithEquations(sampleLine.Station))
-            For index As Integer = 0 To sourceTinSurfaces2.Count - 1
-                breaklineMessage = newSurfaceNames(index)
+            For index As Integer = 0 To toSurfaces.Count - 1
+                newSectionBasedSurfaceName = newSurfaceNames(index)
 
                 ' Elevations are sampled from the source surface, not the copy, so the copy
                 ' matches the source along each sample line. The result is flat x,y,z triples,
                 ' e.g. 30 values give 10 vertices.
-                elevationPoints = m_editor.PolylineManager.Generate3dCoordinates(sectionBasedSurfaces(index), position1, position2, sampleLine.Name)
+                elevationPoints = m_editor.PolylineManager.Generate3dCoordinates(fromSurfaces(index), position1, position2, sampleLine.Name)
 
-                p3dPoints = m_editor.PolylineManager.Create3dPolyline(breaklineMessage, elevationPoints, "")
+                breaklinePolyline = m_editor.PolylineManager.Create3dPolyline(newSectionBasedSurfaceName, elevationPoints, "")
                 ' When no polyline is produced, this surface gets no breakline at this station
                 ' only.
-                If Not p3dPoints Is Nothing Then
-                    breaklinesMessage = FormatSectionBasedBreaklineName(stationText2, breaklineMessage)
-                    vertexCount1 = CInt(elevationPoints.Length / 3)
-                    surfaceBreakline = m_editor.SurfaceBreaklineManager.AddSurfaceBreakline(sourceTinSurfaces2(index), breaklinesMessage, p3dPoints, False)
+                If Not breaklinePolyline Is Nothing Then
+                    breaklineName = FormatSectionBasedBreaklineName(stationName, newSectionBasedSurfaceName)
+                    vertexCount = CInt(elevationPoints.Length / 3)
+                    surfaceBreakline = m_editor.SurfaceBreaklineManager.AddSurfaceBreakline(toSurfaces(index), breaklineName, breaklinePolyline, False)
                 End If
             Next
             For Each section As AeccSection In sampleLine.Sections
@@ -260,19 +260,19 @@ Public Class OperationMakeSectionSurfaces
                         ' sources also lend their style and are then deleted.
                         Dim isSectionBasedSurface As Boolean = UtilitySectionSurface.IsSectionBasedSurfaceName(section.Surface.Name)
                         If isSectionBasedSurface = True Then
-                            originalSurfaceName = FindOriginalSurfaceName(section.Surface.Name, sectionBasedSurfaceNames2)
-                        ElseIf sectionBasedSurfaceNames2.Contains(section.Surface.Name) = True Then
+                            originalSurfaceName = FindOriginalSurfaceName(section.Surface.Name, fromSurfaceNames)
+                        ElseIf fromSurfaceNames.Contains(section.Surface.Name) = True Then
                             originalSurfaceName = section.Surface.Name
                         Else
                             ' no section based surface created for this section, skip it
                         End If
                         If originalSurfaceName.Length > 0 Then
-                            breaklineMessage = FormatSectionBasedSurfaceName(originalSurfaceName)
+                            newSectionBasedSurfaceName = FormatSectionBasedSurfaceName(originalSurfaceName)
                             ' Only the first section found sets a copy's style. Later sections do
                             ' not overwrite it.
-                            If surfaceStyles.ContainsKey(breaklineMessage) = True Then
-                                If surfaceStyles(breaklineMessage) Is Nothing Then
-                                    surfaceStyles(breaklineMessage) = section.Style
+                            If sectionStyles.ContainsKey(newSectionBasedSurfaceName) = True Then
+                                If sectionStyles(newSectionBasedSurfaceName) Is Nothing Then
+                                    sectionStyles(newSectionBasedSurfaceName) = section.Style
                                 End If
                             End If
                             If isSectionBasedSurface = False Then
@@ -294,47 +294,47 @@ Public Class OperationMakeSectionSurfaces
                 ' An entry whose surface cannot be read is kept.
                 surface = Nothing
             End Try
-            If (surface IsNot Nothing) AndAlso sectionBasedSurfaceNames2.Contains(surface.Name) = True Then
+            If (surface IsNot Nothing) AndAlso fromSurfaceNames.Contains(surface.Name) = True Then
                 sampleLineGroup.SampledSurfaces.Remove(index)
             End If
         Next index
         ' Last-resort section style when neither the given names nor an existing section supplied
         ' one.
-        Dim sectionstyle2 As AeccSectionStyle = Me.m_editor.SectionStyles.Item(0)
-        Dim sectionstyle3 As AeccSectionStyle = Nothing
+        Dim defaultSectionStyle As AeccSectionStyle = Me.m_editor.SectionStyles.Item(0)
+        Dim sectionStyle As AeccSectionStyle = Nothing
         Dim samplesurface As AeccSampledSurface = Nothing
-        For index As Integer = 0 To sourceTinSurfaces2.Count - 1
-            tinSurface2 = sourceTinSurfaces2(index)
+        For index As Integer = 0 To toSurfaces.Count - 1
+            tinSurface2 = toSurfaces(index)
             Try
 
                 ' Section styles are looked up by the source's name, since
-                ' sectionBasedSurfaceNames2 holds source names.
-                Dim index2 = m_surfaceNames.IndexOf(sectionBasedSurfaceNames2(index))
-                If Not m_sectionstyleNames Is Nothing AndAlso index2 >= 0 AndAlso index2 < m_sectionstyleNames.Count AndAlso Not m_sectionstyleNames(index2) = "" Then
-                    sectionstyle3 = Me.m_editor.SectionStyles.Item(m_sectionstyleNames(index2))
+                ' fromSurfaceNames holds source names.
+                Dim styleIndex = m_surfaceNames.IndexOf(fromSurfaceNames(index))
+                If Not m_sectionstyleNames Is Nothing AndAlso styleIndex >= 0 AndAlso styleIndex < m_sectionstyleNames.Count AndAlso Not m_sectionstyleNames(styleIndex) = "" Then
+                    sectionStyle = Me.m_editor.SectionStyles.Item(m_sectionstyleNames(styleIndex))
                 Else
-                    If surfaceStyles.ContainsKey(tinSurface2.Name) = True Then
-                        sectionstyle3 = surfaceStyles(tinSurface2.Name)
+                    If sectionStyles.ContainsKey(tinSurface2.Name) = True Then
+                        sectionStyle = sectionStyles(tinSurface2.Name)
                     End If
                 End If
 
             Catch ex As Exception
-                sectionstyle3 = surfaceStyles(tinSurface2.Name)
+                sectionStyle = sectionStyles(tinSurface2.Name)
             End Try
 
-            If sectionstyle3 Is Nothing Then
-                sectionstyle3 = sectionstyle2
+            If sectionStyle Is Nothing Then
+                sectionStyle = defaultSectionStyle
             End If
             ' The copies take the place of the removed sources and are marked for sampling before
             ' sections are created.
-            samplesurface = sampleLineGroup.SampledSurfaces.Add(CType(tinSurface2, AeccSurface), sectionstyle3)
+            samplesurface = sampleLineGroup.SampledSurfaces.Add(CType(tinSurface2, AeccSurface), sectionStyle)
             samplesurface.Sample = True
         Next index
         ProgressMessage(True, "updating boundaries")
         ' Boundaries are refreshed before sections are built so the sections use the updated
         ' copies.
-        For Each sampleSurface1 As AeccTinSurface In sourceTinSurfaces2
-            Me.m_editor.SurfaceBoundaryManager.UpdateSurfaceBoundary(sampleSurface1, True)
+        For Each toSurface As AeccTinSurface In toSurfaces
+            Me.m_editor.SurfaceBoundaryManager.UpdateSurfaceBoundary(toSurface, True)
         Next
         ProgressMessage(True, "creating sections")
         sampleLineGroup.CreateSectionsAtSampleLines()

@@ -57,7 +57,7 @@ Public Class OperationCopySurface
             surfaceCreateData = New aeccdb.AeccTinCreationData
             stationName = Nothing
             Dim sectionSurface As String = Nothing
-            Dim correctedValue As String = Nothing
+            Dim breaklineName As String = Nothing
 
             'Determine the name the section based TINsurface
             sectionSurface = UtilitySectionSurface.FormatSectionBasedSurfaceName(m_editOption.DestinationSurface)
@@ -126,10 +126,10 @@ Public Class OperationCopySurface
                 ' A sample line for which no polyline is created gets no breakline, and
                 ' nothing is logged for it.
                 If Not default3dPolyline Is Nothing Then
-                    correctedValue = UtilitySectionSurface.FormatSectionBasedBreaklineName(stationName, sectionSurface)
+                    breaklineName = UtilitySectionSurface.FormatSectionBasedBreaklineName(stationName, sectionSurface)
                     counter = counter + 1
                     default3dPointsLength = CInt(default3dPoints.Length / 3)
-                    newBreakline = m_editor.SurfaceBreaklineManager.AddSurfaceBreakline(destinationSurface, correctedValue, default3dPolyline, False)
+                    newBreakline = m_editor.SurfaceBreaklineManager.AddSurfaceBreakline(destinationSurface, breaklineName, default3dPolyline, False)
                 End If
             Next
             m_editor.PerformanceTracker.CheckTimer("OperationCopySurface.Execute - Adding new breaklines and deleting old sections")

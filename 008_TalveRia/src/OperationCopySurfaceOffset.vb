@@ -690,7 +690,7 @@ Public Class OperationCopySurfaceOffset
             Dim sampledSurface As AeccSampledSurface
             Dim sampleLineGroup As AeccSampleLineGroup
             Dim sampleLines As AeccSampleLines
-            Dim surfaceUpdateLogPath As String
+            Dim breaklineName As String
             Dim destinationSurfaceName As String
             Dim surfaceStyle As AeccSectionStyle
             Dim sampleLine As AeccSampleLine
@@ -707,7 +707,7 @@ Public Class OperationCopySurfaceOffset
 
             sNStationName = Nothing
             destinationSurfaceName = Nothing
-            surfaceUpdateLogPath = Nothing
+            breaklineName = Nothing
             destinationSurfaceName = m_destinationSurface.Name
             m_currentSurfaceStyle = m_sourceSurface.Style
 
@@ -798,7 +798,7 @@ Public Class OperationCopySurfaceOffset
 
                 ' This description is the key RemoveBreakline matches on, so the add and remove
                 ' paths must use the same string.
-                surfaceUpdateLogPath = UtilitySectionSurface.FormatSectionBasedBreaklineName(sNStationName, destinationSurfaceName)
+                breaklineName = UtilitySectionSurface.FormatSectionBasedBreaklineName(sNStationName, destinationSurfaceName)
 
                 Dim bBreaklineExists As Boolean = False
 
@@ -811,16 +811,16 @@ Public Class OperationCopySurfaceOffset
                 If Not bBreaklineExists Then
                     polyline = m_editor.PolylineManager.Create3dPolyline(destinationSurfaceName, dPointArrayAll, "")
                     If Not polyline Is Nothing Then
-                        breakline = m_editor.SurfaceBreaklineManager.AddSurfaceBreakline(m_destinationSurface, surfaceUpdateLogPath, polyline, False)
+                        breakline = m_editor.SurfaceBreaklineManager.AddSurfaceBreakline(m_destinationSurface, breaklineName, polyline, False)
                     End If
                 ElseIf Not dPointArrayAll Is Nothing Then
                     ' The old breakline for this station is removed before the new one is added,
                     ' so each station keeps one breakline. The rebuild is deferred until after the
                     ' loop.
-                    Me.RemoveBreakline(surfaceUpdateLogPath, False)
+                    Me.RemoveBreakline(breaklineName, False)
                     polyline = m_editor.PolylineManager.Create3dPolyline(destinationSurfaceName, dPointArrayAll, "")
                     If Not polyline Is Nothing Then
-                        breakline = m_editor.SurfaceBreaklineManager.AddSurfaceBreakline(m_destinationSurface, surfaceUpdateLogPath, polyline, False)
+                        breakline = m_editor.SurfaceBreaklineManager.AddSurfaceBreakline(m_destinationSurface, breaklineName, polyline, False)
                     End If
                 End If
 

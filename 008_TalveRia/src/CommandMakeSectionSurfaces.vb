@@ -75,10 +75,10 @@ Public Module CommandMakeSectionSurfaces
             ' The operation runs only when Initialize returns True. The rebuild below finds
             ' surfaces by the "-Section Based" text passed here, so change both together.
             If op_ss.Initialize(Nothing, bc_alignment, str_prefix, "-Section Based", Nothing, Nothing, Nothing, "", "") Then se.OperationManager.PerformOperation(op_ss)
-            For Each bcsl As AeccSurface In se.Surfaces
+            For Each surf As AeccSurface In se.Surfaces
                 ' Matching ignores case and takes every surface whose name contains the text,
                 ' including ones made before this run.
-                If bcsl.Name.ToLower.Contains("-section based") Then bcsl.Rebuild()
+                If surf.Name.ToLower.Contains("-section based") Then surf.Rebuild()
             Next
         Catch ex As System.Exception
             Main.ShowMessageOKError("Creating section surfaces failed: " & ex.Message, Nothing)

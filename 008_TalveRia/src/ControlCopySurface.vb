@@ -782,7 +782,7 @@ Public Class ControlCopySurface
             End If
 
             Dim doc As Autodesk.AutoCAD.ApplicationServices.Document = Nothing
-            Dim ado As Autodesk.AutoCAD.DatabaseServices.Database = Nothing
+            Dim acCurDb As Autodesk.AutoCAD.DatabaseServices.Database = Nothing
             Dim acTran As Transaction = Nothing
             Dim acDocLock As Autodesk.AutoCAD.ApplicationServices.DocumentLock = Nothing
             Dim acBlkTbl As BlockTable = Nothing
@@ -792,10 +792,10 @@ Public Class ControlCopySurface
                 acDocLock = doc.LockDocument()
 
                 Using acDocLock
-                    ado = doc.Database
-                        acTran = ado.TransactionManager.StartTransaction()
+                    acCurDb = doc.Database
+                        acTran = acCurDb.TransactionManager.StartTransaction()
                         Using acTran
-                            acBlkTbl = CType(acTran.GetObject(ado.BlockTableId, OpenMode.ForRead), BlockTable)
+                            acBlkTbl = CType(acTran.GetObject(acCurDb.BlockTableId, OpenMode.ForRead), BlockTable)
                             acBlkTblRec = CType(acTran.GetObject(acBlkTbl.Item(BlockTableRecord.ModelSpace),
                                                         OpenMode.ForRead), BlockTableRecord)
 

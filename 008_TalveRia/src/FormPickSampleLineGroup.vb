@@ -44,14 +44,14 @@ Public Class FormPickSampleLineGroup
 
     Public Sub LoadSLG()
 
-        Dim align As String = ""
-        Dim align2 As String = ""
+        Dim defaultSLG As String = ""
+        Dim defaultSVG As String = ""
 
         Text = "Alignment - " & m_parent.ComboBoxAlignment.Text
 
         ' Each entry is a sample line group name, optionally followed by its section view group
         ' names, separated by line feeds.
-        m_slgList = m_parent.Editor.SectionManager.GetSampleLineGroups(m_parent.ComboBoxAlignment.Text, align, align2)
+        m_slgList = m_parent.Editor.SectionManager.GetSampleLineGroups(m_parent.ComboBoxAlignment.Text, defaultSLG, defaultSVG)
 
         Dim sourceSlg As String = m_parent.Editor.SectionManager.CurrentSectionSurfaceInfo.SampleLineGroupName
 

@@ -1309,8 +1309,7 @@ Partial Public Class FormEditSectionSurfaces
                 retVal = False
                 Exit For
             End If
-            Dim sdp As StationData = m_editor.ImportData(sta)
-            For Each spt As StationDataPoint In sdp.StationDataPoints
+            For Each spt As StationDataPoint In m_editor.ImportData(sta).StationDataPoints
                 If spt.SurfaceName <> surfaceName Then
                     ShowMessageOkError("More than one surface name was found in the file, the import data must contain only one surface.", Nothing)
                     retVal = False

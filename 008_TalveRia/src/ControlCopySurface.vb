@@ -309,7 +309,7 @@ Public Class ControlCopySurface
             ' names must match the surface collection exactly.
             m_sourceSurface = CType(m_allSurfaces.Item(m_parent.cbSourceSurface.Text), AeccTinSurface)
             m_destinationSurface = CType(m_allSurfaces.Item(m_parent.cbDestinationSurface.Text), AeccTinSurface)
-            m_surfaceStyle = CType(m_allSurfaces.Item(m_parent.cbDestinationSurface.Text), AeccSurface).Style
+            m_surfaceStyle = m_allSurfaces.Item(m_parent.cbDestinationSurface.Text).Style
 
             Try
                 Dim sampledSurface As AeccSampledSurface
@@ -318,7 +318,7 @@ Public Class ControlCopySurface
                 ' destination. If no name matches, m_sectionStyle keeps its previous value.
                 For i = 0 To m_sampleLineGroup.SampledSurfaces.Count - 1
 
-                    sampledSurface = CType(m_sampleLineGroup.SampledSurfaces.Item(i), AeccSampledSurface)
+                    sampledSurface = m_sampleLineGroup.SampledSurfaces.Item(i)
 
                     If sampledSurface.Surface.Name = m_parent.cbDestinationSurface.Text Then
                         m_sectionStyle = sampledSurface.SectionStyle

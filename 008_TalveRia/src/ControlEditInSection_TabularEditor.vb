@@ -532,8 +532,8 @@ Public Class ControlEditInSection_TabularEditor
             Dim bindingList As BindingList(Of StationOffsetVertex) = DirectCast(DataGridViewVertices.DataSource, BindingList(Of StationOffsetVertex))
             ' 1. first off find the X and Y values from the offset and elevation
             With _sectionviewEnt
-                .FindXYAtOffsetAndElevation(CDbl(bindingList(rowindex).Offset),
-                                            CDbl(bindingList(rowindex).Elevation),
+                .FindXYAtOffsetAndElevation(bindingList(rowindex).Offset,
+                                            bindingList(rowindex).Elevation,
                                             _xyList(rowindex).X,
                                             _xyList(rowindex).Y)
             End With

@@ -46,7 +46,7 @@ Public Class OperationExportSurfaceData
                                     ' relative to the current section's alignment, into
                                     ' startstationN and offset.
                                     CType(
-                                    CType(m_editor.SectionManager.CurrentSectionSurfaceInfo, SectionSurfaceInfo).Alignment, Autodesk.AECC.Interop.Land.IAeccAlignment).StationOffset(vertex.Position.X, vertex.Position.Y, startstationN, offset)
+                                    m_editor.SectionManager.CurrentSectionSurfaceInfo.Alignment, Autodesk.AECC.Interop.Land.IAeccAlignment).StationOffset(vertex.Position.X, vertex.Position.Y, startstationN, offset)
                                     ' The elevation is sampled from the surface at the vertex XY,
                                     ' not taken from the vertex Z.
                                     ele = CType(tinSurface, Autodesk.AECC.Interop.Land.IAeccTinSurface).FindElevationAtXY(vertex.Position.X, vertex.Position.Y) '找到所对应的高程

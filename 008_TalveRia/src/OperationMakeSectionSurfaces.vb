@@ -327,7 +327,7 @@ Public Class OperationMakeSectionSurfaces
             End If
             ' The copies take the place of the removed sources and are marked for sampling before
             ' sections are created.
-            samplesurface = sampleLineGroup.SampledSurfaces.Add(CType(tinSurface2, AeccSurface), sectionStyle)
+            samplesurface = sampleLineGroup.SampledSurfaces.Add(tinSurface2, sectionStyle)
             samplesurface.Sample = True
         Next index
         ProgressMessage(True, "updating boundaries")

@@ -58,8 +58,7 @@ Public Class OperationExportSurfaceData
                                     ' An existing station gets the point appended, so each station
                                     ' keeps the points from every surface.
                                     If StationDataDics.ContainsKey(corstation) Then
-                                        Dim rs1 As StationData = StationDataDics(corstation)
-                                        rs1.StationDataPoints.Add(point_Station)
+                                        StationDataDics(corstation).StationDataPoints.Add(point_Station)
                                     Else
                                         stationData = New StationData
                                         stationData.Station = corstation

@@ -255,7 +255,7 @@ Public Class CreateXSsurfaces
                             Dim SLG As SampleLineGroup = SLG_ID.GetObject(OpenMode.ForRead)
                             SLG_Names &= If(SLG_Names.Equals(""), "", "*") + SLG.Name
                             For Each SSource As SectionSource In SLG.GetSectionSources
-                                If SSource.SourceType = CType(0, SectionSourceType) Then
+                                If SSource.SourceType = SectionSourceType.TinSurface Then
                                     If SSource.IsSampled = True Then 'only sampled sources for now
                                         Dim SectionStyle As SectionStyle = SSource.StyleId.GetObject(OpenMode.ForRead)
                                         Dim TinSurface As TinSurface = SSource.SourceId.GetObject(OpenMode.ForRead)
@@ -772,7 +772,7 @@ Public Class CreateXSsurfaces
                     Dim ObjectIdOfSxbSurface As ObjectId = TinSurface.Create(txtPrefix.Text & vDBOTempSurfaceTin.Name & txtSuffix.Text, vDBOTempSurfaceTin.StyleId)
                     Dim vDBOTempSurface As Autodesk.Civil.DatabaseServices.Surface = ObjectIdOfSxbSurface.GetObject(OpenMode.ForWrite)
                     vDBOTempSurface.SetPropertiesFrom(vDBOTempSurfaceTin)
-                    vDBOTempSurface.Layer = vDoc.Settings.DrawingSettings.ObjectLayerSettings.GetObjectLayerSetting(CType(49, SettingsObjectLayerType)).LayerName
+                    vDBOTempSurface.Layer = vDoc.Settings.DrawingSettings.ObjectLayerSettings.GetObjectLayerSetting(SettingsObjectLayerType.TinSurface).LayerName
                     vDBOTempSurface.Description = SectionBasedDescription.Replace("?*", vDBOTempSurfaceTin.Name)
 
                     ' update mapping of surfaces
@@ -792,7 +792,7 @@ Public Class CreateXSsurfaces
                         vDBOTempSurface.BuildOptions.UseMaximumAngle = vDBOTempSurfaceTin.BuildOptions.UseMaximumAngle
                         vDBOTempSurface.BuildOptions.UseMaximumTriangleLength = vDBOTempSurfaceTin.BuildOptions.UseMaximumTriangleLength
                     End If
-                    vDBOTempSurface.BuildOptions.CrossingBreaklinesElevationOption = CType(3, CrossingBreaklinesElevationType)
+                    vDBOTempSurface.BuildOptions.CrossingBreaklinesElevationOption = CrossingBreaklinesElevationType.UseAverage
                     vDBOTempSurface.BuildOptions.CopyDeletedDependentObjects = True
                 Next
 
@@ -805,7 +805,7 @@ Public Class CreateXSsurfaces
                         ' Load the sections of all surface sources
                         Dim SampleSourceSections As New Dictionary(Of String, ObjectIdCollection)
                         For Each vSectionSource As SectionSource In SLG.GetSectionSources
-                            If vSectionSource.SourceType = CType(0, SectionSourceType) Then
+                            If vSectionSource.SourceType = SectionSourceType.TinSurface Then
                                 VItemOID = vSectionSource.SourceId
                                 Dim vDBOSectionSourceTinSurface As TinSurface = VItemOID.GetObject(OpenMode.ForRead)
                                 If Surfaces_TinNames.Contains(vDBOSectionSourceTinSurface.Name) Then
@@ -839,7 +839,7 @@ Public Class CreateXSsurfaces
                         Next
 
                         For Each vSectionSource As SectionSource In SLG.GetSectionSources
-                            If vSectionSource.SourceType = CType(0, SectionSourceType) Then
+                            If vSectionSource.SourceType = SectionSourceType.TinSurface Then
                                 VItemOID = vSectionSource.SourceId
                                 Dim vDBOSectionSourceTinSurface As TinSurface = VItemOID.GetObject(OpenMode.ForRead)
                                 Surfaces_TinNames.Contains(vDBOSectionSourceTinSurface.Name)

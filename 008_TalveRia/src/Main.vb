@@ -338,9 +338,9 @@ Public Module Main
         End If
         Using resBuff As New ResultBuffer()
             ' Add an application name
-            resBuff.Add(New TypedValue(1001, xData_AppName))
+            resBuff.Add(New TypedValue(DxfCode.ExtendedDataRegAppName, xData_AppName))
             ' Value
-            resBuff.Add(New TypedValue(1000, xData_Value))
+            resBuff.Add(New TypedValue(DxfCode.ExtendedDataAsciiString, xData_Value))
 
             Dim selEntity As Entity = CType(objTrans.GetObject(entityObjectId, OpenMode.ForWrite), Entity)
             selEntity.XData = resBuff

@@ -210,8 +210,7 @@ Inherits ManagerBase
     Private Function CountEntitiesOnLayer(ByVal name As String) As Integer
         Try
             Dim tvs(0) As Autodesk.AutoCAD.DatabaseServices.TypedValue
-            ' DXF group code 8 filters on layer name.
-            tvs(0) = New TypedValue(8, name)
+            tvs(0) = New TypedValue(DxfCode.LayerName, name)
             Dim selectionFilter As New Autodesk.AutoCAD.EditorInput.SelectionFilter(tvs)
             Dim promptSelectionResult As Autodesk.AutoCAD.EditorInput.PromptSelectionResult = Main.DocumentEditor.SelectAll(selectionFilter)
             'Check the status of the PromptSelectionResult object

@@ -174,9 +174,9 @@ Public Class SnapControl
             End If
 
             ReDim acSelFilterVals(1)
-            acSelFilterVals(0) = New acDb.TypedValue(1001, regAppName)
-            ' 1070 is a 16-bit integer; the tag is the application name followed by the value 1.
-            acSelFilterVals(1) = New acDb.TypedValue(1070, 1)
+            acSelFilterVals(0) = New acDb.TypedValue(acDb.DxfCode.ExtendedDataRegAppName, regAppName)
+            ' The tag is the application name followed by the 16-bit integer 1.
+            acSelFilterVals(1) = New acDb.TypedValue(acDb.DxfCode.ExtendedDataInteger16, 1)
 
             Using xdb As New acDb.ResultBuffer(acSelFilterVals)
 
@@ -248,7 +248,7 @@ Public Class SnapControl
         Using acTrans As acDb.Transaction = acDoc.TransactionManager.StartTransaction()
 
             ReDim acSelFilterVals(0)
-            acSelFilterVals(0) = New acDb.TypedValue(1001, regAppName)
+            acSelFilterVals(0) = New acDb.TypedValue(acDb.DxfCode.ExtendedDataRegAppName, regAppName)
 
 
             Using xdb As New acDb.ResultBuffer(acSelFilterVals)

@@ -209,7 +209,7 @@ Public Class ManagerSurfaceBoundary
 
 		Try
 			' The boundary is named after the surface.
-			surface.Boundaries.Add(entity, surface.Name, CType(4, Autodesk.AECC.Interop.Land.AeccBoundaryType), True, 1.0)
+			surface.Boundaries.Add(entity, surface.Name, Autodesk.AECC.Interop.Land.AeccBoundaryType.aeccBoundaryDataClip, True, 1.0)
 			boundaryAdded = True
 		Catch ex As Exception
 			m_editor.EventMessageLogger.LogMessage(CType(3, AeccEventMessageType), "ManagerSurfaceBoundary.AddSurfaceBoundary", "Unable to add the boundary of surface '" & surface.Name & "' - Reason: " & ex.Message)
@@ -227,11 +227,11 @@ Public Class ManagerSurfaceBoundary
 
 		Try
 			If surface.Boundaries.Count = 1 Then
-				surface.Boundaries.Remove(0, CType(3, Autodesk.AECC.Interop.Land.AeccDeleteDefinitionFromType))
+				surface.Boundaries.Remove(0, Autodesk.AECC.Interop.Land.AeccDeleteDefinitionFromType.aeccDeleteDefinitionFromBoth)
 			ElseIf surface.Boundaries.Count > 1 Then
 				For i As Integer = surface.Boundaries.Count - 1 To 0 Step -1
 					If surface.Boundaries.Item(i).Name = surface.Name Then
-						surface.Boundaries.Remove(i, CType(3, Autodesk.AECC.Interop.Land.AeccDeleteDefinitionFromType))
+						surface.Boundaries.Remove(i, Autodesk.AECC.Interop.Land.AeccDeleteDefinitionFromType.aeccDeleteDefinitionFromBoth)
 					End If
 				Next
 			End If

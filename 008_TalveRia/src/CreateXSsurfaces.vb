@@ -563,7 +563,6 @@ Public Class CreateXSsurfaces
     End Sub
 
     Private Sub tmsChooseSurfaceStyle_Click(ByVal sender As Object, ByVal e As EventArgs)
-        Dim SenderName As String = CType(sender, System.Windows.Forms.ToolStripItem).Name
         Dim SelectedStyle As String
         If SelectedIndexOfSurfaces >= 0 Then
             If SelectedIndexOfSurfaces < clbSurfaces.Items.Count Then
@@ -579,7 +578,6 @@ Public Class CreateXSsurfaces
     End Sub
 
     Private Sub tmsChooseSectionStyle_Click(ByVal sender As Object, ByVal e As EventArgs)
-        Dim SenderName As String = CType(sender, System.Windows.Forms.ToolStripItem).Name
         Dim SelectedStyle As String
         If SelectedIndexOfSurfaces >= 0 Then
             If SelectedIndexOfSurfaces < clbSurfaces.Items.Count Then

@@ -151,11 +151,11 @@ Public Class CreateXSsurfaces
     Private Sub btnAlign_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAlign.Click
         ' Static flag blocks re-entry, since DoEvents lets further clicks through while the prompt
         ' waits.
-        Static DoIt As Boolean = False
-        If DoIt = True Then
+        Static Busy As Boolean = False
+        If Busy = True Then
             Return
         End If
-        DoIt = True
+        Busy = True
         ' Disable the form buttons and allow other processing
         gbAlignment.Enabled = False
         gbName.Enabled = False
@@ -214,7 +214,7 @@ Public Class CreateXSsurfaces
         gbSelect.Enabled = True
         Opacity = 1
         System.Windows.Forms.Application.DoEvents()
-        DoIt = False
+        Busy = False
     End Sub
 
     Private Sub CreateXSsurfaces_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
@@ -462,11 +462,11 @@ Public Class CreateXSsurfaces
         End If
 
         ' Checked after validation so a rejected click does not leave the flag set.
-        Static DoIt As Boolean = False
-        If DoIt = True Then
+        Static Busy As Boolean = False
+        If Busy = True Then
             Return
         End If
-        DoIt = True
+        Busy = True
         ' Disable the form buttons and allow other processing
         gbAlignment.Enabled = False
         gbName.Enabled = False
@@ -501,7 +501,7 @@ Public Class CreateXSsurfaces
         Opacity = 1
         Me.Refresh()
 
-        DoIt = False
+        Busy = False
 
         ' refresh form lists
         ProcessingDone = True

@@ -218,7 +218,7 @@ Public Class ManagerPolyline
             polyline2d.Plinegen = True
             Dim color As AcadAcCmColor = Nothing
             Dim linety As String = ""
-            Dim layer2 As String = ""
+            Dim styleLayer As String = ""
             Dim surfacename = ""
             ' The section is matched by its name containing the surface name, and the first match
             ' wins. If none matches, color stays Nothing and linetype stays empty, and both go to
@@ -230,13 +230,13 @@ Public Class ManagerPolyline
                     If (section.Name.Contains(surfacename)) Then
                         Dim style As AeccSectionStyle = section.Style
                         color = style.SegmentDisplayStyleSection.TrueColor
-                        layer2 = style.SegmentDisplayStyleSection.Layer
+                        styleLayer = style.SegmentDisplayStyleSection.Layer
                         ' A ByLayer color is resolved to the style layer's actual color, so the
                         ' new layer gets a concrete color.
                         If (color.ColorMethod = AcColorMethod.acColorMethodByLayer) Then
-                            color = m_editor.Document.Layers.Item(layer2).TrueColor
+                            color = m_editor.Document.Layers.Item(styleLayer).TrueColor
                         End If
-                        linety = m_editor.Document.Layers.Item(layer2).Linetype
+                        linety = m_editor.Document.Layers.Item(styleLayer).Linetype
                         Exit For
                     End If
                 Next

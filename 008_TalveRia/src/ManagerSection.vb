@@ -121,9 +121,7 @@ Partial Public Class ManagerSection
                     m_Polylines.Add(SSN & "|" & CurrentSSI, polyline2d)
 
                     For Each lp As Polyline In m_seiCol.GetSection(CurrentSSI()).AvailablePlines().ToList()
-                        Dim myIndex As Integer = m_seiCol.GetSection(CurrentSSI()).AvailablePlines().IndexOf(lp)
-                        Dim pl As Polyline = polyline2d_tmp
-                        If lp Is pl Then
+                        If lp Is polyline2d_tmp Then
                             m_seiCol.GetSection(CurrentSSI()).AvailablePlines().Remove(lp)
                             m_seiCol.GetSection(CurrentSSI()).AvailablePlines().Add(polyline2d)
                             If Not m_seiCol.GetSection(CurrentSSI()).ModifiedPlines().Contains(polyline2d.Layer) Then

@@ -228,7 +228,8 @@ Public Module Main
         Catch ex As Exception
             ' The message is lower-cased first, so the three words match in any case and the
             ' connection hint is shown.
-            If ex.Message.ToLowerInvariant().Contains("cannot") AndAlso ex.Message.ToLowerInvariant().Contains("create") AndAlso ex.Message.ToLowerInvariant().Contains("activex") Then
+            Dim lowerMessage As String = ex.Message.ToLowerInvariant()
+            If lowerMessage.Contains("cannot") AndAlso lowerMessage.Contains("create") AndAlso lowerMessage.Contains("activex") Then
                 ShowMessageOkError("Cannot connect to Civil 3D, close all copies of Civil 3D and AutoCAD and start a single Civil 3D.")
             Else
                 ShowMessageOkError(ex.Message)

@@ -161,28 +161,24 @@ Namespace PribeNia_Civil_3D_Utilities_2015
             Using trx As Transaction = ThisNetDoc.Database.TransactionManager.StartTransaction
                 ' Any failure while reading survey points is passed on to the caller, and the
                 ' drawing-point pass below does not run.
-                Try
-                    ' This is the Civil 3D survey project object
-                    oAeccSurveyDoc = oAeccSurveyApp.ActiveDocument
-                    oAeccSurveyDatabase = oAeccSurveyApp.ActiveDocument.Database
+                ' This is the Civil 3D survey project object
+                oAeccSurveyDoc = oAeccSurveyApp.ActiveDocument
+                oAeccSurveyDatabase = oAeccSurveyApp.ActiveDocument.Database
 
-                    If Not oAeccSurveyDatabase.CurrentProject Is Nothing Then
-                        Dim oAeccSurveyProject As Autodesk.AECC.Interop.Survey.AeccSurveyProject = oAeccSurveyDatabase.CurrentProject
+                If Not oAeccSurveyDatabase.CurrentProject Is Nothing Then
+                    Dim oAeccSurveyProject As Autodesk.AECC.Interop.Survey.AeccSurveyProject = oAeccSurveyDatabase.CurrentProject
 
-                        Dim oPointNumbers() As Integer = oAeccSurveyProject.GetPointNumbers 'Returns the survey point numbers.
+                    Dim oPointNumbers() As Integer = oAeccSurveyProject.GetPointNumbers 'Returns the survey point numbers.
 
-                        ' Walk the point array... In this case we're adding the ID of the Survey Point Object, but points have many other properties
-                        ' such as Name, Location, Number, Description, and much more.
-                        For i As Integer = 0 To oPointNumbers.GetUpperBound(0)
-                            Dim oAeccSurveyPoint As Autodesk.AECC.Interop.Survey.AeccSurveyPoint = oAeccSurveyProject.GetPointByNumber(oPointNumbers(i))
-                            ' This stores each point's ID, found by looking the point up by its
-                            ' number.
-                            PointNums.Add(oAeccSurveyPoint.ID)
-                        Next
-                    End If
-                Catch
-                    Throw
-                End Try
+                    ' Walk the point array... In this case we're adding the ID of the Survey Point Object, but points have many other properties
+                    ' such as Name, Location, Number, Description, and much more.
+                    For i As Integer = 0 To oPointNumbers.GetUpperBound(0)
+                        Dim oAeccSurveyPoint As Autodesk.AECC.Interop.Survey.AeccSurveyPoint = oAeccSurveyProject.GetPointByNumber(oPointNumbers(i))
+                        ' This stores each point's ID, found by looking the point up by its
+                        ' number.
+                        PointNums.Add(oAeccSurveyPoint.ID)
+                    Next
+                End If
 
 
                 oAeccLandDoc = oAeccLandApp.ActiveDocument

@@ -83,7 +83,6 @@ Public Class OperationCopySurfaceOffset
     Private m_surface As AeccSurface
     Private m_align As AeccAlignment
     Private m_breaklineSource As Acad3DPolyline
-    Private m_checkSampleLine As AeccSampleLine = Nothing
 
     ''' <summary>
     ''' True means the side is bounded by a distance offset rather than a survey figure.
@@ -520,13 +519,17 @@ Public Class OperationCopySurfaceOffset
     End Function
 
     '***********************************************************************
-    Protected Overrides Function IsExistingBreakline() As Boolean
+    Protected Overloads Overrides Function IsExistingBreakline() As Boolean
+        Return IsExistingBreakline(m_ssInfo.SampleLine)
+    End Function
+
+    Private Overloads Function IsExistingBreakline(ByVal sampleLine As AeccSampleLine) As Boolean
         ' True only when the destination has a breakline whose description yields the station of
-        ' the sample line being checked (m_checkSampleLine when set, else m_ssInfo.SampleLine) and
-        ' whose first entity is a 3D polyline. With no breaklines the answer is False.
+        ' sampleLine and whose first entity is a 3D polyline. With no breaklines the answer is
+        ' False.
         Dim bIsSectionBreakline As Boolean = False
 
-        m_stationName = UtilitySectionSurface.FormatStationName(If(m_checkSampleLine Is Nothing, m_ssInfo.SampleLine.Station, m_checkSampleLine.Station))
+        m_stationName = UtilitySectionSurface.FormatStationName(sampleLine.Station)
         ' This parse runs outside the Try, so a station name that does not parse as a Double under
         ' the current culture throws to the caller.
         m_stationNumber = Double.Parse(m_stationName)
@@ -802,12 +805,7 @@ Public Class OperationCopySurfaceOffset
 
                 Dim bBreaklineExists As Boolean = False
 
-                m_checkSampleLine = sampleLine
-                Try
-                    bBreaklineExists = Me.IsExistingBreakline
-                Finally
-                    m_checkSampleLine = Nothing
-                End Try
+                bBreaklineExists = Me.IsExistingBreakline(sampleLine)
                 If Not bBreaklineExists Then
                     polyline = m_editor.PolylineManager.Create3dPolyline(destinationSurfaceName, dPointArrayAll, "")
                     If Not polyline Is Nothing Then

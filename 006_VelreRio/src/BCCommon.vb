@@ -118,9 +118,6 @@ Public Module BCCommon
     ''' </summary>
     Public CurbGravelsPosition() As CurbGravelPosition = NewCurbGravelsPosition()
 
-    ''' <summary>How many offsets the last BCStripping drawn uses (0 until one has run).</summary>
-    Public NumberOfStrippingOffsets As Integer = 0
-
     Private Function NewCurbGravelsPosition() As CurbGravelPosition()
         Dim positions(1) As CurbGravelPosition
         For i As Integer = 0 To 1

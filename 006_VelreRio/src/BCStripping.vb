@@ -161,8 +161,6 @@ Public Class BCStripping
         ' The count is clamped to 2..8 because every per-offset array is sized MaxNumber, and
         ' index 0 is kept for the outside point or the datum.
         NumberOffsets = Math.Max(Math.Min(NumberOffsets, MaxNumber), 2)
-        ' This count is also kept in BCCommon.NumberOfStrippingOffsets.
-        BCCommon.NumberOfStrippingOffsets = NumberOffsets
 
         For nValue As Integer = 1 To NumberOffsets
             ThisOffset(nValue) = GetParameter(ParamsDouble, "Offset" + nValue.ToString("0") + "P", OffsetDefault, 1.0, 0.99)

@@ -99,8 +99,8 @@ Public Class TabularEditor
         LoadSurfaceComboBoxes()
     End Sub
     ''' <summary>
-    ''' Lists only surface-based sections; setting index 0 needs at least one of them and fires
-    ''' SelectedIndexChanged, which loads the grid.
+    ''' Lists only surface-based sections; selecting the given surface (else index 0) needs at least
+    ''' one of them and fires SelectedIndexChanged, which loads the grid.
     ''' </summary>
     Public Sub LoadSurfaceComboBoxes()
         Dim sections As AeccDbMgd.AeccSections
@@ -115,8 +115,8 @@ Public Class TabularEditor
             End If
         Next
 
-        'select first item in combo box
-        surfaceComboBox.SelectedIndex = 0
+        'select the given surface, else the first item in combo box
+        surfaceComboBox.SelectedIndex = Math.Max(surfaceComboBox.Items.IndexOf(SurfaceName), 0)
     End Sub
     Private Sub InsertNewItem()
         Dim bindingList As BindingList(Of StationOffsetVertex) = Me.DataGridView1.DataSource
@@ -124,13 +124,17 @@ Public Class TabularEditor
         Dim offset As Double
         Dim station As Double
 
-        ' Needs a selected cell; the new row goes above the selected one.
-        Dim selectedIndex As Integer = Me.DataGridView1.SelectedCells.Item(0).RowIndex
+        ' The new row goes above the selected one; an empty table has no selected cell and gets
+        ' its first row at 0.
+        Dim selectedIndex As Integer = 0
+        If Me.DataGridView1.SelectedCells.Count > 0 Then selectedIndex = Me.DataGridView1.SelectedCells.Item(0).RowIndex
 
         ' The new row copies the selected vertex, so the polyline gets a duplicate point at the
         ' same spot until the user edits the row.
-        newItem.Elevation = bindingList.Item(selectedIndex).Elevation
-        newItem.Offset = bindingList.Item(selectedIndex).Offset
+        If bindingList.Count > 0 Then
+            newItem.Elevation = bindingList.Item(selectedIndex).Elevation
+            newItem.Offset = bindingList.Item(selectedIndex).Offset
+        End If
         ' Grid row i and polyline vertex i must stay the same point, so the row and the vertex are
         ' both inserted at selectedIndex; inserting at different indexes shifts every later edit
         ' onto the wrong vertex.
@@ -403,6 +407,8 @@ Public Class TabularEditor
         DataGridView1.AutoGenerateColumns = False
 
         DataGridView1.DataSource = _bindingList
+        ' A reload replaces the columns of the last load instead of adding three more.
+        DataGridView1.Columns.Clear()
         LoadColumnHeaders()
 
         ' Column 1 is Offset; starting there skips the read-only Number column.
@@ -523,7 +529,8 @@ Public Class TabularEditor
         End If
     End Sub
     Private Sub surfaceComboBox_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles surfaceComboBox.SelectedIndexChanged
-        ' Any surface change rebuilds the whole table from the breakline.
+        ' Any surface change rebuilds the whole table from the chosen surface's breakline.
+        SurfaceName = surfaceComboBox.Text
         LoadDataGrid()
     End Sub
     Private Sub insertButton_Click(sender As System.Object, e As System.EventArgs) Handles insertButton.Click

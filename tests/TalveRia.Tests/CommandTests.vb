@@ -206,6 +206,35 @@ Public Class CommandTests
     End Sub
 
     <Fact>
+    Public Sub Older_tabular_editor_loads_the_chosen_surface_once_and_inserts_into_an_empty_table()
+        Using h As New Host()
+            Dim f = OpenEditor(h, FormEditSectionSurfaces.OperationTabIndex.Edit)
+            Dim t As New AcSectionSurfaceEditor.TabularEditor()
+            t.SurfaceName = "P-FG-Section Based"
+            t.Editor = f.Editor
+            t.CurrentStation = f.Editor.SectionManager.CurrentSectionSurfaceInfo.SampleLine.Station
+            t.Show()
+            Host.Pump()
+            Dim g = Host.Ctl(Of DataGridView)(t, "DataGridView1")
+            Dim cb = Host.Ctl(Of ComboBox)(t, "surfaceComboBox")
+            Assert.Equal("P-FG-Section Based", cb.Text)
+            Assert.Equal(100.6, t.StationDataPoints(0).Elevation, 6)
+            cb.Text = EGS
+            Host.Pump()
+            Assert.Equal(102.5, t.StationDataPoints(0).Elevation, 6)
+            Assert.Equal(3, g.Columns.Count)
+            Do While g.Rows.Count > 0
+                g.CurrentCell = g.Rows(g.Rows.Count - 1).Cells(1)
+                Host.Ctl(Of Button)(t, "Button2").PerformClick()
+            Loop
+            Host.Ctl(Of Button)(t, "insertButton").PerformClick()
+            Assert.Equal(1, g.Rows.Count)
+            Assert.Equal(1, CType(t.Polyline.ObjectId.GetObject(OpenMode.ForRead), Polyline).NumberOfVertices)
+            t.Close()
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Preview_delay_Set_with_an_empty_box_keeps_the_delay()
         Using d As New ProgressDlg()
             d.Show()

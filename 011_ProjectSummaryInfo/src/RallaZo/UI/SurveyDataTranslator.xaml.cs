@@ -40,6 +40,7 @@ namespace RallaZo.UI
 
         bool m_bIsDuplicatePointsChecked = false;
         bool m_bIsDuplicateFiguresChecked = false;
+        volatile bool m_bConverting = false;
         int m_iRenameOption = 0;
 
         private string m_sCurrentSDB = String.Empty;
@@ -162,7 +163,7 @@ namespace RallaZo.UI
 
                 List<Units> units = new List<Units>();
 
-                if (m_txtXmlFileReset.Text != string.Empty)
+                if (m_txtXmlFileReset.Text != string.Empty && System.IO.File.Exists(m_txtXmlFileReset.Text))
                 {
                     /*
                      * Get the units from the LandXML file
@@ -387,6 +388,8 @@ namespace RallaZo.UI
                         if (txtGrp2.Text.ToUpper().Contains("<ZONE>")) txtGrp2.Text = "<zone>";
                     }
 
+                    DateTime destWritten = System.IO.File.GetLastWriteTimeUtc(m_txtDestFile.Text);
+                    m_bConverting = true;
                     ThreadPool.QueueUserWorkItem(new WaitCallback(ConvertFileWorkItem),
                         new ConvertFileWorkItemState(_fc, m_txtSrcFile.Text, m_txtDestFile.Text, txtGrp1.Text, txtGrp2.Text, m_cmbName.SelectedIndex, UpdateProgressBarFromAlternateThread));
 
@@ -394,10 +397,12 @@ namespace RallaZo.UI
                     m_txtXmlFileRename.Text = m_txtDestFile.Text;
                     enableUpdateUI();
 
-                    while (IsFileLocked(new FileInfo(m_txtXmlFileReset.Text)))
+                    // The file is read once the conversion has ended; a failed conversion writes none.
+                    while (m_bConverting)
                     {
                         Thread.Sleep(100);
                     }
+                    if (System.IO.File.GetLastWriteTimeUtc(m_txtXmlFileReset.Text) == destWritten) return;
 
                     createTempFile_Orig();
 
@@ -551,6 +556,7 @@ namespace RallaZo.UI
             {
                 UpdateProgressBarFromAlternateThread(100, "Failure To Start", true, true);
             }
+            m_bConverting = false;
         }
 
         /// <summary>
@@ -1549,6 +1555,8 @@ namespace RallaZo.UI
                                 appendLogFile(String.Format(sInfo_CgPointName, m_niDuplicatePoints[key].Name, sNewName));
                             }
                         }
+                        // A new name that is taken too leaves the name as it is, not empty.
+                        if (m_niDuplicatePoints[key].NewName == string.Empty) m_niDuplicatePoints[key].NewName = m_niDuplicatePoints[key].Name;
                     }
                 }
 
@@ -1598,6 +1606,8 @@ namespace RallaZo.UI
                                 appendLogFile(String.Format(sInfo_PlanFeatureName, m_niDuplicateFigures[key].Name, sNewName));
                             }
                         }
+                        // A new name that is taken too leaves the name as it is, not empty.
+                        if (m_niDuplicateFigures[key].NewName == string.Empty) m_niDuplicateFigures[key].NewName = m_niDuplicateFigures[key].Name;
                     }
                 }
 

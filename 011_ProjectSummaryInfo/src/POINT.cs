@@ -356,8 +356,7 @@ public class SurveyPoint
         udp.Type = "";
         udp.Description = sDescription;
 
-        m_UDPs.Add( sName,
-                    udp );
+        m_UDPs[ sName ] = udp;
     }
 
     public void setUDP( string sName,
@@ -369,8 +368,7 @@ public class SurveyPoint
         udp.Type = "";
         udp.Description = "";
 
-        m_UDPs.Add( sName,
-                    udp );
+        m_UDPs[ sName ] = udp;
     }
 
     public void setUDP( string sName,
@@ -384,8 +382,7 @@ public class SurveyPoint
         udp.Value = sValue;
         udp.Description = sDescription;
 
-        m_UDPs.Add( sName,
-                    udp );
+        m_UDPs[ sName ] = udp;
     }
 
     public xUserDefinedProperty getUDP( string sKey )

@@ -140,6 +140,8 @@ Public Class ManagerSection
                 If m_seiCol.GetSection(SSI).AvailablePlines.Contains(poly) Then
                     If poly.IsErased Then
                         RemoveSectionPolyline(poly)
+                        ' Its erase can be undone, so the polyline is still heard for that.
+                        AddHandler poly.ModifyUndone, AddressOf HandleSectionModifiedEvent
                         If m_seiCol.GetSection(SSI).ModifiedPlines.Contains(poly.Layer) Then
                             m_seiCol.GetSection(SSI).ModifiedPlines.Remove(poly.Layer)
                         End If
@@ -159,6 +161,7 @@ Public Class ManagerSection
                     ' An untracked polyline seen during undo is one whose erase was undone. It
                     ' is tracked again and counted as modified, not erased, so the rebuild
                     ' uses its geometry.
+                    RemoveHandler poly.ModifyUndone, AddressOf HandleSectionModifiedEvent
                     AddSectionPolyline(poly)
                     If Not m_seiCol.GetSection(SSI).ModifiedPlines.Contains(poly.Layer) Then
                         m_seiCol.GetSection(SSI).ModifiedPlines.Add(poly.Layer)

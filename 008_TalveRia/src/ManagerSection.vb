@@ -137,6 +137,8 @@ Partial Public Class ManagerSection
                 If (m_seiCol.GetSection(CurrentSSI()).AvailablePlines().Contains(polyline2d)) Then
                     If (polyline2d.IsErased) Then
                         RemoveSectionPolyline(polyline2d)
+                        ' Its erase can be undone, so the polyline is still heard for that.
+                        AddHandler polyline2d.ModifyUndone, AddressOf HandleSectionModifiedEvent
                         If (m_seiCol.GetSection(CurrentSSI()).ModifiedPlines().Contains(polyline2d.Layer)) Then
                             m_seiCol.GetSection(CurrentSSI()).ModifiedPlines().Remove(polyline2d.Layer)
                         End If
@@ -158,6 +160,7 @@ Partial Public Class ManagerSection
                     ' Undoing an erase brings the polyline back as tracked and marks it modified
                     ' rather than erased.
                     If (polyline2d.IsUndoing()) Then
+                        RemoveHandler polyline2d.ModifyUndone, AddressOf HandleSectionModifiedEvent
                         AddSectionPolyline(polyline2d)
                         If Not (m_seiCol.GetSection(CurrentSSI()).ModifiedPlines().Contains(polyline2d.Layer)) Then
                             m_seiCol.GetSection(CurrentSSI()).ModifiedPlines().Add(polyline2d.Layer)
